@@ -12,6 +12,7 @@ Partial Public Class Frm_ExcelUtility
         Dim Deducteestr As New System.Text.StringBuilder
         Dim datastr As String
         Dim i As Double = 0
+        Dim r As Double
         Dim fs As Scripting.FileSystemObject
         fs = New Scripting.FileSystemObject
         Dim thisline As String

@@ -80,7 +80,7 @@ Partial Public Class Frm_ExcelUtility
             ' stops only when that answer is False and the count exceeds 100,000, so a 70,000-row
             ' file proceeds either way.
             If TotalDeducteeCount > 50000 Then
-                IsPremiumClient = PostDeducteeDetails(lblAssessName.Text, Right(nQuarter, 1), FormName, TotalDeducteeCount)
+                IsPremiumClient = PostDeducteeDetails(lblAssessName.Text, Strings.Right(nQuarter, 1), FormName, TotalDeducteeCount)
                 If IsPremiumClient = False And TotalDeducteeCount > 100000 Then
                     MessageBox.Show("Total Deductee is more then 1,00,000 Premium subscription is required. Please Contact to your Vendor.", "Web-e-TDS")
                     Exit Sub

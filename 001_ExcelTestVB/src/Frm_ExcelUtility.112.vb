@@ -92,7 +92,9 @@ Partial Public Class Frm_ExcelUtility
     ''' Microsoft.Office.Interop.Excel is imported, so this DataTable is the Excel interop type. It
     ''' is not the System.Data.DataTable used by the fields below, and the two cannot be swapped.
     ''' </summary>
+#If False Then ' The Excel stand-in has no DataTable type: one would rebind this file's bare DataTable fields.
     Private dtSheets As Microsoft.Office.Interop.Excel.DataTable
+#End If
     Private iNilChallan As Double
     Private isNilChallan As Boolean
     Private FHH As mdlData.FileHeader

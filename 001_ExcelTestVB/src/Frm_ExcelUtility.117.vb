@@ -23,11 +23,11 @@ Partial Public Class Frm_ExcelUtility
             ' The newer field layout is used from 2026 onward. Val reads only leading digits, so
             ' text without them falls through to the older layout.
             If Val(AccYear) >= 2026 Then
-                Dim query = From C2 In mdlData.DT_ChallanDetails Where C2.Field(Of String)("TypeofChange") = "MODIFY" Select C2
+                Dim query = From C2 In DT_ChallanDetails Where C2.Field(Of String)("TypeofChange") = "MODIFY" Select C2
                 For Each C2 As DataRow In query
                     ' A challan with even one matching deductee row is skipped here. The match
                     ' compares SerialNoOfChallanDetails with the challan's SerialNo.
-                    Dim Match = From P In mdlData.DT_DeducteeDetails Where P.Field(Of String)("SerialNoOfChallanDetails") = C2("SerialNo") Select P
+                    Dim Match = From P In DT_DeducteeDetails Where P.Field(Of String)("SerialNoOfChallanDetails") = C2("SerialNo") Select P
                     Dim distinctMatch = Match.Distinct.Count
 
                     If distinctMatch = 0 Then
@@ -173,9 +173,9 @@ Partial Public Class Frm_ExcelUtility
                     End If
                 Next
             Else
-                Dim query = From C2 In mdlData.DT_ChallanDetails Where C2.Field(Of String)("TypeofChange") = "MODIFY" Select C2
+                Dim query = From C2 In DT_ChallanDetails Where C2.Field(Of String)("TypeofChange") = "MODIFY" Select C2
                 For Each C2 As DataRow In query
-                    Dim Match = From P In mdlData.DT_DeducteeDetails Where P.Field(Of String)("SerialNoOfChallanDetails") = C2("SerialNo") Select P
+                    Dim Match = From P In DT_DeducteeDetails Where P.Field(Of String)("SerialNoOfChallanDetails") = C2("SerialNo") Select P
                     Dim distinctMatch = Match.Distinct.Count
 
                     If distinctMatch = 0 Then

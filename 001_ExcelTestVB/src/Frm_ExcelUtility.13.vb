@@ -59,16 +59,22 @@ Partial Public Class Frm_ExcelUtility
     Friend WithEvents Timer2 As System.Windows.Forms.Timer
     Friend WithEvents txtPAN As System.Windows.Forms.TextBox
 
+    ' Duplicate field, left out of the build: the built declaration is ExcelVersion in Frm_ExcelUtility.2.2.vb.
+#If False Then
     ''' <summary>
     ''' Set from GetExcelVersion each time Timer1 loads the workbook.
     ''' </summary>
     Dim ExcelVersion As Integer
+#End If
     Dim ImportSuccess As Boolean
 
+    ' Duplicate field, left out of the build: the built declaration is blExcel_Load in Frm_ExcelUtility.2.2.vb.
+#If False Then
     ''' <summary>
     ''' Timer1_Tick runs Excel_Load only while this is still False after the optional text import.
     ''' </summary>
     Dim blExcel_Load As Boolean
+#End If
     ''' <summary>
     ''' Holds the first line of TdsPath.txt or TdsPath.ini at the system drive root. The validator
     ''' paths are built from it by replacing its Settings segment.
@@ -128,10 +134,10 @@ Partial Public Class Frm_ExcelUtility
             ' Left(...,3) of the system directory's root gives the drive, for example "C:\", so
             ' the file sought is C:\TdsPath.txt with C:\TdsPath.ini as the fallback. If neither
             ' exists, fPath keeps its earlier value.
-            If fso.FileExists(Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "TdsPath.txt") Then
-                Joint = Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "TdsPath.txt"
+            If fso.FileExists(Strings.Left(System.IO.Path.GetPathRoot(SystemDirectory()), 3) & "TdsPath.txt") Then
+                Joint = Strings.Left(System.IO.Path.GetPathRoot(SystemDirectory()), 3) & "TdsPath.txt"
             Else
-                Joint = Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "TdsPath.ini"
+                Joint = Strings.Left(System.IO.Path.GetPathRoot(SystemDirectory()), 3) & "TdsPath.ini"
             End If
             If fso.FileExists(Joint) Then
                 'get wbPath
@@ -314,10 +320,10 @@ Partial Public Class Frm_ExcelUtility
         Try
 
             Dim Joint As String
-            If fso.FileExists(Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "TdsPath.txt") Then
-                Joint = Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "TdsPath.txt"
+            If fso.FileExists(Strings.Left(System.IO.Path.GetPathRoot(SystemDirectory()), 3) & "TdsPath.txt") Then
+                Joint = Strings.Left(System.IO.Path.GetPathRoot(SystemDirectory()), 3) & "TdsPath.txt"
             Else
-                Joint = Strings.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 3) & "TdsPath.ini"
+                Joint = Strings.Left(System.IO.Path.GetPathRoot(SystemDirectory()), 3) & "TdsPath.ini"
             End If
             If fso.FileExists(Joint) Then
                 'get wbPath
@@ -560,7 +566,7 @@ Partial Public Class Frm_ExcelUtility
             CreateLog(ex, Me.Name, "FVUtilityValidate1")
         End Try
     End Sub
-    Public Sub btnReValidate_Click(sender As Object, e As EventArgs)
+    Public Sub btnReValidate_Click(sender As Object, e As EventArgs) Handles ValidateTextFileToolStripMenuItem.Click, btnReValidate.Click
 
 
 
@@ -573,7 +579,7 @@ Partial Public Class Frm_ExcelUtility
     ''' consolidated file is known. It runs Excel_Load when the import did not set blExcel_Load,
     ''' then calls DownloadUpdatedXML.
     ''' </summary>
-    Public Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
 
         StartWaiting("")
 
@@ -623,7 +629,7 @@ Partial Public Class Frm_ExcelUtility
         FinishWaiting()
         CreateLog("Step -1 -End", "DownloadUpdatedXML", "Revise26QNew")
     End Sub
-    Public Sub btnADP_Click(sender As Object, e As EventArgs)
+    Public Sub btnADP_Click(sender As Object, e As EventArgs) Handles ADPToolStripMenuItem.Click, btnADP.Click
         Try
 
             TDSADPFile()
@@ -636,7 +642,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Hides the error panel and returns groupBox2 to a top of 629 and a height of 80.
     ''' </summary>
-    Private Sub LblClose_Click(sender As Object, e As EventArgs)
+    Private Sub LblClose_Click(sender As Object, e As EventArgs) Handles LblClose.Click
         pnlErrorList.Visible = False
         groupBox2.Top = 629
         groupBox2.Height = 80
@@ -646,12 +652,12 @@ Partial Public Class Frm_ExcelUtility
     ''' Choosing a challan number switches the search mode to challan and resets the deductee box to
     ''' its placeholder text. cboDeductee_Click does the reverse.
     ''' </summary>
-    Private Sub cboChallanNo_Click(sender As Object, e As EventArgs)
+    Private Sub cboChallanNo_Click(sender As Object, e As EventArgs) Handles cboChallanNo.Click
         rbochallanno.Checked = True
         cboDeductee.Text = "Select Deductee"
     End Sub
 
-    Private Sub cboDeductee_Click(sender As Object, e As EventArgs)
+    Private Sub cboDeductee_Click(sender As Object, e As EventArgs) Handles cboDeductee.Click
         rdoNameofParty.Checked = True
         cboChallanNo.Text = "Select Challan no"
     End Sub
@@ -670,7 +676,7 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' A click on the form's own surface opens the About box modally and keeps it in obj_frmAbout.
     ''' </summary>
-    Private Sub Frm_ExcelUtility_Click(sender As Object, e As EventArgs)
+    Private Sub Frm_ExcelUtility_Click(sender As Object, e As EventArgs) Handles Me.Click
         obj_frmAbout = New FormAbout
         obj_frmAbout.ShowDialog()
     End Sub
@@ -680,13 +686,13 @@ Partial Public Class Frm_ExcelUtility
     ''' Refreshes the control once a document has finished loading, with a log entry before and
     ''' after.
     ''' </summary>
-    Private Sub SpreadsheetControl1_DocumentLoaded(sender As Object, e As EventArgs)
+    Private Sub SpreadsheetControl1_DocumentLoaded(sender As Object, e As EventArgs) Handles SpreadsheetControl1.DocumentLoaded
         CreateLog("Step -1 -Start", "SpreadsheetControl1.Refresh", "Revise26QNew")
         SpreadsheetControl1.Refresh()
         CreateLog("Step -1 -End", "SpreadsheetControl1.Refresh", "Revise26QNew")
     End Sub
 
-    Private Sub groupBox2_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub groupBox2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles groupBox2.Click
 
     End Sub
 
@@ -694,13 +700,13 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Both size-limit handlers only bring the form forward and give it focus.
     ''' </summary>
-    Private Sub Frm_ExcelUtility_MaximumSizeChanged(sender As Object, e As EventArgs)
+    Private Sub Frm_ExcelUtility_MaximumSizeChanged(sender As Object, e As EventArgs) Handles Me.MaximumSizeChanged
         Me.BringToFront()
         Me.Focus()
     End Sub
 
 
-    Private Sub Frm_ExcelUtility_MinimumSizeChanged(sender As Object, e As EventArgs)
+    Private Sub Frm_ExcelUtility_MinimumSizeChanged(sender As Object, e As EventArgs) Handles Me.MinimumSizeChanged
         Me.BringToFront()
         Me.Focus()
     End Sub
@@ -709,7 +715,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Maximizes and focuses the form while it closes. The close is not cancelled, so it still goes
     ''' ahead.
     ''' </summary>
-    Private Sub Frm_ExcelUtility_FormClosing(sender As Object, e As FormClosingEventArgs)
+    Private Sub Frm_ExcelUtility_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         Me.WindowState = FormWindowState.Maximized
         Me.BringToFront()
         Me.Focus()

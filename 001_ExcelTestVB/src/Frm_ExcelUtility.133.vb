@@ -33,7 +33,7 @@ Partial Public Class Frm_ExcelUtility
 			CreateLog("Step 1", "after SearchOSDrivePath :" + p_drivePath, "Step 1 b")
 			' DriveName is the first three characters of the system root, for example "C:\", so
 			' the file looked for is "C:\TdsPath.txt".
-			Dim windowsDrive As String = Path.GetPathRoot(Environment.SystemDirectory())
+			Dim windowsDrive As String = Path.GetPathRoot(SystemDirectory())
 			Dim DriveName As String = Strings.Left(windowsDrive, 3)
 			' IsActivated starts True and is changed only by the registration checks. It is tested
 			' after verification to stop before the change check and generation.

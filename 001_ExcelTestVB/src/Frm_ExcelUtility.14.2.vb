@@ -62,10 +62,10 @@ Partial Public Class Frm_ExcelUtility
                     .Cells(21, iCouter).SetValue(Deductordetails.RespAdd4)
                     .Cells(22, iCouter).SetValue(Deductordetails.RespAdd5) 'BD > 5 Address line
                     .Cells(23, iCouter).SetValue(Deductordetails.RespState)
-                    ' When iFinancialYear is 2026 or later, four more fields go into column C.
+                    ' When FinYear is 2026 or later, four more fields go into column C.
                     ' Column B of those rows keeps its own values, so a layout change must keep
                     ' the two columns apart.
-                    If iFinancialYear >= 2026 Then
+                    If FinYear >= 2026 Then
                         .Cells(21, 2).SetValue(Deductordetails.DeductorCode) 'Sd>Code-
                         .Cells(23, 2).SetValue(Deductordetails.DeductorCountry) 'Sd> Country
                         .Cells(29, 2).SetValue(Deductordetails.RespCountry) 'BD > country
@@ -206,7 +206,7 @@ Partial Public Class Frm_ExcelUtility
 
                     ' These column C cells sit beside rows that column B already uses (Add4,
                     ' State, Email and the financial year). Only column C is touched here.
-                    If iFinancialYear >= 2026 Then
+                    If FinYear >= 2026 Then
                         .Cells(21, 2).SetValue(Deductordetails.DeductorCode) 'Sd>Code-
                         .Cells(23, 2).SetValue(Deductordetails.DeductorCountry) 'Sd> Country
                         .Cells(29, 2).SetValue(Deductordetails.RespCountry) 'BD > country
@@ -303,7 +303,7 @@ Partial Public Class Frm_ExcelUtility
                     .Cells(31, iCouter).SetValue(Deductordetails.Period) 'BDR>
                     .Cells(28, iCouter).SetValue(Mid(Deductordetails.Assessmentyear, 1, 4) & "-20" & Mid(Deductordetails.Assessmentyear, 5, 6))
                     .Cells(29, iCouter).SetValue(Mid(Deductordetails.FinancialYear, 1, 4) & "-20" & Mid(Deductordetails.FinancialYear, 5, 6)) 'BDY>
-                    If iFinancialYear >= 2026 Then
+                    If FinYear >= 2026 Then
                         .Cells(21, 2).SetValue(Deductordetails.DeductorCode) 'Sd>Code-
                         .Cells(23, 2).SetValue(Deductordetails.DeductorCountry) 'Sd> Country
                         .Cells(29, 2).SetValue(Deductordetails.RespCountry) 'BD > country
@@ -398,7 +398,7 @@ Partial Public Class Frm_ExcelUtility
                     .Cells(26, iCouter).SetValue(Deductordetails.MobileNo) 'BDT>
                     .Cells(27, iCouter).SetValue(Deductordetails.RespEmail) 'BDE>
 
-                    If iFinancialYear >= 2026 Then
+                    If FinYear >= 2026 Then
                         .Cells(21, 2).SetValue(Deductordetails.DeductorCode) 'Sd>Code-
                         .Cells(23, 2).SetValue(Deductordetails.DeductorCountry) 'Sd> Country
                         .Cells(29, 2).SetValue(Deductordetails.RespCountry) 'BD > country

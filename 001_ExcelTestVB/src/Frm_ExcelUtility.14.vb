@@ -16,7 +16,7 @@ Partial Public Class Frm_ExcelUtility
     ''' for a modify, light green marks cells opened for an add, and white or gray marks cells that
     ''' are locked.
     ''' </summary>
-    Private Sub SpreadsheetControl1_CellValueChanged(sender As Object, e As DevExpress.XtraSpreadsheet.SpreadsheetCellEventArgs)
+    Private Sub SpreadsheetControl1_CellValueChanged(sender As Object, e As DevExpress.XtraSpreadsheet.SpreadsheetCellEventArgs) Handles SpreadsheetControl1.CellValueChanged
         Try
             ' Writes the opening log entry. The matching end entry at the bottom of the Try is
             ' written only when no exception escapes the branches.

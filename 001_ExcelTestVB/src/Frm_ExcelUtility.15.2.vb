@@ -5,7 +5,7 @@ Imports DevExpress.XtraSpreadsheet.Commands
 Imports DevExpress.Spreadsheet
 Imports Microsoft.CSharp
 Imports DevExpress.XtraSpreadsheet
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 

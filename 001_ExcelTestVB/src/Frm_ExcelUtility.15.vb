@@ -16,7 +16,7 @@ Partial Class Frm_ExcelUtility
     ''' SpreadsheetControl1.Document as it goes, and wraps each edit in BeginUpdate/EndUpdate. Any
     ''' exception is caught and shown in a message box.
     ''' </summary>
-    Private Sub SpreadsheetControl1_SelectionChanged(sender As Object, e As EventArgs)
+    Private Sub SpreadsheetControl1_SelectionChanged(sender As Object, e As EventArgs) Handles SpreadsheetControl1.SelectionChanged
         Try
             ' The matching end log runs only when no exception is thrown, so a missing end entry
             ' marks a pass that failed.

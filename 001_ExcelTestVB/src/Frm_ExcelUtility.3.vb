@@ -31,7 +31,7 @@ Partial Public Class Frm_ExcelUtility
     ''' BeginUpdate/EndUpdate pair, so the unlocked cells are the only ones the user can type into
     ''' afterwards.
     ''' </summary>
-    Private Sub MarkDeducteeAmtasZeroMenuItem1_Click(sender As Object, e As EventArgs)
+    Private Sub MarkDeducteeAmtasZeroMenuItem1_Click(sender As Object, e As EventArgs) Handles MarkDeducteeAmtasZeroMenuItem1.Click
 
         ' workbook, sheet and NewSectionColno are not declared in this handler, so the choices
         ' made here outlast the call; everything below edits the document currently loaded in the

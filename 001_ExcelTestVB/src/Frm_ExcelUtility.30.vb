@@ -198,7 +198,7 @@ Partial Public Class Frm_ExcelUtility
 
     End Function
 
-    Private Function ImportDeducteeChallanNoAvailable(ByVal ChallaSrNo As Double) As Boolean
+    Private Function ImportDeducteeChallanNoAvailable(ByVal ChallaSrNo As Double, ByVal r As Double) As Boolean
         Dim IsChallanAvailable As Boolean = False
 
         If ChallanNoList.ContainsValue(ChallaSrNo) Then

@@ -88,7 +88,7 @@ Partial Public Class Frm_ExcelUtility
             ' non-premium result stops the run only above 100000. Between 50000 and 100000 it
             ' continues.
             If dTotalRow > 50000 Then
-                IsPremiumClient = PostDeducteeDetails(lblAssessName.Text, Right(nQuarter, 1), FormName, dTotalRow)
+                IsPremiumClient = PostDeducteeDetails(lblAssessName.Text, Strings.Right(nQuarter, 1), FormName, dTotalRow)
                 If IsPremiumClient = False Then
                     If dTotalRow > 100000 Then
                         MessageBox.Show("Total Deductee is more then 1,00,000 Premium subscription is required. Please Contact to your Vendor.", "Web-e-TDS")

@@ -982,7 +982,7 @@ Partial Public Class Frm_ExcelUtility
                                                             ' the code needs a 10-character value starting with
                                                             ' G or H. Each failing row opens a modal message
                                                             ' box, so the run pauses once per bad row.
-                                                            If Not ((Left(UCase(DBNullToStr(sheet.Cells(j, 20 + NewSectionColno).DisplayText)), 1) = "G" Or Left(UCase(DBNullToStr(sheet.Cells(j, 20 + NewSectionColno).DisplayText)), 1) = "H") And Len(DBNullToStr(DeducteeValueList(i))) = 10) Then
+                                                            If Not ((Strings.Left(UCase(DBNullToStr(sheet.Cells(j, 20 + NewSectionColno).DisplayText)), 1) = "G" Or Strings.Left(UCase(DBNullToStr(sheet.Cells(j, 20 + NewSectionColno).DisplayText)), 1) = "H") And Len(DBNullToStr(DeducteeValueList(i))) = 10) Then
                                                                 TotalError = TotalError + 1
                                                                 sheet.Cells(j, i).FillColor = Color.Red
                                                                 MsgBox("Certificate No. of Form 15G/15H (Strings.Format -Alphabet G or H & 9 digits. e.g. for " & vbNewLine & "15G : G000000001 & for 15H : H000000001)" & vbNewLine & "(Leave blank till allotted by Income Tax Dept)")

@@ -354,7 +354,7 @@ Partial Public Class Frm_ExcelUtility
                     ' Without the drive file, the system drive is used.
                     ' GetPathRoot("C:\Windows\system32") gives "C:\", Left(…, 2) gives "C:", and
                     ' the path becomes "C:\Program Files\MySQL\MySQL Server 5.0\Settings".
-                    MySqlPath = Microsoft.VisualBasic.Left(System.IO.Path.GetPathRoot(Environment.SystemDirectory), 2) + "\Program Files\MySQL\MySQL Server 5.0\Settings"
+                    MySqlPath = Microsoft.VisualBasic.Left(System.IO.Path.GetPathRoot(SystemDirectory()), 2) + "\Program Files\MySQL\MySQL Server 5.0\Settings"
                 End If
 
 

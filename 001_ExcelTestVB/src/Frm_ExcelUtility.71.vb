@@ -58,8 +58,8 @@ Partial Public Class Frm_ExcelUtility
                 Deductor.RespEmail = .Cells(28, 2).DisplayText
                 ' Keeps the first four and last two characters, so a year range of four digits, a
                 ' separator and two digits becomes six digits.
-                Deductor.Assessmentyear = Left(.Cells(29, 2).DisplayText, 4) & Right(.Cells(29, 2).DisplayText, 2)
-                Deductor.PreviousYear = Left(.Cells(31, 2).DisplayText, 4) & Right(.Cells(31, 2).DisplayText, 2)
+                Deductor.Assessmentyear = Strings.Left(.Cells(29, 2).DisplayText, 4) & Strings.Right(.Cells(29, 2).DisplayText, 2)
+                Deductor.PreviousYear = Strings.Left(.Cells(31, 2).DisplayText, 4) & Strings.Right(.Cells(31, 2).DisplayText, 2)
                 Deductor.ReturnForPeriodEnding = .Cells(31, 2).DisplayText
                 Deductor.Period = .Cells(32, 2).DisplayText
                 Deductor.TotalAmountPaid = .Cells(33, 2).DisplayText
@@ -75,7 +75,7 @@ Partial Public Class Frm_ExcelUtility
                 Deductor.TotalAnnexuresenclosed = Val(.Cells(41, 2).DisplayText)
                 Deductor.LastTANNO = .Cells(44, 2).DisplayText
                 Deductor.PreviousReceiptNo = .Cells(45, 2).DisplayText
-                Deductor.FinancialYear = Left(.Cells(31, 2).DisplayText, 4) & Right(.Cells(31, 2).DisplayText, 2)
+                Deductor.FinancialYear = Strings.Left(.Cells(31, 2).DisplayText, 4) & Strings.Right(.Cells(31, 2).DisplayText, 2)
                 Deductor.PAOCode = .Cells(47, 2).DisplayText
                 Deductor.DDOCode = .Cells(48, 2).DisplayText
                 Deductor.Ministry = .Cells(49, 2).DisplayText
@@ -151,7 +151,7 @@ Partial Public Class Frm_ExcelUtility
                 Deductor.RespSTD = .Cells(25, 1).DisplayText
                 Deductor.RespTelephone = .Cells(26, 1).DisplayText
                 Deductor.RespEmail = .Cells(27, 1).DisplayText
-                Deductor.Assessmentyear = Left(.Cells(28, 1).DisplayText, 4) & Right(.Cells(28, 1).DisplayText, 2)
+                Deductor.Assessmentyear = Strings.Left(.Cells(28, 1).DisplayText, 4) & Strings.Right(.Cells(28, 1).DisplayText, 2)
                 Deductor.PreviousYear = .Cells(29, 1).DisplayText
                 Deductor.Period = .Cells(31, 1).DisplayText
                 Deductor.TotalAmountPaid = .Cells(32, 1).DisplayText
@@ -167,7 +167,7 @@ Partial Public Class Frm_ExcelUtility
                 Deductor.PreviousReceiptNo = .Cells(44, 1).DisplayText
                 ' FinancialYear comes from the same cell as PreviousYear, cut to its first four
                 ' and last two characters.
-                Deductor.FinancialYear = Left(.Cells(29, 1).DisplayText, 4) & Right(.Cells(29, 1).DisplayText, 2)
+                Deductor.FinancialYear = Strings.Left(.Cells(29, 1).DisplayText, 4) & Strings.Right(.Cells(29, 1).DisplayText, 2)
                 Deductor.PAOCode = .Cells(46, 1).DisplayText
                 Deductor.DDOCode = .Cells(47, 1).DisplayText
                 Deductor.Ministry = .Cells(48, 1).DisplayText

@@ -17,7 +17,7 @@ Partial Public Class Frm_ExcelUtility
 #Region "Private Sub FillSheetSalaryDetail()"
 
     ''' <summary>
-    ''' Chooses the salary worksheet for iFinancialYear, shows it and hides the other two, then
+    ''' Chooses the salary worksheet for FinYear, shows it and hides the other two, then
     ''' writes one row for each entry of salaryarray from index 1 to SalaryCounter. Each year band
     ''' has its own column layout, and the sheet choice and the layout choice use the same
     ''' thresholds.
@@ -40,12 +40,12 @@ Partial Public Class Frm_ExcelUtility
                 ' Year bands are 2018 and later, 2013 to 2017, and before 2013. The sheet names
                 ' must match the workbook exactly, including the spaces in "Salary Details New",
                 ' because Worksheets is looked up by name.
-                If iFinancialYear >= 2018 Then
+                If FinYear >= 2018 Then
                     .Worksheets("SalaryDetailsNew").Visible = True
                     .Worksheets("Salary Details New").Visible = False
                     .Worksheets("Salary Detail").Visible = False
                     strSalaryDetail = "SalaryDetailsNew"
-                ElseIf iFinancialYear >= 2013 Then
+                ElseIf FinYear >= 2013 Then
                     .Worksheets("Salary Details New").Visible = True
                     .Worksheets("SalaryDetailsNew").Visible = False
                     .Worksheets("Salary Detail").Visible = False
@@ -62,7 +62,7 @@ Partial Public Class Frm_ExcelUtility
 
                 ' These thresholds must stay in step with the sheet selection above, or rows would
                 ' be written in one year's layout onto another year's sheet.
-                If iFinancialYear >= 2018 Then
+                If FinYear >= 2018 Then
                     With SheetSalary
                         ' The loop is 1-based, so element 0 of salaryarray is never written. When
                         ' SalaryCounter is 0 the body does not run and only the sheet visibility
@@ -209,7 +209,7 @@ Partial Public Class Frm_ExcelUtility
                             ' Columns 63 to 90 hold rent, lender and superannuation details.
                             ' Landlords take PAN/name pairs in columns 65 to 72 and lenders in
                             ' columns 75 to 82, with four slots each.
-                            If iFinancialYear >= 2016 Then
+                            If FinYear >= 2016 Then
                                 .Cells.Item(iserialnumber, 63).SetValue(salaryarray(ipointer).Whether_RentPayment_Exceeds_1Lakh)
                                 .Cells.Item(iserialnumber, 64).SetValue(salaryarray(ipointer).PANCount_Landlord)
                                 .Cells.Item(iserialnumber, 65).SetValue(salaryarray(ipointer).PAN_Landlord1)
@@ -256,7 +256,7 @@ Partial Public Class Frm_ExcelUtility
                             iserialnumber = iserialnumber + 1
                         Next ipointer
                     End With
-                ElseIf iFinancialYear >= 2013 Then
+                ElseIf FinYear >= 2013 Then
                     ' In the 2013 to 2017 layout there is no PANRef column, so the name moves to
                     ' column 2. The record number goes to column 80 and PANStatus to column 81.
                     With SheetSalary
@@ -275,7 +275,7 @@ Partial Public Class Frm_ExcelUtility
                             .Cells.Item(iserialnumber, 8).SetValue(Val(salaryarray(ipointer).TotalSalary))
                             .Cells.Item(iserialnumber, 9).SetValue(Val(salaryarray(ipointer).Deduction16ii))
                             .Cells.Item(iserialnumber, 10).SetValue(Val(salaryarray(ipointer).Deduction16iii))
-                            If iFinancialYear >= 2018 Then
+                            If FinYear >= 2018 Then
                                 .Cells.Item(iserialnumber, 11).SetValue(Val(salaryarray(ipointer).Deduction16ia_stddeduction))
                             End If
 
@@ -310,7 +310,7 @@ Partial Public Class Frm_ExcelUtility
 
                             ' The landlord, lender and superannuation block starts at column 31
                             ' here, 32 columns to the left of where it sits in the 2018 layout.
-                            If iFinancialYear >= 2016 Then
+                            If FinYear >= 2016 Then
                                 .Cells.Item(iserialnumber, 31).SetValue(salaryarray(ipointer).Whether_RentPayment_Exceeds_1Lakh)
                                 .Cells.Item(iserialnumber, 32).SetValue(salaryarray(ipointer).PANCount_Landlord)
                                 .Cells.Item(iserialnumber, 33).SetValue(salaryarray(ipointer).PAN_Landlord1)

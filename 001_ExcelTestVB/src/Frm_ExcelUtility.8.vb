@@ -16,6 +16,8 @@ Imports ExcelVBFormat
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
+    ' Duplicate field, left out of the build: the built declaration is NewSectionColno in Frm_ExcelUtility.2.2.vb.
+#If False Then
     ''' <summary>
     ''' Rewrites one row of a non-resident payment return sheet so that an old tax section becomes
     ''' its new section text and payment code. The new text goes in column index 1 and the payment
@@ -26,6 +28,7 @@ Partial Public Class Frm_ExcelUtility
     ''' column index 8, and at 2 it is read from column index 10.
     ''' </summary>
     Dim NewSectionColno As Integer
+#End If
 
 #Region "2025 Form27Q"
     'Incometax Amendments Eff 1stApr,2024 & 1st Apr,2025.Applicable w.e.f. 01-04-2025 in form27Q

@@ -19,7 +19,7 @@ Partial Public Class Frm_ExcelUtility
 
 #Region "Export Deposited       Challan Sheet format"
 
-    Private Sub btnExportTemplate_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub btnExportTemplate_Click(sender As System.Object, e As System.EventArgs) Handles btnExportTemplate.Click
 
         'Checking wheather the applcation is Running or not
         If Process.GetProcessesByName("EXCEL").Count > 0 Then

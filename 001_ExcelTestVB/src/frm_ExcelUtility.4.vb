@@ -28,7 +28,7 @@ Partial Public Class Frm_ExcelUtility
             Dim ProgramFilesFolder As String
             ' Keeps the first three characters of the system drive root, for example "C:\", so
             ' TdsPath.txt and TdsPath.ini are looked for directly at the root of the system drive.
-            ProgramFilesFolder = Microsoft.VisualBasic.Left(Path.GetPathRoot(System.Environment.SystemDirectory), 3)
+            ProgramFilesFolder = Microsoft.VisualBasic.Left(Path.GetPathRoot(SystemDirectory()), 3)
             Dim fileopenstring As String
             Call CreateLog("Before RegistrationCheckWithDiffDrive.. IsActivated" & IsActivated, "Excel -" & FormName, "File_Generation-Generatefile")
             ' The licence check runs only while IsActivated is False. Because it is shared state,

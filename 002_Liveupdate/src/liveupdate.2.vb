@@ -96,7 +96,7 @@ Partial Public Class liveupdate
             End Try
             Dim downloaded As Integer = 0
             WriteLog("Download url = " & url)
-            Dim resaddress As ResourceLocation = New ResourceLocation()
+            Dim resaddress As BrasatiaDownload.ResourceLocation = New BrasatiaDownload.ResourceLocation()
             resaddress.URL = url
 
             Dim xmlDownload As Downloader = DownloadManager.Instance.Add_BackGround(resaddress, Nothing, temppath, GetSegement(), True)

@@ -327,6 +327,7 @@ Partial Public Class liveupdate
             ' partway through.
             CloseAllSwInstance()
 
+            MoveOriginalFile()
             movefile()
 
         Catch ex As Exception

@@ -8,6 +8,7 @@ Imports WebtelDownload
 Imports WebtelDownload.Core
 Imports WebtelDownload.Core.Extensions
 Imports Scripting
+Imports File = System.IO.File
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class liveupdate
@@ -260,7 +261,7 @@ again:
 
         Try
             If MultiUserInstalled = False Then
-                CommonPath = "https://liveupdate.primary.example"
+                CommonPath = ReadSetting("UpdateServer", "https://liveupdate.primary.example")
                 If IsNew4_5FW Then
                     Lbl_Source.Text = "Updating(.NET Framework 4.5) From : " & CommonPath
                 Else
@@ -306,7 +307,7 @@ again:
                     ' UNC root such as \\SERVER. The file's text is only used for the label.
                     If File.Exists(Application.StartupPath & "\local.dll") Then
                         servname = ReadServerName()
-                        CommonPath = "\\" & servname
+                        CommonPath = ReadSetting("ServerShare", "\\" & servname)
                         LocalUpdate = True
                         Try
                             Dim f1 As New StreamReader(Application.StartupPath & "\local.dll")
@@ -317,7 +318,7 @@ again:
                             Lbl_Source.Text = "Updating From : " & System.Environment.MachineName
                         End Try
                     Else
-                        CommonPath = "https://liveupdate.primary.example"
+                        CommonPath = ReadSetting("UpdateServer", "https://liveupdate.primary.example")
                         If IsNew4_5FW Then
                             Lbl_Source.Text = "Updating(.NET Framework 4.5) From : " & CommonPath
                         Else
@@ -333,7 +334,7 @@ again:
             ' the backup. If both fail, loading stops here and Timer1 is never enabled.
             If LocalUpdate = False Then
                 If DownloadUpdatexml() = False Then
-                    CommonPath = "https://liveupdate.backup.example"
+                    CommonPath = ReadSetting("BackupUpdateServer", "https://liveupdate.backup.example")
                     If IsNew4_5FW Then
                         Lbl_Source.Text = "Updating(.NET Framework 4.5) From : " & CommonPath
                     Else
@@ -428,6 +429,20 @@ again:
         Catch
             Return ""
 
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The first element Name in Config.xml, or DefaultValue when there is none: points the update
+    ''' server and the server's share at another place.
+    ''' </summary>
+    Function ReadSetting(ByVal Name As String, ByVal DefaultValue As String) As String
+        Dim doc As New Xml.XmlDocument
+        Try
+            doc.Load(Application.StartupPath & "\Config\Config.xml")
+            Return doc.GetElementsByTagName(Name).Item(0).InnerText
+        Catch
+            Return DefaultValue
         End Try
     End Function
 
