@@ -1,48 +1,13 @@
-' Routines of later jobs, declared with their callers' signatures; each is written in its own piece.
+' Routines of the generate job not written yet, declared with their callers' signatures.
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
-    ' Import
-    Private Sub Import24Q()
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub Import27EQ()
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub Import2627()
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub getDeductorData24Q()
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub getDeductorData2627Q()
-        Throw New NotImplementedException()
-    End Sub
-
-    ' Verify
-    Private Sub VerifyData_Brasatia_ETDS()
-        Throw New NotImplementedException()
-    End Sub
     Private Sub FillChallanDetails24Q_DT()
         Throw New NotImplementedException()
     End Sub
     Private Sub CreateChallan26Q_Data()
         Throw New NotImplementedException()
     End Sub
-    Private Function GetNewSection2025_Form27EQ(ByVal R As Double, ByVal Section As String) As Boolean
-        Throw New NotImplementedException()
-    End Function
-    Private Sub CheckSectionDeductee(ByVal r As Double, ByVal c As Double)
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub checkTotalDeductedAmount(ByVal r As Double, ByVal c As Double)
-        Throw New NotImplementedException()
-    End Sub
-    Private Function Checkadddeductee(ByVal ChallanSerialNo As String) As Boolean
-        Throw New NotImplementedException()
-    End Function
-
-    ' Generate
     Private Function CreateFileheader() As String
         Throw New NotImplementedException()
     End Function
@@ -167,69 +132,4 @@ Partial Public Class Frm_ExcelUtility
         Throw New NotImplementedException()
     End Function
 
-    ' Validate and ADP
-    Private Sub ValidateFVU(ByVal TextFile As String, ByVal JarFile As String, ByVal CSIFile As String, ByVal ConsolidatedFile As String)
-        Throw New NotImplementedException()
-    End Sub
-    Private Function MultiuserRegCheck(ByVal ApplicationPath As String) As String
-        Throw New NotImplementedException()
-    End Function
-    Private Function readfromfile(ByVal Key As String, ByVal ApplicationPath As String) As String
-        Throw New NotImplementedException()
-    End Function
-    Private Function GetServer(ByVal ApplicationPath As String) As String
-        Throw New NotImplementedException()
-    End Function
-    Private Sub openConnection(ByVal ServerName As String, ByVal Database As String, ByVal ApplicationPath As String)
-        Throw New NotImplementedException()
-    End Sub
-    Private Function CheckADPRegistration() As Boolean
-        Throw New NotImplementedException()
-    End Function
-    Private Function Getcombodrivename(ByVal ApplicationPath As String) As String
-        Throw New NotImplementedException()
-    End Function
-
-    ' Edit menus
-    Private Sub AddDeducteeMenu_Click(sender As Object, e As EventArgs)
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub DeleteAddedDeducteeMenuItem1_Click(sender As Object, e As EventArgs)
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub DeleteAdd_MenuItem1_Click(sender As Object, e As EventArgs)
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub PanModifyDeducteeMenuItem1_Click(sender As Object, e As EventArgs)
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub DeleteAddedRecord_Salary_MenuItem_Click(sender As Object, e As EventArgs)
-        Throw New NotImplementedException()
-    End Sub
-
-    ' Templates and save
-    Private Sub ImportDeducteeTemplate()
-        Throw New NotImplementedException()
-    End Sub
-    Private Sub btn_Save_Click(sender As Object, e As EventArgs)
-        Throw New NotImplementedException()
-    End Sub
-
-End Class
-
-' Other screens of the program
-Public Class FormAbout
-    Inherits Form
-End Class
-Public Class frmcsidate
-    Inherits Form
-End Class
-Public Class FrmFileMerger
-    Inherits Form
-End Class
-Public Class Frm_WebCore
-    Inherits Form
-End Class
-Public Class RecentFileList
-    Inherits Form
 End Class
