@@ -52,6 +52,13 @@ Public NotInheritable Class FormHarness
         Return Book.Worksheets(name)
     End Function
 
+    ''' <summary>Makes a sheet active as a click on its tab does, and runs the form's handler.</summary>
+    Public Sub ActivateSheet(ByVal name As String)
+        Book.Worksheets.ActiveWorksheet = Sheet(name)
+        Invoke("SpreadsheetControl1_ActiveSheetChanged", Form.SpreadsheetControl1, New ActiveSheetChangedEventArgs())
+        Pump(50)
+    End Sub
+
     ''' <summary>Runs the form's events for the given time.</summary>
     Public Shared Sub Pump(ByVal milliseconds As Integer)
         Dim sw = Stopwatch.StartNew()

@@ -30,4 +30,22 @@ Public Class OpenWorkbookTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Switching_Sheets_Sets_Edit_Menu_For_The_Sheet()
+        Using h As New FormHarness("Sample24Q_Q4_2024-25.xlsm", "24Q")
+            h.ActivateSheet("Challan Details")
+            Assert.Equal("Modify Challan", h.Form.ModifyEditMenuItem.Text)
+            ' A company deductor (type K) cannot add challans.
+            Assert.False(h.Form.AddEditMenuItem.Available)
+            h.ActivateSheet("Deductee Details")
+            Assert.Equal("Add Deductee", h.Form.AddEditMenuItem.Text)
+            Assert.True(h.Form.AddEditMenuItem.Available)
+            Assert.Equal("Mark Deductee Amt as Zero", h.Form.MarkDeducteeAndDeleteaddSalaryMenuItem.Text)
+            h.ActivateSheet("SalaryDetailsNew")
+            Assert.Equal("Add Salary Details", h.Form.AddEditMenuItem.Text)
+            Assert.Equal("Delete and Add", h.Form.MarkDeducteeAndDeleteaddSalaryMenuItem.Text)
+            Assert.Empty(h.Messages)
+        End Using
+    End Sub
+
 End Class
