@@ -168,8 +168,7 @@ Partial Public Class Frm_ExcelUtility
                 .Cells(r, 1).SetValue(partyArray(i).status)  'Status
                 .Cells(r, 53).SetValue(partyArray(i).PANREFNO)
                 .Cells(r, 6).SetValue(Val(partyArray(i).AmtOfTax))  'taxSum
-                ' Written as raw text without CDate, unlike the deduction date in column 15.
-                .Cells(r, 7).SetValue(partyArray(i).DteAmountPaid)  'dateCredit  
+                .Cells(r, 7).SetValue(CDate(partyArray(i).DteAmountPaid))  'dateCredit  
                 .Cells(r, 9).SetValue(Val(partyArray(i).RateOfTax))  'rate          
                 .Cells(r, 15).SetValue(CDate(IIf(Len(partyArray(i).DteOfDeduction) <= 0, partyArray(i).DteAmountPaid, partyArray(i).DteOfDeduction)))  'dateDed
                 .Cells(r, 16).SetValue(Val(partyArray(i).AmountPaid))  'amtPaid

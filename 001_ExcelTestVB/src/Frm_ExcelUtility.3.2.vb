@@ -22,8 +22,8 @@ Partial Public Class Frm_ExcelUtility
     Private Sub ImportTextData()
         Try
             ' Form codes decide the import routine. "27EQ" and "143" share one routine, and "27Q",
-            ' "26Q" and "140" share another. Any other value imports nothing, yet the load and the
-            ' success message below still run.
+            ' "26Q" and "140" share another. Any other value, or a file the import refuses, leaves
+            ' ImportSuccess False and ends here.
             If FormName = "24Q" Then
                 CreateLog("Step -1 start ", Me.Name, "Import24Q")
                 Import24Q()
@@ -33,6 +33,7 @@ Partial Public Class Frm_ExcelUtility
             ElseIf FormName = "27Q" Or FormName = "26Q" Or FormName = "140" Then
                 Import2627()
             End If
+            If ImportSuccess = False Then Exit Sub
             CreateLog("Step -1 start ", "Excel_Load", "ImportTextData")
             ' This runs only after the import routine returns, so the spreadsheet is built from
             ' the freshly imported data.

@@ -13,7 +13,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Sub getDeductorData27Q()
         workbook = Me.SpreadsheetControl1.Document
-        sheetDeductor = workbook.Worksheets("Deductor Details")
+        sheetDeductor = workbook.Worksheets(If(FormName = "27EQ", "Collector Details", "Deductor Details"))
         Dim lastRow As Integer = sheetDeductor.GetDataRange.BottomRowIndex
         Dim m As Integer
         With sheetDeductor

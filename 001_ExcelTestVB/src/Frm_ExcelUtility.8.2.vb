@@ -69,10 +69,10 @@ Partial Public Class Frm_ExcelUtility
                         ' changes.
                         For ipointer = 1 To SalaryCounter
                             ' record number
-                            .Cells.Item(iserialnumber, 94).SetValue(salaryarray(ipointer).EmpRecordNo)
+                            .Cells.Item(iserialnumber, 96).SetValue(salaryarray(ipointer).EmpRecordNo)
 
                             ' In this layout columns 0 to 6 hold identity and period fields,
-                            ' PANRef sits at column 2, and column 94 holds the record number.
+                            ' PANRef sits at column 2, and column 96 holds the record number.
                             .Cells.Item(iserialnumber, 0).SetValue(salaryarray(ipointer).EmpSerial)
                             .Cells.Item(iserialnumber, 1).SetValue(salaryarray(ipointer).EmpPAN)
                             .Cells.Item(iserialnumber, 2).SetValue(salaryarray(ipointer).PANRef)
