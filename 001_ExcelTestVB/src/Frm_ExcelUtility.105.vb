@@ -64,7 +64,7 @@ Partial Public Class Frm_ExcelUtility
             ' Only rows of this challan are taken, with MODIFY rows excluded. They are ordered by
             ' Identifier so the output order is stable between runs. ChallanSerialNo must be a
             ' Double column and Identifier an Int32 column.
-            For Each drow In (From P In DT_DeducteeDetails Where P.Field(Of String)("TypeofChange") <> "MODIFY" And P.Field(Of Double)("ChallanSerialNo") = ChallanNo).OrderBy(Function(P) P.Field(Of Int32)("Identifier")).Select(Function(P) P)
+            For Each drow In (From P In DT_DeducteeDetails Where P.Field(Of String)("TypeofChange") <> "MODIFY" And P.Field(Of Decimal)("ChallanSerialNo") = ChallanNo).OrderBy(Function(P) P.Field(Of Int32)("Identifier")).Select(Function(P) P)
                 If drow("ChallanSerialNo") = ChallanNo Then
                     str = ""
                     ' iLineCount is shared across the whole file, so line numbers continue from

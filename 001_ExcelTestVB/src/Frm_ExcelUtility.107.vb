@@ -45,10 +45,8 @@ Partial Public Class Frm_ExcelUtility
 
             '0.	S. No. 1 (3 length) : -Serially choose line no – Start from 1 to N.
             If ChallanNo = 3 Then Text = ""
-            ' Ordering by the same Identifier value that is filtered on adds no order, so matching
-            ' rows come in table order. A row is written only if its ChallanSerialNo also equals
-            ' ChallanNo.
-            For Each Deductee In (From P In DT_DeducteeDetails Where P.Field(Of Integer)("Identifier") = ChallanNo Order By P.Field(Of Integer)("Identifier") Select P)
+            ' The rows of this challan in Identifier order: MODIFY (1), ADD (2), then the others.
+            For Each Deductee In (From P In DT_DeducteeDetails Where P.Field(Of Decimal)("ChallanSerialNo") = ChallanNo Order By P.Field(Of Integer)("Identifier") Select P)
                 If Deductee.Item("ChallanSerialNo") = ChallanNo Then
                     Text = ""
                     ' iLineCount is not reset here, so line numbers keep rising across calls for

@@ -183,12 +183,12 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As Int32, ByVal dwMaximumWorkingSetSize As Int32) As Int32
     ''' <summary>
-    ''' Waits on the given handles while still dispatching COM calls and window messages, so an STA
-    ''' thread keeps pumping during the wait. lpdwindex receives the index of the handle that was
-    ''' signalled.
+    ''' Lets the window messages through inside a long loop (the callers wait 0 ms on a handle that
+    ''' is never signalled). Managed here: ole32 is not to be had under Mono.
     ''' </summary>
-    <DllImport("ole32.dll")> _
     Public Shared Function CoWaitForMultipleHandles(ByVal dwFlags As Integer, ByVal dwTimeout As Integer, ByVal cHandles As Integer, ByVal pHandles() As IntPtr, ByRef lpdwindex As Integer) As Integer
+        System.Windows.Forms.Application.DoEvents()
+        Return 0
     End Function
     ''' <summary>
     ''' CharSet Unicode binds this to FindWindowW. It returns IntPtr.Zero when no top-level window

@@ -27,7 +27,7 @@ Partial Public Class Frm_ExcelUtility
                 For Each C2 As DataRow In query
                     ' A challan with even one matching deductee row is skipped here. The match
                     ' compares SerialNoOfChallanDetails with the challan's SerialNo.
-                    Dim Match = From P In DT_DeducteeDetails Where P.Field(Of String)("SerialNoOfChallanDetails") = C2("SerialNo") Select P
+                    Dim Match = From P In DT_DeducteeDetails Where P.Field(Of Decimal)("ChallanSerialNo") = C2("SerialNo") Select P
                     Dim distinctMatch = Match.Distinct.Count
 
                     If distinctMatch = 0 Then
@@ -175,7 +175,7 @@ Partial Public Class Frm_ExcelUtility
             Else
                 Dim query = From C2 In DT_ChallanDetails Where C2.Field(Of String)("TypeofChange") = "MODIFY" Select C2
                 For Each C2 As DataRow In query
-                    Dim Match = From P In DT_DeducteeDetails Where P.Field(Of String)("SerialNoOfChallanDetails") = C2("SerialNo") Select P
+                    Dim Match = From P In DT_DeducteeDetails Where P.Field(Of Decimal)("ChallanSerialNo") = C2("SerialNo") Select P
                     Dim distinctMatch = Match.Distinct.Count
 
                     If distinctMatch = 0 Then

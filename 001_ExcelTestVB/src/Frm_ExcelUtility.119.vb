@@ -554,7 +554,7 @@ Partial Public Class Frm_ExcelUtility
                 CD.C40 = AddDelimiter() & ""
                 stbChunk = xplaceHidetxt(stbChunk & CD.C40) & Environment.NewLine
 
-                sbStringData.Append(stbChunk)
+                sw_txt.Write(stbChunk)
 
                 ' Both arguments carry the challan serial. Before 2026 the deductee line writes it
                 ' in field 4 and its own serial in field 5; from 2026 the two are swapped.

@@ -9,7 +9,7 @@ Partial Public Class Frm_ExcelUtility
     ''' into a string, such as 1, becomes "1" and misses. Codes from 100 upward have three digits
     ''' with no padding.
     ''' </summary>
-    Private Function GetCountryName(ByVal CountryCode As String) As String
+    Friend Shared Function GetCountryName(ByVal CountryCode As String) As String
         ' Errors skip to the next statement instead of reaching the caller. Nothing below can
         ' throw for a string input, so this only matters if a branch is changed to call something
         ' that can fail. The function then returns whatever was last assigned, which is Nothing if

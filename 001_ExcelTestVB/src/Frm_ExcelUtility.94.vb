@@ -50,7 +50,7 @@ Partial Public Class Frm_ExcelUtility
                                    Select C2
             For Each ix In getModifyChallan
                 Dim DistinctDeductees = (From P In DT_DeducteeDetails
-                                         Where P.Field(Of String)("ChallanSerialNo") = Val(ix("SerialNo"))
+                                         Where P.Field(Of Decimal)("ChallanSerialNo") = Val(ix("SerialNo"))
                                          Select P).Distinct
                 If DistinctDeductees IsNot Nothing Then
                     If DistinctDeductees.Count > 0 Then

@@ -33,7 +33,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim counter As Integer = 0
                 Dim details = From C In DT_ChallanDetails.AsEnumerable Where C.Field(Of String)("TypeofChange") = "MODIFY" Select C
                 For Each row In details
-                    Dim DeducteeDetails = From P In DT_DeducteeDetails.AsEnumerable.Where(Function(f) f.Field(Of String)("ChallanSerialNo") = row("SerialNo")) Distinct
+                    Dim DeducteeDetails = From P In DT_DeducteeDetails.AsEnumerable.Where(Function(f) f.Field(Of Decimal)("ChallanSerialNo") = row("SerialNo")) Distinct
                     For Each DedRow In DeducteeDetails
                         If DedRow("ChallanSerialNo") = row("SerialNo") Then
                             counter = counter + 1

@@ -463,7 +463,7 @@ Partial Public Class Frm_ExcelUtility
                     ' xplaceHidetxt runs over the whole assembled line, including the
                     ' delimiter after C40, before the newline is added.
                     myline = xplaceHidetxt(myline & CD.C40 & AddDelimiter()) & Environment.NewLine
-                    sb.Append(myline)
+                    sw_txt.Write(myline)
                     If FormName = "24Q" Then
                         ' The deductee records for this challan follow its CD line directly.
                         ' The count passed is the full array length, including entries skipped

@@ -2,9 +2,6 @@
 Public Class FormAbout
     Inherits Form
 End Class
-Public Class frmcsidate
-    Inherits Form
-End Class
 Public Class FrmFileMerger
     Inherits Form
 End Class

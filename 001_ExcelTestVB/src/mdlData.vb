@@ -8,7 +8,13 @@ Public Module mdlData
 
     ''' <summary>Country code of the statement file for a country named in the sheets.</summary>
     Public Function getCountryCode(ByVal country As String) As String
-        Throw New NotImplementedException()
+        If Trim(country) = "" Then Return ""
+        ' The codes of Frm_ExcelUtility.GetCountryName: 01 to 98, then 100 to 286. A code is kept as it is.
+        For Code As Integer = 1 To 286
+            Dim CountryCode As String = If(Code < 100, Format(Code, "00"), CStr(Code))
+            If Frm_ExcelUtility.GetCountryName(CountryCode) = UCase(Trim(country)) Then Return CountryCode
+        Next
+        Return Trim(country)
     End Function
 
     Public Structure DeducteeDetail
