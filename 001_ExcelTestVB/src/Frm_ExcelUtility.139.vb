@@ -67,7 +67,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 If wkSheetactiveChangedEvent.IsProtected = True Then
-                    wkSheetactiveChangedEvent.Unprotect("<worksheet-password>")
+                    wkSheetactiveChangedEvent.Unprotect("456webtel123")
                 End If
 
             ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Salary Detail" Then
@@ -78,7 +78,7 @@ Partial Public Class Frm_ExcelUtility
                 Label14.Visible = False
                 Label15.Visible = False
                 If wkSheetactiveChangedEvent.IsProtected = True Then
-                    wkSheetactiveChangedEvent.Unprotect("<worksheet-password>")
+                    wkSheetactiveChangedEvent.Unprotect("456webtel123")
                 End If
             ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Salary Details New" Then
                 GroupBox4.Left = GroupBox3.Left
@@ -90,17 +90,17 @@ Partial Public Class Frm_ExcelUtility
                 btnExportTemplate.Visible = True
                 Label7.Visible = False
                 If wkSheetactiveChangedEvent.IsProtected = True Then
-                    wkSheetactiveChangedEvent.Unprotect("<worksheet-password>")
+                    wkSheetactiveChangedEvent.Unprotect("456webtel123")
                 End If
             Else
 
                 ' Each Protect call is guarded by an IsProtected check, so protection is only
                 ' applied when it is not already on.
                 If workbook.IsProtected <> True Then
-                    workbook.Protect("<worksheet-password>", True, False)
+                    workbook.Protect("456webtel123", True, False)
                 End If
                 If wkSheetactiveChangedEvent.IsProtected <> True Then
-                    wkSheetactiveChangedEvent.Protect("<worksheet-password>", WorksheetProtectionPermissions.Default)
+                    wkSheetactiveChangedEvent.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                 End If
                 GroupBox4.Visible = False
                 GroupBox3.Visible = True
@@ -112,6 +112,8 @@ Partial Public Class Frm_ExcelUtility
             ' The second chain runs separately from the first and sets menu captions, visibility
             ' and hint labels by sheet name. Label10 to Label20 are shared by all sheets, so each
             ' branch sets the text, position and visibility it needs.
+            ' The right-click menu is the one for the sheet's rows, as the Edit menu routers pick.
+            SpreadsheetControl1.ContextMenuStrip = Nothing
             If workbook.Worksheets.ActiveWorksheet.Name = "Deductor Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Collector Details" Then
                 'Structure Dedicated to Deductor 
                 DeleteEditMenuItem.Visible = True
@@ -136,6 +138,7 @@ Partial Public Class Frm_ExcelUtility
 
             ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
                 'Structure Dedicated to Challan Details 
+                SpreadsheetControl1.ContextMenuStrip = CmsChallanDetails
 
                 Dim DeductorStatus As String
                 ' Deductor status comes from B16 on the deductor sheet.
@@ -176,13 +179,14 @@ Partial Public Class Frm_ExcelUtility
                 Label11.Text = "F3 : Modify Challan"
 
                 If wkSheetactiveChangedEvent.IsProtected <> True Then
-                    wkSheetactiveChangedEvent.Protect("<worksheet-password>", WorksheetProtectionPermissions.Default)
+                    wkSheetactiveChangedEvent.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                 End If
 
 
             ElseIf workbook.Worksheets.ActiveWorksheet.Name = "SalaryDetailsNew" Then
 
                 'Structure Dedicated to SalaryDetailsNew
+                SpreadsheetControl1.ContextMenuStrip = cmsSalarynew
 
                 EditMenuItem1.Visible = True
                 PANModifyDeducteeMenuItem.Visible = False
@@ -217,11 +221,12 @@ Partial Public Class Frm_ExcelUtility
 
                 Me.BtnImport.Visible = False
                 If wkSheetactiveChangedEvent.IsProtected <> True Then
-                    wkSheetactiveChangedEvent.Protect("<worksheet-password>", WorksheetProtectionPermissions.Default)
+                    wkSheetactiveChangedEvent.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                 End If
 
             ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Then
                 'Structure Dedicated to Deductee Details
+                SpreadsheetControl1.ContextMenuStrip = cmsDeductee
                 Label19.Visible = False
                 Label20.Visible = False
                 ' Template export is offered for 24Q, 26Q and 27Q. Import is added only for 26Q
@@ -287,11 +292,12 @@ Partial Public Class Frm_ExcelUtility
 
 
                 If Not wkSheetactiveChangedEvent.IsProtected Then
-                    wkSheetactiveChangedEvent.Protect("<worksheet-password>", WorksheetProtectionPermissions.Default)
+                    wkSheetactiveChangedEvent.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                 End If
                 workbook.EndUpdate()
 
             ElseIf workbook.Worksheets.ActiveWorksheet.Name = "New Deductee Details" Then
+                SpreadsheetControl1.ContextMenuStrip = cmsDeductee
                 sheet = workbook.Worksheets("New Deductee Details")
                 sheet.GetDataRange()
                 Dim lastInvoiceRow As Integer =
@@ -355,11 +361,12 @@ Partial Public Class Frm_ExcelUtility
 
 
                 If Not wkSheetactiveChangedEvent.IsProtected Then
-                    wkSheetactiveChangedEvent.Protect("<worksheet-password>", WorksheetProtectionPermissions.Default)
+                    wkSheetactiveChangedEvent.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                 End If
                 workbook.EndUpdate()
 
             ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Collectee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "New Collectee Details" Then
+                SpreadsheetControl1.ContextMenuStrip = cmsDeductee
                 ' The extra row and challan-wide delete menus and the export button are shown only
                 ' for 27EQ.
                 If FormName = "27EQ" Then
@@ -416,12 +423,13 @@ Partial Public Class Frm_ExcelUtility
                 Label14.Left = 1091
 
                 If Not wkSheetactiveChangedEvent.IsProtected Then
-                    wkSheetactiveChangedEvent.Protect("<worksheet-password>", WorksheetProtectionPermissions.Default)
+                    wkSheetactiveChangedEvent.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                 End If
 
             ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Salary Details New" Or workbook.Worksheets.ActiveWorksheet.Name = "Salary Detail" Then
 
                 'Structure Dedicated to Salary Details 
+                SpreadsheetControl1.ContextMenuStrip = cmsSalarynew
                 EditMenuItem1.Visible = True
                 PANModifyDeducteeMenuItem.Visible = True
                 DeleteBlankAddedRecordMenuItem.Visible = False

@@ -14,13 +14,13 @@ Partial Public Class Frm_ExcelUtility
                 Dim ord As Integer = 0
                 ' RowIndex is zero-based, so adding 1 gives the row number for an A1 address. The
                 ' clamp keeps Tab out of header rows 1-2. For example, an active cell on row 1
-                ' gives ord 1, which becomes 3, so Tab goes to CN3.
+                ' gives ord 1, which becomes 3, so Tab goes to CQ3, the type of change.
                 ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                 If ord < 3 Then
                     ord = 3
                 End If
                 If e.KeyChar = Convert.ToChar(9) Then  'Checks whether entered key is TAB.
-                    SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Range.Item("CN" & ord)
+                    SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Range.Item("CQ" & ord)
                     SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
                 ElseIf e.KeyChar = "n"c Then
                     e.KeyChar = Convert.ToChar(0)

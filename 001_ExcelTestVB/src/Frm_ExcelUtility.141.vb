@@ -44,6 +44,8 @@ Partial Public Class Frm_ExcelUtility
                     End If
                     AddEditMenu = False
                 End If
+            ElseIf e.KeyCode = Keys.F3 And ModifyEditMenu Then
+                ModifyEditMenu = False
             ElseIf (e.KeyCode = Keys.F3) Then
                 If workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
                     Call ModifyChallanMenuItem1_Click(sender, e)
@@ -52,6 +54,8 @@ Partial Public Class Frm_ExcelUtility
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "New Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Collectee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "New Collectee Details" Then
                     Call ModifyDeducteeMenuItem1_Click(sender, e)
                 End If
+            ElseIf e.KeyCode = Keys.F4 And DeleteAddedDeductee Then
+                DeleteAddedDeductee = False
             ElseIf (e.KeyCode = Keys.F4) Then
                 If workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
                     Call DeleteAddedChallanMenuItem1_Click(sender, e)
@@ -94,6 +98,8 @@ Partial Public Class Frm_ExcelUtility
                     End If
                     PANModifyDeducteeDeleteAddSalary = False
                 End If
+            ElseIf e.KeyCode = Keys.F8 And DeleteAllWithinchallan Then
+                DeleteAllWithinchallan = False
             ElseIf (e.KeyCode = Keys.F8) Then
                 Dim ChallanNo As String
                 ' The entered text is used only through Val below.

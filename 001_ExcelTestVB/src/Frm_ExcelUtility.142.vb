@@ -20,6 +20,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub DeleteAllWithinchallanMainMenu_Click(sender As Object, e As EventArgs) Handles DeleteAllWithinchallanMainMenu.Click
         'delete multiple 26Q/27EQ 
         If FormName = "24Q" Or FormName = "27Q" Then Exit Sub
+        DeleteAllWithinchallan = True
         Dim SerialNumber As String
         SerialNumber = InputBox("Please enter challan serial number", "Delete multiple deductee")
         Try
@@ -175,7 +176,7 @@ Partial Public Class Frm_ExcelUtility
         ' The detail sheet is protected again on every key press. Under protection only objects
         ' and scenarios remain editable.
         If sheet.IsProtected = False Then
-            sheet.Protect("<SHEET_PROTECTION_PASSWORD>", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
+            sheet.Protect("456webtel123", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
         End If
     End Sub
 

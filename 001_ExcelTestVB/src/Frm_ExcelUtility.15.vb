@@ -102,7 +102,7 @@ Partial Class Frm_ExcelUtility
                     ' any column check.
                     SheetSalary = workbook.Worksheets("SalaryDetailsNew")
                     If SheetSalary.IsProtected() = False Then
-                        SheetSalary.Protect("SHEET_PASSWORD", WorksheetProtectionPermissions.Default)
+                        SheetSalary.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                     End If
                     CreateLog("Step -1", "SpreadsheetControl1_SelectionChanged", "SalaryDetailsNew")
                     Dim selectedRangeSalary As Range = SheetSalary.SelectedCell
@@ -117,9 +117,9 @@ Partial Class Frm_ExcelUtility
                         ' When SheetSalary still refers to the sheet protected above, this takes
                         ' the Unprotect branch, so the writes below leave the sheet unprotected.
                         If SheetSalary.IsProtected() = False Then
-                            SheetSalary.Protect("SHEET_PASSWORD", WorksheetProtectionPermissions.Default)
+                            SheetSalary.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                         Else
-                            SheetSalary.Unprotect("SHEET_PASSWORD")
+                            SheetSalary.Unprotect("456webtel123")
                         End If
                         workbook.BeginUpdate()
                         With SheetSalary
@@ -187,12 +187,12 @@ Partial Class Frm_ExcelUtility
                         ' A protected sheet is first unprotected, then the lock flag is changed,
                         ' then protection is restored.
                         If SheetSalary.IsProtected() = True Then
-                            SheetSalary.Unprotect("SHEET_PASSWORD")
+                            SheetSalary.Unprotect("456webtel123")
                             SheetSalary.Range(ROw).Protection.Locked = False
-                            SheetSalary.Protect("SHEET_PASSWORD", WorksheetProtectionPermissions.Default)
+                            SheetSalary.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                         Else
                             SheetSalary.Range(ROw).Protection.Locked = False
-                            SheetSalary.Protect("SHEET_PASSWORD", WorksheetProtectionPermissions.Default)
+                            SheetSalary.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                         End If
 
                         workbook.EndUpdate()

@@ -421,8 +421,9 @@ Partial Public Class Frm_ExcelUtility
 
             strItemRowRangeSource = "A" & i1 & ":CN" & i1
 
-            ' In this layout the marker is read and written back at column index 92 (CO).
-            If SheetSalary.Cells.Item(sNumber, 92).DisplayText = "Add" Then
+            ' In this layout the marker is read and written back at column index 94 (CQ), where
+            ' AddMenuItem1_Click writes it.
+            If SheetSalary.Cells.Item(sNumber, 94).DisplayText = "Add" Then
                 strItemRowRange1 = "A" & i1 & ":CN" & i1
                 strItemRangeCellFont1 = "CO:CQ"
 
@@ -434,7 +435,7 @@ Partial Public Class Frm_ExcelUtility
                     ' place before the row is unlocked and coloured.
                     SheetSalary.Range(strItemRowRange1).CopyFrom(SheetSalary.Range(strItemRowRangeSource), PasteSpecial.Formulas)
 
-                    SheetSalary.Cells.Item(sNumber, 92).SetValue("Add")
+                    SheetSalary.Cells.Item(sNumber, 94).SetValue("Add")
                     SheetSalary.Range(strItemRowRange1).Protection.Locked = False
                     ' CO:CQ stays editable after protection.
                     SheetSalary.Range(strItemRangeCellFont1).Protection.Locked = False
@@ -443,7 +444,7 @@ Partial Public Class Frm_ExcelUtility
                 Else
                     SheetSalary.Range(strItemRowRange1).CopyFrom(SheetSalary.Range(strItemRowRangeSource), PasteSpecial.Formulas)
 
-                    SheetSalary.Cells.Item(sNumber, 92).SetValue("Add")
+                    SheetSalary.Cells.Item(sNumber, 94).SetValue("Add")
                     SheetSalary.Range(strItemRowRange1).Protection.Locked = False
                     SheetSalary.Range(strItemRangeCellFont1).Protection.Locked = False
                     SheetSalary.Range(strItemRowRange1).FillColor = System.Drawing.Color.LightGreen

@@ -57,7 +57,7 @@ Partial Public Class Frm_ExcelUtility
             ' The sheet is unprotected with the same password that Protect uses at the end of this
             ' branch. Locked flags only restrict editing while the sheet is protected.
             If sheet.IsProtected Then
-                sheet.Unprotect("<sheet-password>")
+                sheet.Unprotect("456webtel123")
                 For Srno = FromRowNo To ToRowNo
                     MdfyLoockRange = "A" & Srno & ":K" & Srno
                     MdfyUnLoockRange = "M" & Srno & ":P" & Srno
@@ -100,7 +100,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
                 ' Protect is applied again so that the cells cleared above are the only editable
                 ' ones.
-                sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Default)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
             Else
                 For Srno = FromRowNo To ToRowNo
                     MdfyLoockRange = "A" & Srno & ":K" & Srno
@@ -134,7 +134,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
                 ' This branch also ends with Protect, so after the handler runs the sheet is
                 ' protected whether or not it was protected on entry.
-                sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Default)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
             End If
             workbook.EndUpdate()
         ElseIf FormName = "26Q" Then
@@ -144,7 +144,7 @@ Partial Public Class Frm_ExcelUtility
 
             workbook.BeginUpdate()
             If sheet.IsProtected Then
-                sheet.Unprotect("<sheet-password>")
+                sheet.Unprotect("456webtel123")
                 For Srno = FromRowNo To ToRowNo
                     ' AccYear is read with Val. Text that does not start with a number gives 0 and
                     ' selects the older layout. From 2026 on, the unlocked block moves from T:U to
@@ -203,7 +203,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
                     End If
                 Next
-                sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Default)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
             Else
                 For Srno = FromRowNo To ToRowNo
                     If Val(AccYear) >= 2026 Then
@@ -254,7 +254,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
                     End If
                 Next
-                sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Default)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
             End If
             workbook.EndUpdate()
         ElseIf FormName = "27Q" Then
@@ -266,7 +266,7 @@ Partial Public Class Frm_ExcelUtility
             Dim othdedrange As String = "AC" & CurrentRow & ":AZ" & CurrentRow
             workbook.BeginUpdate()
             If sheet.IsProtected Then
-                sheet.Unprotect("<sheet-password>")
+                sheet.Unprotect("456webtel123")
                 For Srno = FromRowNo To ToRowNo
                     ' For 27Q, from 2026 on, the editable blocks become V:W, AE:AM and a further
                     ' AS:BA. Before 2026 they are T:U and the wide block AC:AZ.
@@ -335,7 +335,7 @@ Partial Public Class Frm_ExcelUtility
                         End If
                     End If
                 Next
-                sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Default)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
             Else
                 For Srno = FromRowNo To ToRowNo
                     If Val(AccYear) >= 2026 Then
@@ -407,7 +407,7 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                 Next
-                sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Default)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
             End If
             workbook.EndUpdate()
         ElseIf FormName = "27EQ" Then
@@ -422,7 +422,7 @@ Partial Public Class Frm_ExcelUtility
             Dim surprange As String = ""
             workbook.BeginUpdate()
             If sheet.IsProtected Then
-                sheet.Unprotect("<sheet-password>")
+                sheet.Unprotect("456webtel123")
                 For Srno = FromRowNo To ToRowNo
                     ' From 2026 on, 27EQ unlocks A:S, W, AJ:AM and AS:AV. Before 2026 it unlocks
                     ' A:S, AD:AT and U.
@@ -491,7 +491,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
                 ' The sheet is protected again with the same password and default permissions.
                 ' Only the cells unlocked above stay editable.
-                sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Default)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
             Else
                 For Srno = FromRowNo To ToRowNo
                     If Val(AccYear) >= 2026 Then
@@ -555,7 +555,7 @@ Partial Public Class Frm_ExcelUtility
                     End If
                 Next
                 ' Protect runs even when the sheet was not protected on entry.
-                sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Default)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
             End If
             workbook.EndUpdate()
         End If

@@ -42,20 +42,20 @@ Partial Public Class Frm_ExcelUtility
                 If sheetChallan.IsProtected Then
                     ' Locked cells reject SetValue, so the sheet is unprotected before writing.
                     ' Both branches protect it again, so it always ends protected.
-                    sheetChallan.Unprotect("<SHEET_PASSWORD>")
+                    sheetChallan.Unprotect("456webtel123")
 
                     sheetChallan.Cells(intRowBottomRange, 29).SetValue("Add")
                     sheetChallan.Cells(intRowBottomRange, 0).SetValue(SrNo)
                     sheetChallan.Range(strRowRange).Protection.Locked = False
                     sheetChallan.Range(strRowRange).FillColor = Color.LightGreen
-                    sheetChallan.Protect("<SHEET_PASSWORD>", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
+                    sheetChallan.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
                 Else
                     sheetChallan.Cells(3, 30).SetValue("Add")
                     sheetChallan.Cells(intRowBottomRange, 0).SetValue(SrNo)
                     sheetChallan.Cells(intRowBottomRange, 29).SetValue("Add")
                     sheetChallan.Range(strRowRange).Protection.Locked = False
                     sheetChallan.Range(strRowRange).FillColor = Color.LightGreen
-                    sheetChallan.Protect("<SHEET_PASSWORD>", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
+                    sheetChallan.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
                 End If
                 workbook.EndUpdate()
             Else
@@ -68,18 +68,18 @@ Partial Public Class Frm_ExcelUtility
             If (strForm = "A" Or strForm = "S") And Val(AssYear) <= 2012 Then
                 workbook.BeginUpdate()
                 If sheetChallan.IsProtected Then
-                    sheetChallan.Unprotect("<SHEET_PASSWORD>")
+                    sheetChallan.Unprotect("456webtel123")
                     sheetChallan.Cells(intRowBottomRange, 0).SetValue(SrNo)
                     sheetChallan.Cells(intRowBottomRange, 29).SetValue("Add")
                     sheetChallan.Range(strRowRange).Protection.Locked = False
                     sheetChallan.Range(strRowRange).FillColor = Color.LightGreen
-                    sheetChallan.Protect("<SHEET_PASSWORD>", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
+                    sheetChallan.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
                 Else
                     sheetChallan.Cells(intRowBottomRange, 0).SetValue(SrNo)
                     sheetChallan.Cells(intRowBottomRange, 29).SetValue("Add")
                     sheetChallan.Range(strRowRange).Protection.Locked = False
                     sheetChallan.Range(strRowRange).FillColor = Color.LightGreen
-                    sheetChallan.Protect("<SHEET_PASSWORD>", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
+                    sheetChallan.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
                 End If
                 workbook.EndUpdate()
             Else
@@ -91,18 +91,18 @@ Partial Public Class Frm_ExcelUtility
             If (strForm = "A" Or strForm = "S") And Val(AssYear) <= 2012 Then
                 workbook.BeginUpdate()
                 If sheetChallan.IsProtected Then
-                    sheetChallan.Unprotect("<SHEET_PASSWORD>")
+                    sheetChallan.Unprotect("456webtel123")
                     sheetChallan.Cells(intRowBottomRange, 0).SetValue(SrNo)
                     sheetChallan.Cells(intRowBottomRange, 29).SetValue("Add")
                     sheetChallan.Range(strRowRange).Protection.Locked = False
                     sheetChallan.Range(strRowRange).FillColor = Color.LightGreen
-                    sheetChallan.Protect("<SHEET_PASSWORD>", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
+                    sheetChallan.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
                 Else
                     sheetChallan.Cells(intRowBottomRange, 0).SetValue(SrNo)
                     sheetChallan.Cells(intRowBottomRange, 29).SetValue("Add")
                     sheetChallan.Range(strRowRange).Protection.Locked = False
                     sheetChallan.Range(strRowRange).FillColor = Color.LightGreen
-                    sheetChallan.Protect("<SHEET_PASSWORD>", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
+                    sheetChallan.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
                 End If
                 workbook.EndUpdate()
             Else
@@ -116,18 +116,18 @@ Partial Public Class Frm_ExcelUtility
             If (strForm = "A" Or strForm = "S") And Val(AssYear) <= 2012 Then
                 workbook.BeginUpdate()
                 If sheetChallan.IsProtected Then
-                    sheetChallan.Unprotect("<SHEET_PASSWORD>")
+                    sheetChallan.Unprotect("456webtel123")
                     sheetChallan.Cells(intRowBottomRange, 0).SetValue(SrNo)
                     sheetChallan.Cells(intRowBottomRange, 30).SetValue("Add")
                     sheetChallan.Range(strRowRange).Protection.Locked = False
                     sheetChallan.Range(strRowRange).FillColor = Color.LightGreen
-                    sheetChallan.Protect("<SHEET_PASSWORD>", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
+                    sheetChallan.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
                 Else
                     sheetChallan.Cells(intRowBottomRange, 0).SetValue(SrNo)
                     sheetChallan.Cells(intRowBottomRange, 30).SetValue("Add")
                     sheetChallan.Range(strRowRange).Protection.Locked = False
                     sheetChallan.Range(strRowRange).FillColor = Color.LightGreen
-                    sheetChallan.Protect("<SHEET_PASSWORD>", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
+                    sheetChallan.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
                 End If
                 workbook.EndUpdate()
             Else

@@ -299,8 +299,27 @@ Partial Public Class Frm_ExcelUtility
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Removes the active challan row when it was added here (type of change "Add", written by
+    ''' AddChallanMenuItem1_Click); an existing challan is refused with a message.
+    ''' </summary>
     Private Sub DeleteAddedChallanMenuItem1_Click(sender As Object, e As EventArgs) Handles DeleteAddedChallanMenuItem1.Click
-
+        workbook = SpreadsheetControl1.Document
+        sheetChallan = workbook.Worksheets("Challan Details")
+        Dim currentRowIndex As Integer = SpreadsheetControl1.ActiveCell.RowIndex
+        ' As in AddChallanMenuItem1_Click, 27EQ keeps the marker in AE (30), the other forms in AD (29).
+        Dim TypeColno As Integer = If(FormName = "27EQ", 30, 29)
+        If sheetChallan.Cells(currentRowIndex, TypeColno).DisplayText <> "Add" Then
+            MsgBox("You can't delete existing Challan Details")
+            Exit Sub
+        End If
+        workbook.BeginUpdate()
+        If sheetChallan.IsProtected Then
+            sheetChallan.Unprotect("456webtel123")
+        End If
+        sheetChallan.Rows(currentRowIndex).Delete()
+        sheetChallan.Protect("456webtel123", WorksheetProtectionPermissions.Default)
+        workbook.EndUpdate()
     End Sub
 
     ''' <summary>
@@ -313,10 +332,10 @@ Partial Public Class Frm_ExcelUtility
 
         If workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
             AddChallanMenuItem1_Click(sender, e)
+            AddEditMenu = True
         ElseIf workbook.Worksheets.ActiveWorksheet.Name = "SalaryDetailsNew" Then
             AddMenuItem1_Click(sender, e)
-            ' The flag is set only for salary and deductee/collectee adds. It is not set for
-            ' challan adds.
+            ' The flag tells Frm_ExcelUtility_KeyUp that this F2 has already been handled.
             AddEditMenu = True
         ElseIf workbook.Worksheets.ActiveWorksheet.Name = "New Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Collectee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "New Collectee Details" Then
             AddDeducteeMenu_Click(sender, e)
@@ -332,23 +351,27 @@ Partial Public Class Frm_ExcelUtility
     Private Sub ModifyEditMenuItem_Click(sender As Object, e As EventArgs) Handles ModifyEditMenuItem.Click
         If workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
             ModifyChallanMenuItem1_Click(sender, e)
+            ModifyEditMenu = True
         ElseIf workbook.Worksheets.ActiveWorksheet.Name = "SalaryDetailsNew" Then
             ModifyAddedrecord_Click(sender, e)
+            ModifyEditMenu = True
         ElseIf workbook.Worksheets.ActiveWorksheet.Name = "New Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Collectee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "New Collectee Details" Then
             ModifyDeducteeMenuItem1_Click(sender, e)
+            ModifyEditMenu = True
         End If
     End Sub
 
     ''' <summary>
-    ''' The delete route covers only "Deductee Details" and "Collectee Details". The "New ..."
-    ''' sheets that Add and Modify accept are not routed here.
+    ''' Routes the Delete command by the active sheet, for the same sheets as Add and Modify.
     ''' </summary>
     Private Sub DeleteEditMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteEditMenuItem.Click
         If workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
             DeleteAddedChallanMenuItem1_Click(sender, e)
+            DeleteAddedDeductee = True
         ElseIf workbook.Worksheets.ActiveWorksheet.Name = "SalaryDetailsNew" Then
             DeleteMenuItem1_Click(sender, e)
-        ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Collectee Details" Then
+            DeleteAddedDeductee = True
+        ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "Collectee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "New Deductee Details" Or workbook.Worksheets.ActiveWorksheet.Name = "New Collectee Details" Then
             DeleteAddedDeducteeMenuItem1_Click(sender, e)
             DeleteAddedDeductee = True
         End If

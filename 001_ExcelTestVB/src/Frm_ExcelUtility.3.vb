@@ -114,7 +114,7 @@ Partial Public Class Frm_ExcelUtility
             If sheet.IsProtected Then
                 ' Unprotect and every Protect call in this handler use the same password string,
                 ' so a sheet protected here can be unprotected here again on a later call.
-                sheet.Unprotect("YOUR_SHEET_PASSWORD")
+                sheet.Unprotect("456webtel123")
                 ' i is a 1-based row number: range addresses use it directly, while Cells(i - 1,
                 ' col) turns it back into the zero-based index of the same row.
                 For i = ch To ck
@@ -187,7 +187,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
                 ' DefaultDesktop permissions restore protection, so only cells whose Locked flag
                 ' was cleared above stay editable for the user.
-                sheet.Protect("YOUR_SHEET_PASSWORD", WorksheetProtectionPermissions.DefaultDesktop)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.DefaultDesktop)
             Else
 
                 ' This path makes the same per-row edits as the protected path; the addresses are
@@ -245,7 +245,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
                 ' The sheet ends up protected even though it was unprotected on entry, so the
                 ' unlocked cells become the only editable ones.
-                sheet.Protect("YOUR_SHEET_PASSWORD", WorksheetProtectionPermissions.DefaultDesktop)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.DefaultDesktop)
             End If
 
             ' Ends the batch opened by BeginUpdate; both the protected and the unprotected paths
@@ -257,7 +257,7 @@ Partial Public Class Frm_ExcelUtility
             ' status column is 27 plus NewSectionColno: AB on old sheets and AD on new ones.
             workbook.BeginUpdate()
             If sheet.IsProtected Then
-                sheet.Unprotect("YOUR_SHEET_PASSWORD")
+                sheet.Unprotect("456webtel123")
                 ' Each pass first chooses the addresses for row i, then applies one of the four
                 ' branches, then right-aligns the cleared ranges.
                 For i = ch To ck
@@ -371,7 +371,7 @@ Partial Public Class Frm_ExcelUtility
                     sheet.Range(IT_Deducatbleis).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                 Next
                 ' Restores protection with the same password and permissions as the 24Q branch.
-                sheet.Protect("YOUR_SHEET_PASSWORD", WorksheetProtectionPermissions.DefaultDesktop)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.DefaultDesktop)
             Else
                 ' This path builds the same addresses as the old layout in the protected path.
                 ' Only the lookup and status columns are shifted by NewSectionColno.
@@ -449,7 +449,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
                 ' The sheet is protected here even though this path began with it unprotected, as
                 ' in the 24Q branch.
-                sheet.Protect("YOUR_SHEET_PASSWORD", WorksheetProtectionPermissions.DefaultDesktop)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.DefaultDesktop)
             End If
 
             ' Ends the batch opened for the 26Q/27Q branch.
@@ -460,7 +460,7 @@ Partial Public Class Frm_ExcelUtility
             ' or V).
             workbook.BeginUpdate()
             If sheet.IsProtected Then
-                sheet.Unprotect("YOUR_SHEET_PASSWORD")
+                sheet.Unprotect("456webtel123")
                 For i = ch To ck
                     ' In the new layout (year 2026 or later), H:I, L, N and S are cleared, and
                     ' A:S, W, AJ:AM and AS:AV are unlocked.
@@ -567,7 +567,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
                 ' Restores protection with the same password and permissions used in the other
                 ' branches.
-                sheet.Protect("YOUR_SHEET_PASSWORD", WorksheetProtectionPermissions.DefaultDesktop)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.DefaultDesktop)
             Else
 
                 ' Chooses the same addresses as the protected path, so for a given year both paths
@@ -662,7 +662,7 @@ Partial Public Class Frm_ExcelUtility
                     sheet.Range(AmtPaidCredRange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                 Next
                 ' The sheet leaves this path protected, as it does in every other branch.
-                sheet.Protect("YOUR_SHEET_PASSWORD", WorksheetProtectionPermissions.DefaultDesktop)
+                sheet.Protect("456webtel123", WorksheetProtectionPermissions.DefaultDesktop)
             End If
 
             ' Ends the 27EQ batch. Form names other than 24Q, 26Q, 27Q and 27EQ reach no branch,

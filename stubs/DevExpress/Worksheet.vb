@@ -303,5 +303,11 @@ Namespace DevExpress.Spreadsheet
                 sheet.Book.Touch()
             End Set
         End Property
+
+        ''' <summary>Removes the row; the rows below move up.</summary>
+        Public Sub Delete()
+            sheet.X.Row(index + 1).Delete()
+            sheet.Book.Touch()
+        End Sub
     End Class
 End Namespace
