@@ -303,7 +303,12 @@ Namespace DevExpress.Spreadsheet
                 Return owner.First().Style.Protection.Locked
             End Get
             Set(v As Boolean)
-                owner.X().Style.Protection.Locked = v
+                ' Whole columns (e.g. "CP:CR") get a column style, as a cell-by-cell range would be slow.
+                If owner.R1 = 0 AndAlso owner.R2 = 1048575 Then
+                    owner.Sheet.X.Columns(owner.C1 + 1, owner.C2 + 1).Style.Protection.Locked = v
+                Else
+                    owner.X().Style.Protection.Locked = v
+                End If
                 owner.Changed()
             End Set
         End Property
