@@ -665,11 +665,11 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Focusing the PAN box selects PAN search, and leaving it uppercases the entry.
     ''' </summary>
-    Private Sub txtPAN_GotFocus(sender As Object, e As EventArgs)
+    Private Sub txtPAN_GotFocus(sender As Object, e As EventArgs) Handles txtPAN.GotFocus
         rdoPAN.Checked = True
     End Sub
 
-    Private Sub txtPAN_LostFocus(sender As Object, e As EventArgs)
+    Private Sub txtPAN_LostFocus(sender As Object, e As EventArgs) Handles txtPAN.LostFocus
         txtPAN.Text = txtPAN.Text.ToUpper
     End Sub
 

@@ -67,13 +67,13 @@ Partial Public Class Frm_ExcelUtility
 
         End Try
     End Sub 'Search Text Box
-    Private Sub txtPAN_EditValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtPAN_EditValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPAN.TextChanged
         rdoPAN.Checked = True
     End Sub
 
     Private Sub cboDeductee_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboDeductee.SelectedIndexChanged
     End Sub
-    Private Sub cmdSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 
         If rdoNameofParty.Checked = True Then
 

@@ -382,6 +382,7 @@ Partial Public Class Frm_ExcelUtility
         Label20.Visible = False
         WebLogin.Visible = False
         btn_Save.Enabled = True
+        SaveExcelToolStripMenuItem.Enabled = True
 
         ' The web login button appears only when webapp.ini is in the program folder.
         If File.Exists(Application.StartupPath + "\webapp.ini") Then

@@ -64,6 +64,12 @@ Namespace DevExpress.Spreadsheet
             End Get
         End Property
 
+        Public ReadOnly Property RightColumnIndex As Integer
+            Get
+                Return C2
+            End Get
+        End Property
+
         Public Function IsIntersecting(other As Range) As Boolean
             Return other.Sheet Is Sheet AndAlso other.R1 <= R2 AndAlso R1 <= other.R2 AndAlso other.C1 <= C2 AndAlso C1 <= other.C2
         End Function
