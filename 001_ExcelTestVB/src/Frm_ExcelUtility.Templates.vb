@@ -26,12 +26,17 @@ Partial Public Class Frm_ExcelUtility
                 Exit Sub
             End If
 
-            ' Challan serial and type of change: S / AB (26Q, 27Q), T / AC (27EQ).
+            ' Challan serial and type of change: S / AB (26Q, 27Q), T / AC (27EQ), L / V (24Q, whose
+            ' template sheet DeducteeVerify does not read).
             Dim ChallanCol As Integer = 18 + NewSectionColno
             Dim ChangeCol As Integer = 27 + NewSectionColno
             If FormName = "27EQ" Then
                 ChallanCol = 19 + NewSectionColno
                 ChangeCol = 28 + NewSectionColno
+            ElseIf FormName = "24Q" Then
+                Tmpsheet = SpreadsheetControl2.Document.Worksheets("Deductee Details 24Q")
+                ChallanCol = 11
+                ChangeCol = 21
             End If
             Dim LastTmpCol As Integer = Tmpsheet.GetDataRange.RightColumnIndex
             Dim r As Integer = sheet.GetDataRange.BottomRowIndex + 1

@@ -54,7 +54,6 @@ Public Class Frm_WebCore
             Exit Sub
         End If
         File.WriteAllLines(Application.StartupPath & "\webapp.ini", New String() {Trim(txtUrl.Text), Trim(txtUser.Text), txtPassword.Text})
-        WebLogin_core = False
         DialogResult = DialogResult.OK
     End Sub
 End Class
