@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports System.IO
 Imports System.Reflection
 Imports Xunit
@@ -7,18 +6,6 @@ Imports DevExpress.XtraSpreadsheet
 
 ''' <summary>Export and import of the added-deductee and salary templates, save and close.</summary>
 Public Class TemplateTests
-    Implements IDisposable
-
-    Private ReadOnly Culture As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-
-    Public Sub New()
-        ' The program reads and compares dates as dd/MM/yyyy, the regional setting it is made for.
-        Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-IN")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Threading.Thread.CurrentThread.CurrentCulture = Culture
-    End Sub
 
     ''' <summary>Answers the program's open and save file dialogs with the next path, as a user typing it does.</summary>
     Friend NotInheritable Class FileDialogs
