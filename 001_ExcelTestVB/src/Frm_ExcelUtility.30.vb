@@ -141,9 +141,9 @@ Partial Public Class Frm_ExcelUtility
     ''' <remarks></remarks>
     Private Sub checkDedAmtValidation(ByVal r As Double, ByVal c As Double)
         On Error Resume Next
-        ' The amount is flagged when it exceeds column 5. Any error skips the check and leaves the
-        ' cell unflagged.
-        If (DBNullTodouble(sheet.Cells(r, c).Value) > DBNullTodouble(sheet.Cells(r, 5).Value)) Then
+        ' The amount is flagged when it exceeds the amount paid (column 5 + NewSectionColno). Any
+        ' error skips the check and leaves the cell unflagged.
+        If (DBNullTodouble(sheet.Cells(r, c).Value) > DBNullTodouble(sheet.Cells(r, 5 + NewSectionColno).Value)) Then
             sheet.Cells(r, c).FillColor = Color.Red
         End If
     End Sub

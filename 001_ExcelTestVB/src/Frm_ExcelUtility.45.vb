@@ -46,7 +46,7 @@ Partial Public Class Frm_ExcelUtility
                             If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) <> "" Then
                                 If IsValidPAN(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = False Then
                                     sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                                    AddErrorInList("Deductor Detail", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid PAN.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                                    AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid PAN.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                                 End If
                             End If
                         End If
@@ -127,7 +127,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.White
                         If Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) <= 0 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Status of Deductor.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Status of Deductor.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                         ' A status of O, in either case, is stored as K. The blank check above

@@ -126,7 +126,7 @@ Partial Public Class Frm_ExcelUtility
     End Sub
 
     ''' <summary>
-    ''' This is the deductee-sheet variant. Errors are always listed under "Deductee Detail" and
+    ''' This is the deductee-sheet variant. Errors are listed under strSheetname and
     ''' there is no future-date check. For 24Q only date validity is checked. For other forms a date
     ''' before or after the quarter is flagged.
     ''' </summary>
@@ -143,9 +143,9 @@ Partial Public Class Frm_ExcelUtility
             sheet.Cells(r, c).FillColor = Color.Red
 
             If FormName = "24Q" Then
-                AddErrorInList("Deductee Detail", r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date of Deduction", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date of Deduction", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
             Else
-                AddErrorInList("Deductee Detail", r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
             End If
 
             Exit Sub
@@ -169,9 +169,9 @@ Partial Public Class Frm_ExcelUtility
                     sheet.Cells(r, c).FillColor = Color.Red
 
                     If FormName = "24Q" Then
-                        AddErrorInList("Deductee Detail", r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date of Deduction", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                        AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date of Deduction", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
                     Else
-                        AddErrorInList("Deductee Detail", r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                        AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
                     End If
 
                     Exit Sub
@@ -180,9 +180,9 @@ Partial Public Class Frm_ExcelUtility
                 Else
                     sheet.Cells(r, c).FillColor = Color.Red
                     If FormName = "24Q" Then
-                        AddErrorInList("Deductee Detail", r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date of Deduction", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                        AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date of Deduction", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
                     Else
-                        AddErrorInList("Deductee Detail", r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                        AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
                     End If
 
                     Exit Sub
@@ -196,9 +196,9 @@ Partial Public Class Frm_ExcelUtility
                 Else
                     sheet.Cells(r, c).FillColor = Color.Red
                     If FormName = "24Q" Then
-                        AddErrorInList("Deductee Detail", r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date of Deduction", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                        AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date of Deduction", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
                     Else
-                        AddErrorInList("Deductee Detail", r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                        AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
                     End If
 
                     Exit Sub

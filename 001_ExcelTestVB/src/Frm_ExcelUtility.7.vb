@@ -1122,11 +1122,10 @@ Partial Public Class Frm_ExcelUtility
                                             Else
                                                 ' The array is typed Integer but written with string
                                                 ' literals, so each literal is converted to a
-                                                ' number. CInt needs column 2 to read as a whole
-                                                ' number; other text raises an exception that ends
-                                                ' the run through the outer Catch.
+                                                ' number. Val reads column 2 as 0 when it holds a
+                                                ' PAN (the layout before 2026), so no code matches.
                                                 Dim TDSRateWithoutPAN As Integer() = {"1040", "1041", "1042", "1043", "1044", "1045", "1046", "1048", "1049", "1050", "1051", "1052", "1053", "1054", "1055", "1056", "1057"}
-                                                If (TDSRateWithoutPAN.Contains(CInt(sheet.Cells(iRow, 2).Value.ToString()))) Then
+                                                If (TDSRateWithoutPAN.Contains(Val(sheet.Cells(iRow, 2).Value.ToString()))) Then
                                                     NatureOfRemittance = CheckSectionRemittnce(sheet.Cells(iRow, 2).Value.ToString(), Answer)
                                                     If NatureOfRemittance = "False" Then
                                                         sheet.Cells(iRow, iColumn).FillColor = Color.Red

@@ -55,8 +55,9 @@ Public Module UtilityFunction
         Return ReplaceSplChr(value)
     End Function
 
+    ''' <summary>A PAN (AAAAA9999A), or one of the placeholders the checks accept for a party without one.</summary>
     Public Function IsValidPAN(ByVal pan As Object) As Boolean
-        Return Text.RegularExpressions.Regex.IsMatch(DBNullToStr(pan).Trim(), "^[A-Z]{5}[0-9]{4}[A-Z]$")
+        Return Text.RegularExpressions.Regex.IsMatch(DBNullToStr(pan).Trim(), "^([A-Z]{5}[0-9]{4}[A-Z]|PANNOTAVBL|PANINVALID|PANAPPLIED)$")
     End Function
 
     Public Function IsValidTAN(ByVal tan As Object) As Boolean

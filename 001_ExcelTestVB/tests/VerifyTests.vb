@@ -1,0 +1,150 @@
+Imports Xunit
+Imports System.Drawing
+Imports System.Globalization
+Imports System.Threading
+Imports DevExpress.Spreadsheet
+
+''' <summary>
+''' Verify data. A user's Verify stops at the licence check; behind it, VerifyData_Brasatia_ETDS is
+''' called as BtnVerify_Click calls it, on sample returns whose rows are marked "Modify" (the checks
+''' look at the rows marked for change). The checks read dates day first (CDate), as on the Indian
+''' systems the program is made for, so these tests run in en-IN.
+''' </summary>
+Public Class VerifyTests
+    Implements IDisposable
+
+    Private ReadOnly savedCulture As CultureInfo = Thread.CurrentThread.CurrentCulture
+
+    Public Sub New()
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("en-IN")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Thread.CurrentThread.CurrentCulture = savedCulture
+    End Sub
+
+    ''' <summary>Sets the type of change of the sample's four deductee rows, its two challans and (24Q) its salary rows.</summary>
+    Private Shared Sub Mark(h As FormHarness, form As String, deducteeSheet As String, marker As Integer, modify As String)
+        For r = 2 To 5
+            h.Sheet(deducteeSheet).Cells(r, marker).SetValue(modify)
+        Next
+        For r = 3 To 4
+            h.Sheet("Challan Details").Cells(r, If(form = "27EQ", 30, 29)).SetValue(modify)
+        Next
+        If form = "24Q" Then
+            For r = 2 To 3
+                h.Sheet("SalaryDetailsNew").Cells(r, 94).SetValue(If(modify = "", "", "Add"))
+            Next
+        End If
+    End Sub
+
+    Private Shared Function Errors(h As FormHarness) As List(Of String)
+        Return h.Form.LVErrorList.Items.Cast(Of ListViewItem)().
+            Select(Function(i) i.SubItems(1).Text & "!" & i.SubItems(5).Text & "=" & i.SubItems(4).Text).ToList()
+    End Function
+
+    Private Shared Function RedCells(ws As Worksheet, firstRow As Integer, lastRow As Integer, lastCol As Integer) As List(Of String)
+        Dim red As New List(Of String)
+        For r = firstRow To lastRow
+            For c = 0 To lastCol
+                If ws.Cells(r, c).FillColor.ToArgb() = Color.Red.ToArgb() Then red.Add(ws.Cells(r, c).GetReferenceA1())
+            Next
+        Next
+        Return red
+    End Function
+
+    Private Shared Function IsRed(ws As Worksheet, cell As String) As Boolean
+        Return ws.Range(cell).FillColor.ToArgb() = Color.Red.ToArgb()
+    End Function
+
+    <Fact>
+    Public Sub Verify_Stops_At_Licence_Message()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
+            Mark(h, "26Q", "Deductee Details", 27, "Modify")
+            h.Sheet("Deductee Details").Range("C3").SetValue("ABCDE1234")
+            h.Form.BtnVerifyData.PerformClick()
+            FormHarness.Pump(100)
+            Assert.Equal({"You are not authorised to generate your file"}, h.Messages)
+            Assert.Empty(h.Form.LVErrorList.Items)
+            Assert.False(h.Form.pnlErrorList.Visible)
+            Assert.False(IsRed(h.Sheet("Deductee Details"), "C3"))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("24Q", "Sample24Q_Q4_2024-25.xlsm", "Deductee Details", 21)>
+    <InlineData("26Q", "Sample26Q_Q2_2024-25.xlsm", "Deductee Details", 27)>
+    <InlineData("26Q", "Sample26Q_Q2_2026-27.xlsm", "New Deductee Details", 29)>
+    <InlineData("27Q", "Sample27Q_Q2_2024-25.xlsm", "Deductee Details", 27)>
+    <InlineData("27EQ", "Sample27EQ_Q2_2024-25.xlsm", "Collectee Details", 28)>
+    Public Sub Clean_Return_Gives_No_Error_And_Each_Run_Reads_Its_Own_Changes(form As String, file As String, deducteeSheet As String, marker As Integer)
+        Using h As New FormHarness(file, form)
+            Mark(h, form, deducteeSheet, marker, "Modify")
+            h.Invoke("VerifyData_Brasatia_ETDS")
+            Assert.Empty(Errors(h))
+            Assert.Empty(RedCells(h.Sheet(deducteeSheet), 2, 5, 60))
+            Assert.Empty(RedCells(h.Sheet("Challan Details"), 3, 4, 50))
+            Assert.Empty(RedCells(MdlMain.sheetDeductor, 0, 39, 3))
+            Assert.True(MdlMain.isModify AndAlso MdlMain.isChallanModify AndAlso (form <> "24Q" OrElse MdlMain.isSalaryC4))
+            ' Unmarked again: the next verify finds no change (BtnVerify_Click then asks for one).
+            Mark(h, form, deducteeSheet, marker, "")
+            h.Invoke("VerifyData_Brasatia_ETDS")
+            Assert.False(MdlMain.isModify OrElse MdlMain.isChallanModify OrElse MdlMain.isSalaryC4)
+            Assert.Empty(h.Messages)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Row 3 gets a bad PAN, row 4 a bad date, row 5 a rate below its section's minimum (26Q: a
+    ''' deductee without PAN, below the 20 % such rows need; 24Q rows have no section or rate: its
+    ''' salary row gets a standard deduction above the 16(ia) limit),
+    ''' row 6 a new tax amount, so challan 2 no longer matches its deductees. Each error is listed
+    ''' with its sheet and cell; double-clicking it activates that sheet and selects the cell, red.
+    ''' (On 24Q and 27Q the checks paint a marked deductee row yellow after checking it, so its red
+    ''' shows on the double-click.)
+    ''' </summary>
+    <Theory>
+    <InlineData("24Q", "Sample24Q_Q4_2024-25.xlsm", "Deductee Details", 21, "D3=ABCDE1234;N4=30/02/2025;SalaryDetailsNew!U3=100000;H6=3000",
+        "Deductee Details!D3=Invalid PAN;Deductee Details!N4=Invalid Date of Deduction;SalaryDetailsNew!U3=Invalid Standard deduction;Challan Details!W5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!X5=Invalid Total Tax Deposited as per Deductee Details")>
+    <InlineData("26Q", "Sample26Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;C5=PANNOTAVBL;D5=SEEMA01;I5=10;K6=14000",
+        "Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!I5=Invalid Rate;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
+    <InlineData("27Q", "Sample27Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;A5=194E;I5=10;K6=29000",
+        "Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!T5=Invalid Reason for Lower / Higher Deduction;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
+    <InlineData("27EQ", "Sample27EQ_Q2_2024-25.xlsm", "Collectee Details", 28, "C3=ABCDE1234;P4=15/06/2024;J5=0.5;L6=11000",
+        "Collectee Details!C3=Invalid PAN;Collectee Details!P4=Invalid Date on which tax deducted;Collectee Details!U5=Invalid Reason for Lower / Higher Deduction;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details")>
+    Public Sub Bad_Values_Are_Listed_Coloured_And_Reached_By_Double_Click(form As String, file As String, deducteeSheet As String, marker As Integer, edits As String, expected As String)
+        Using h As New FormHarness(file, form)
+            Mark(h, form, deducteeSheet, marker, "Modify")
+            For Each edit In edits.Split(";"c)
+                Dim target = edit.Split("="c)(0), value = edit.Split("="c)(1)
+                Dim ws = If(target.Contains("!"), h.Sheet(target.Split("!"c)(0)), h.Sheet(deducteeSheet))
+                Dim d As Date, n As Double
+                If Date.TryParseExact(value, "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, d) Then
+                    ws.Range(target.Split("!"c).Last()).SetValue(d)
+                ElseIf Double.TryParse(value, NumberStyles.Any, CultureInfo.InvariantCulture, n) Then
+                    ws.Range(target.Split("!"c).Last()).SetValue(n)
+                Else
+                    ws.Range(target.Split("!"c).Last()).SetValue(value)
+                End If
+            Next
+            h.Invoke("VerifyData_Brasatia_ETDS")
+
+            Dim listed = Errors(h)
+            Assert.Equal(expected.Split(";"c).OrderBy(Function(e) e), listed.OrderBy(Function(e) e))
+            ' The challan check colours the total it finds wrong.
+            Assert.True(IsRed(h.Sheet("Challan Details"), "X5"))
+
+            For Each item As ListViewItem In h.Form.LVErrorList.Items
+                Dim sheetName = item.SubItems(1).Text, cell = item.SubItems(5).Text
+                h.Form.LVErrorList.FocusedItem = item
+                h.Invoke("LVErrorList_DoubleClick", h.Form.LVErrorList, EventArgs.Empty)
+                FormHarness.Pump(50)
+                Dim active = h.Book.Worksheets.ActiveWorksheet
+                Assert.Equal(sheetName, active.Name)
+                Assert.Equal(cell, active.SelectedCell.GetReferenceA1())
+                Assert.True(IsRed(active, cell))
+            Next
+        End Using
+    End Sub
+
+End Class
