@@ -96,8 +96,9 @@ Public Class VerifyTests
 
     ''' <summary>
     ''' Row 3 gets a bad PAN, row 4 a bad date, row 5 a rate below its section's minimum (26Q: a
-    ''' deductee without PAN, below the 20 % such rows need; 24Q rows have no section or rate: its
-    ''' salary row gets a standard deduction above the 16(ia) limit),
+    ''' deductee without PAN, below the 20 % such rows need, and row 6 a section not yet in force;
+    ''' 24Q rows have no section or rate: its salary row gets a standard deduction above the 16(ia)
+    ''' limit),
     ''' row 6 a new tax amount, so challan 2 no longer matches its deductees. Each error is listed
     ''' with its sheet and cell; double-clicking it activates that sheet and selects the cell, red.
     ''' (On 24Q and 27Q the checks paint a marked deductee row yellow after checking it, so its red
@@ -106,8 +107,8 @@ Public Class VerifyTests
     <Theory>
     <InlineData("24Q", "Sample24Q_Q4_2024-25.xlsm", "Deductee Details", 21, "D3=ABCDE1234;N4=30/02/2025;SalaryDetailsNew!U3=100000;H6=3000",
         "Deductee Details!D3=Invalid PAN;Deductee Details!N4=Invalid Date of Deduction;SalaryDetailsNew!U3=Invalid Standard deduction;Challan Details!W5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!X5=Invalid Total Tax Deposited as per Deductee Details")>
-    <InlineData("26Q", "Sample26Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;C5=PANNOTAVBL;D5=SEEMA01;I5=10;K6=14000",
-        "Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!I5=Invalid Rate;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
+    <InlineData("26Q", "Sample26Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;C5=PANNOTAVBL;D5=SEEMA01;I5=10;A6=194T;K6=14000",
+        "Deductee Details!A6=Invalid Section. Applicable w.e.f - 01/04/2025 Onward;Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!I5=Invalid Rate;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
     <InlineData("27Q", "Sample27Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;A5=194E;I5=10;K6=29000",
         "Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!T5=Invalid Reason for Lower / Higher Deduction;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
     <InlineData("27EQ", "Sample27EQ_Q2_2024-25.xlsm", "Collectee Details", 28, "C3=ABCDE1234;P4=15/06/2024;J5=0.5;L6=11000",
