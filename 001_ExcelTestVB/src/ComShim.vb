@@ -17,8 +17,18 @@ Public Module ComShim
     Public Class ProcessQuery
         Public Function ExecQuery(ByVal query As String) As List(Of Process)
             Dim m = Text.RegularExpressions.Regex.Match(query, "Name='([^']*)'", Text.RegularExpressions.RegexOptions.IgnoreCase)
-            Dim name As String = IO.Path.GetFileNameWithoutExtension(m.Groups(1).Value.Replace("\\", "\"))
-            Return Process.GetProcessesByName(name).ToList()
+            Dim exe As String = IO.Path.GetFileName(m.Groups(1).Value.Replace("\\", "\"))
+            ' Under Mono a .NET program runs as a "mono" process that holds its exe as a module.
+            Return Process.GetProcessesByName(IO.Path.GetFileNameWithoutExtension(exe)).Concat(
+                Process.GetProcesses().Where(Function(p) RunsExe(p, exe))).ToList()
+        End Function
+
+        Private Shared Function RunsExe(ByVal p As Process, ByVal exe As String) As Boolean
+            Try
+                Return p.ProcessName.StartsWith("mono") AndAlso p.Modules.Cast(Of ProcessModule)().Any(Function(x) String.Equals(x.ModuleName, exe, StringComparison.OrdinalIgnoreCase))
+            Catch
+                Return False
+            End Try
         End Function
     End Class
 
