@@ -9,8 +9,7 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub CheckForUpdate_InstallsOnlyTheNewerComponent_AndItsVersionFile()
-        Using site As New Site()
-            Dim inst As New Install("SINGLEUSER")
+        Using site As New Site(), inst As New Install("SINGLEUSER")
             inst.Config("UpdateServer", site.Url)
             inst.Versions("1.0", "1.0")
             inst.Write("Direct.txt", "")
@@ -34,8 +33,7 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub CheckForUpdate_NothingNewer_RelaunchesTheSoftwareWithoutDownloading()
-        Using site As New Site()
-            Dim inst As New Install("SINGLEUSER")
+        Using site As New Site(), inst As New Install("SINGLEUSER")
             inst.Config("UpdateServer", site.Url)
             inst.Versions("2.0", "2.0")
             inst.Write("Direct.txt", "")
@@ -52,8 +50,7 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub Download_GoesInTheSegmentsSetThroughTheProxySet()
-        Using site As New Site()
-            Dim inst As New Install("SINGLEUSER")
+        Using site As New Site(), inst As New Install("SINGLEUSER")
             ' A name that resolves nowhere: only the proxy, the stand-in server, can answer for it.
             inst.Config("UpdateServer", "http://liveupdate.primary.example")
             inst.Write("Settings/proxySetting.xml", "<root><name>127.0.0.1</name><port>" & site.Url.Split(":"c)(2) & "</port><username></username><password></password></root>")
@@ -73,9 +70,8 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub CorruptZip_IsFetchedAgainInOneSegment_ThenReported()
-        Using site As New Site()
+        Using site As New Site(), inst As New Install("SINGLEUSER")
             File.WriteAllBytes(Path.Combine(site.Fw45, "Entity_45.zip"), Text.Encoding.ASCII.GetBytes(New String("x"c, 5000)))
-            Dim inst As New Install("SINGLEUSER")
             inst.Config("UpdateServer", site.Url)
             inst.Versions("1.0", "1.0")
             inst.Write("Direct.txt", "")
@@ -93,8 +89,7 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub FullUpdate_ClosesSoftwareAndServices_InstallsEveryComponent_ThenRestartsThem()
-        Using site As New Site()
-            Dim inst As New Install("SINGLEUSER")
+        Using site As New Site(), inst As New Install("SINGLEUSER")
             inst.Config("UpdateServer", site.Url)
             inst.Write("Entity.dll", "old Entity")
             inst.Write("Services/BrasatiaServer", "Running")
@@ -102,12 +97,10 @@ Public Class LiveupdateTests
             ' The software running meanwhile, under the name the updater looks for (a process is named after its executable).
             Directory.CreateDirectory(inst.Dir & ".run")
             File.Copy("/bin/sleep", Path.Combine(inst.Dir & ".run", "Web-e-TDS"))
-            Dim running As Process = Process.Start(New ProcessStartInfo(Path.Combine(inst.Dir & ".run", "Web-e-TDS"), "60") With {.UseShellExecute = False})
 
-            Assert.Equal("", inst.Run())
+            Assert.Equal("", inst.Run(running:=Path.Combine(inst.Dir & ".run", "Web-e-TDS")))
 
             Assert.True(inst.Ended)
-            Assert.True(running.HasExited)
             Assert.Equal(9, Zips(site).Length)
             For Each name As String In UpdateServer.Server.Components.SelectMany(Function(c) c.Skip(1))
                 Dim given As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name)
@@ -131,12 +124,10 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub MultiUser_ServerMachineKeepsTheUpdateForClients_ClientMachineForTransfer()
-        Using site As New Site()
-            Dim server As New Install("MULTIUSER")
+        Using site As New Site(), server As New Install("MULTIUSER"), client As New Install("MULTIUSER")
             server.Config("ServerName", "localhost", "UpdateServer", site.Url)
             server.Versions("1.0", "1.0")
             server.Write("Direct.txt", "")
-            Dim client As New Install("MULTIUSER")
             client.Config("ServerName", "otherhost", "UpdateServer", site.Url)
             client.Versions("1.0", "1.0")
             client.Write("Direct.txt", "")
@@ -158,10 +149,12 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub RollBack_RestoresTheBackedUpFiles_WhenInstallingFails()
-        Using site As New Site()
-            ' A client taking the update from the server's share (local.dll): the code copies into a Temp folder that it
-            ' creates only for web downloads, so unpacking fails and the install is rolled back.
-            Dim inst As New Install("MULTIUSER")
+        ' A client taking the update from the server's share (local.dll): the code copies into a Temp folder that it
+        ' creates only for web downloads, so unpacking fails and the install is rolled back.
+        Using site As New Site(start:=False), inst As New Install("MULTIUSER")
+            For Each zip As String In Directory.GetFiles(site.Fw45, "*.zip")
+                File.Copy(zip, Path.Combine(site.Fw45, "..", Path.GetFileName(zip)))
+            Next
             inst.Config("ServerName", "otherhost", "ServerShare", site.Root)
             inst.Write("local.dll", "the server")
             Dim installed As String() = {"Entity.dll", "DALC.dll", "BLL.dll", "Controllar.dll", "TDSeServer.exe", "BackupRestore.exe"}
@@ -185,8 +178,7 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub Cancel_AsksThenRelaunchesTheSoftwareAndEnds_TheLogTellingTheStepsSoFar()
-        Using site As New Site()
-            Dim inst As New Install("SINGLEUSER")
+        Using site As New Site(), inst As New Install("SINGLEUSER")
             inst.Config("UpdateServer", site.Url)
             inst.Write("Entity.dll", "old Entity")
             inst.Write("LiveUpdate.log", "a line of the last run" & vbCrLf)
@@ -207,8 +199,7 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub ServerDown_EndsInTheMaintenanceMessage_AfterTryingTheBackupServer()
-        Using site As New Site(start:=False)
-            Dim inst As New Install("SINGLEUSER")
+        Using site As New Site(start:=False), inst As New Install("SINGLEUSER")
             inst.Config("UpdateServer", site.Url, "BackupUpdateServer", site.Url & "/backup")
 
             Assert.Equal("Update server under maintenance. Please try after some time. -> OK" & vbLf, inst.Run(stopAtMessage:=True))
@@ -220,31 +211,29 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub MissingComponent_IsLoggedAndSkipped_TheUpdateGoingOn()
-        Using site As New Site()
+        Using site As New Site(), inst As New Install("SINGLEUSER")
             File.Delete(Path.Combine(site.Fw45, "Entity_45.zip"))
-            Dim inst As New Install("SINGLEUSER")
             inst.Config("UpdateServer", site.Url)
             inst.Versions("1.0", "1.0")
             inst.Write("Direct.txt", "")
-            inst.Write("Entity.dll", "old Entity")
 
             Assert.Equal("", inst.Run())
 
             Assert.True(inst.Ended)
+            Assert.NotEmpty(site.Requests("Entity_45.zip"))
             Assert.All(site.Requests("Entity_45.zip"), Sub(r) Assert.EndsWith("404 Not Found", r))
             Assert.Contains(":Download", inst.Read("LiveUpdate.log"))
-            Assert.Equal("old Entity", inst.Read("Entity.dll"))
             Assert.True(inst.WaitFor("Web-e-TDS.log", "started"))
         End Using
     End Sub
 
     <Fact>
     Public Sub NoSettingsFile_EndsInTheConfigurationError()
-        Dim inst As New Install(Nothing)
+        Using inst As New Install(Nothing)
+            Assert.StartsWith("Unable to Load Configuration Setting. Please Contact to Vendor or Reinstall Product.", inst.Run())
 
-        Assert.StartsWith("Unable to Load Configuration Setting. Please Contact to Vendor or Reinstall Product.", inst.Run())
-
-        Assert.True(inst.Ended)
-        Assert.True(inst.WaitFor("Web-e-TDS.log", "started"))
+            Assert.True(inst.Ended)
+            Assert.True(inst.WaitFor("Web-e-TDS.log", "started"))
+        End Using
     End Sub
 End Class

@@ -1,5 +1,6 @@
 ''' <summary>A fresh install folder: TDSLiveUpdate.exe with its libraries and the stand-ins, as a user's machine holds them.</summary>
 Friend Class Install
+    Implements IDisposable
     Private Shared ReadOnly Bin As String = AppDomain.CurrentDomain.BaseDirectory
     Public ReadOnly Dir As String
     ''' <summary>Whether the last Run ended by itself (not killed at its time limit).</summary>
@@ -14,6 +15,13 @@ Friend Class Install
         If tdsType IsNot Nothing Then Write("Settings/TDSTYPE.ini", tdsType & vbCrLf)
         ' The program names this folder Settings and settings (segment.xml): one folder, as on Windows.
         Process.Start(New ProcessStartInfo("ln", "-s Settings settings") With {.WorkingDirectory = Dir, .UseShellExecute = False}).WaitForExit()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each d As String In {Dir, Dir & ".run"}
+            If Directory.Exists(d) Then Directory.Delete(d, True)
+        Next
+        File.Delete(Dir & ".messages")
     End Sub
 
     Public Sub Write(ByVal name As String, ByVal text As String)
@@ -41,12 +49,15 @@ Friend Class Install
     End Sub
 
     ''' <summary>Starts TDSLiveUpdate.exe here through the driver and waits for it to end; returns the message boxes shown,
-    ''' one line each. With stopAtMessage the run is ended once a message box was answered.</summary>
-    Public Function Run(Optional ByVal answers As String = "", Optional ByVal cancel As Boolean = False, Optional ByVal stopAtMessage As Boolean = False) As String
+    ''' one line each. With stopAtMessage the run is ended once a message box was answered. running: a program started
+    ''' first, as the software in use. The run has a process namespace of its own, so that the program's process scans see
+    ''' only its own processes (under Mono, reading the name of a process that ends meanwhile throws); its children end with it.</summary>
+    Public Function Run(Optional ByVal answers As String = "", Optional ByVal cancel As Boolean = False, Optional ByVal stopAtMessage As Boolean = False, Optional ByVal running As String = "") As String
         Dim record As String = Dir & ".messages"
         Dim p As New Process()
-        p.StartInfo.FileName = "mono"
-        p.StartInfo.Arguments = "Liveupdate.Tests.exe """ & record & """ """ & answers & """" & If(cancel, " cancel", "")
+        p.StartInfo.FileName = "unshare"
+        p.StartInfo.Arguments = "--pid --fork --mount-proc --kill-child sh -c '" & If(running = "", "", running & " 60 & ") &
+            "mono Liveupdate.Tests.exe ""$0"" ""$1"" $2; r=$?; sleep 2; exit $r' " & record & " """ & answers & """ " & If(cancel, "cancel", "")
         p.StartInfo.WorkingDirectory = Dir
         p.StartInfo.UseShellExecute = False
         p.StartInfo.EnvironmentVariables("MONO_IOMAP") = "all"
@@ -106,5 +117,6 @@ Friend Class Site
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Server.Stop()
+        Directory.Delete(Root, True)
     End Sub
 End Class
