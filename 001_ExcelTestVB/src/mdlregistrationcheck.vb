@@ -56,9 +56,12 @@ Public Module mdlregistrationcheck
         Return False
     End Function
 
-    ''' <summary>Asks the vendor whether the CD key is blocked; without the service nothing is blocked.</summary>
+    ''' <summary>
+    ''' Asks the vendor's service whether the CD key is blocked. The service is not reachable from
+    ''' this program and no key is installed, so the key is not cleared: it counts as blocked.
+    ''' </summary>
     Public Function BlockPiracyByService(ByVal cdKey As String) As Boolean
-        Return False
+        Return True
     End Function
 
     ''' <summary>The installation's CD key: none is installed here.</summary>
