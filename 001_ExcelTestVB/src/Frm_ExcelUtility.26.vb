@@ -306,20 +306,9 @@ Partial Public Class Frm_ExcelUtility
     Private Sub DeleteAddedChallanMenuItem1_Click(sender As Object, e As EventArgs) Handles DeleteAddedChallanMenuItem1.Click
         workbook = SpreadsheetControl1.Document
         sheetChallan = workbook.Worksheets("Challan Details")
-        Dim currentRowIndex As Integer = SpreadsheetControl1.ActiveCell.RowIndex
         ' As in AddChallanMenuItem1_Click, 27EQ keeps the marker in AE (30), the other forms in AD (29).
         Dim TypeColno As Integer = If(FormName = "27EQ", 30, 29)
-        If sheetChallan.Cells(currentRowIndex, TypeColno).DisplayText <> "Add" Then
-            MsgBox("You can't delete existing Challan Details")
-            Exit Sub
-        End If
-        workbook.BeginUpdate()
-        If sheetChallan.IsProtected Then
-            sheetChallan.Unprotect("456webtel123")
-        End If
-        sheetChallan.Rows(currentRowIndex).Delete()
-        sheetChallan.Protect("456webtel123", WorksheetProtectionPermissions.Default)
-        workbook.EndUpdate()
+        DeleteAddedRow(sheetChallan, SpreadsheetControl1.ActiveCell.RowIndex, TypeColno, "You can't delete existing Challan Details")
     End Sub
 
     ''' <summary>

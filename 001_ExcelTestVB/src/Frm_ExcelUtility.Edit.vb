@@ -81,17 +81,24 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Sub DeleteAddedDeducteeMenuItem1_Click(sender As Object, e As EventArgs) Handles DeleteAddedDeducteeMenuItem1.Click
         Dim TypeColno As Integer = SelectDeducteeSheet()
-        Dim RowIndex As Integer = SpreadsheetControl1.ActiveCell.RowIndex
-        If sheet.Cells(RowIndex, TypeColno).DisplayText <> "Add" Then
-            MsgBox("You can't delete existing Deductee Details")
+        DeleteAddedRow(sheet, SpreadsheetControl1.ActiveCell.RowIndex, TypeColno, "You can't delete existing Deductee Details")
+    End Sub
+
+    ''' <summary>
+    ''' Removes a row of the sheet when its type-of-change cell reads "Add" (a row added here);
+    ''' an existing record is refused with the message given.
+    ''' </summary>
+    Private Sub DeleteAddedRow(ByVal TargetSheet As Worksheet, ByVal RowIndex As Integer, ByVal TypeColno As Integer, ByVal Refusal As String)
+        If TargetSheet.Cells(RowIndex, TypeColno).DisplayText <> "Add" Then
+            MsgBox(Refusal)
             Exit Sub
         End If
         workbook.BeginUpdate()
-        If sheet.IsProtected Then
-            sheet.Unprotect("456webtel123")
+        If TargetSheet.IsProtected Then
+            TargetSheet.Unprotect("456webtel123")
         End If
-        sheet.Rows(RowIndex).Delete()
-        sheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
+        TargetSheet.Rows(RowIndex).Delete()
+        TargetSheet.Protect("456webtel123", WorksheetProtectionPermissions.Default)
         workbook.EndUpdate()
     End Sub
 
@@ -244,18 +251,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub DeleteAddedRecord_Salary_MenuItem_Click(sender As Object, e As EventArgs) Handles DeleteAddedRecord_Salary_MenuItem.Click
         Dim LastColumn As String = ""
         Dim TypeColno As Integer = SelectSalarySheet(LastColumn)
-        Dim sNumber As Integer = SpreadsheetControl1.ActiveCell.RowIndex
-        If SheetSalary.Cells.Item(sNumber, TypeColno).DisplayText <> "Add" Then
-            MessageBox.Show("You can't delete existing New Salary Details")
-            Exit Sub
-        End If
-        workbook.BeginUpdate()
-        If SheetSalary.IsProtected = True Then
-            SheetSalary.Unprotect("456webtel123")
-        End If
-        SheetSalary.Rows(sNumber).Delete()
-        SheetSalary.Protect("456webtel123", DevExpress.Spreadsheet.WorksheetProtectionPermissions.Default)
-        workbook.EndUpdate()
+        DeleteAddedRow(SheetSalary, SpreadsheetControl1.ActiveCell.RowIndex, TypeColno, "You can't delete existing New Salary Details")
     End Sub
 
 End Class
