@@ -1026,10 +1026,8 @@ Partial Public Class Frm_ExcelUtility
                         FillSalaryCombo("Salary2010")
                     End If
 
-                    ' Setting SelectedIndex to 0 on an empty combo throws
-                    ' ArgumentOutOfRangeException. That lands in the catch below and skips the
-                    ' steps after it.
-                    cboEmployee.SelectedIndex = 0
+                    ' A quarter without salary rows leaves the employee picker empty, with no index 0.
+                    If cboEmployee.Items.Count > 0 Then cboEmployee.SelectedIndex = 0
                 End If
 
                 cboDeductee.SelectedIndex = 0
@@ -1049,7 +1047,7 @@ Partial Public Class Frm_ExcelUtility
                         FillSalaryCombo("Salary2010")
                     End If
 
-                    cboEmployee.SelectedIndex = 0
+                    If cboEmployee.Items.Count > 0 Then cboEmployee.SelectedIndex = 0
                 End If
 
                 cboDeductee.SelectedIndex = 0

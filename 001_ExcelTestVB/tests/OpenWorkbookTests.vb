@@ -1,3 +1,5 @@
+Imports System.IO
+Imports System.Drawing
 Imports Xunit
 Imports DevExpress.Spreadsheet
 
@@ -45,6 +47,26 @@ Public Class OpenWorkbookTests
             Assert.Equal("Add Salary Details", h.Form.AddEditMenuItem.Text)
             Assert.Equal("Delete and Add", h.Form.MarkDeducteeAndDeleteaddSalaryMenuItem.Text)
             Assert.Empty(h.Messages)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A 24Q third quarter has no salary rows, so the employee picker stays empty; the load still fills
+    ''' the other pickers and opens on the deductor sheet locked and coloured as a fourth quarter does.
+    ''' </summary>
+    <Fact>
+    Public Sub Start_On_24Q_Q3_Return_Locks_And_Colours_Deductor_Sheet()
+        Using h As New FormHarness(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Workbooks", "Revise24Q.xlsm"), "24Q", "Import_24Q_Q3.tds")
+            Assert.Contains("24Q - Q3", h.Form.Text)
+            Assert.Empty(h.Form.cboEmployee.Items)
+            Assert.Equal(0, h.Form.cboChallanNo.SelectedIndex)
+            Assert.Equal("Deductor Details", h.Book.Worksheets.ActiveWorksheet.Name)
+            Dim d = h.Sheet("Deductor Details")
+            Assert.True(d.IsProtected)
+            Assert.True(d.Range("B2").Protection.Locked)
+            Assert.False(d.Range("B16").Protection.Locked)
+            Assert.Equal(Color.Yellow.ToArgb(), d.Range("B16").FillColor.ToArgb())
+            Assert.Equal(Color.Yellow.ToArgb(), d.Range("C15").FillColor.ToArgb())
         End Using
     End Sub
 

@@ -1,8 +1,10 @@
 Imports Xunit
+Imports System.IO
 Imports System.Drawing
 Imports System.Globalization
 Imports System.Threading
 Imports DevExpress.Spreadsheet
+Imports DevExpress.XtraSpreadsheet
 
 ''' <summary>
 ''' Verify data. A user's Verify stops at the licence check; behind it, VerifyData_Brasatia_ETDS is
@@ -146,6 +148,37 @@ Public Class VerifyTests
                 Assert.True(IsRed(active, cell))
             Next
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' A 27EQ return of FY 2026-27 (the sample's year and its first two collectees moved to the new
+    ''' collectee sheet, with collection codes B and O): the verify writes the Income-tax Act, 2025
+    ''' section and code of each row, the code the one GetPartySection reads back as the collection code.
+    ''' </summary>
+    <Fact>
+    Public Sub FY2026_27EQ_Gets_New_Act_Section_And_Code_Of_Collection_Code()
+        Dim book = Path.Combine(Path.GetTempPath(), "Return27EQ_Q2_2026-27-" & Guid.NewGuid().ToString("N") & ".xlsm")
+        Using c As New SpreadsheetControl()
+            c.Document.LoadDocument(Path.Combine(FormHarness.DataDir, "Sample27EQ_Q2_2024-25.xlsm"), DocumentFormat.Xlsm)
+            c.Document.Worksheets("Collector Details").Range("B30").SetValue("2026-2027")
+            Dim n = c.Document.Worksheets("New Collectee Details")
+            n.Range("D3:BC4").CopyFrom(c.Document.Worksheets("Collectee Details").Range("B3:BA4"), PasteSpecial.Values)
+            n.Range("A3").SetValue("B")
+            n.Range("A4").SetValue("O")
+            n.Range("AE3:AE4").SetValue("Modify")
+            c.Document.SaveDocument(book, DocumentFormat.Xlsm)
+        End Using
+        Try
+            Using h As New FormHarness(book, "27EQ")
+                h.Invoke("VerifyData_Brasatia_ETDS")
+                Dim n = h.Sheet("New Collectee Details")
+                Assert.Equal({"394(1) [Table: Sl. No. 3]", "1072", "394(1) [Table Sl.No. 8.D(a)]", "1088"},
+                             {n.Range("B3").DisplayText, n.Range("C3").DisplayText, n.Range("B4").DisplayText, n.Range("C4").DisplayText})
+                Assert.Equal({"B", "O"}, {h.Invoke("GetPartySection", "1072"), h.Invoke("GetPartySection", "1088")})
+            End Using
+        Finally
+            File.Delete(book)
+        End Try
     End Sub
 
 End Class
