@@ -486,7 +486,7 @@ Partial Public Class Frm_ExcelUtility
 
             Sleep(2000)
             If Len(SaveFileName) > 0 Then
-                SaveWhereFile = LCase(Strings.Left(SaveFileName, Len(SaveFileName) - InStr(1, StrReverse(SaveFileName), "\")))
+                SaveWhereFile = LCase(Path.GetDirectoryName(SaveFileName))
                 ChallanFileName = SaveWhereFile & "\TDSCSI.csi"
             End If
             ' A missing TDSCSI.csi is passed to the validator as an empty challan argument.

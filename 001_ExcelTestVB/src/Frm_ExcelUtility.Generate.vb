@@ -264,35 +264,32 @@ Partial Public Class Frm_ExcelUtility
     End Function
 
     ''' <summary>
-    ''' A total of the challan's deductees after this correction: the total as filed (challan
-    ''' sheet) plus, for each changed deductee, its new value less its last one.
+    ''' A total of the challan's deductees after this correction: the challan sheet's "as per
+    ''' deductee details" total, which already holds the deductee rows as they now stand, changed
+    ''' and added rows included (Verify checks the deducted and deposited totals against them).
     ''' </summary>
-    Private Function RevisedDeducteeTotal(ByVal ChallanSerialNo As Double, ByVal ChallanColumn As String, ByVal Column As String, ByVal LastColumn As String) As Double
-        Dim Total As Double = Val(ChallanValue(ChallanSerialNo, ChallanColumn))
-        For Each D As DataRow In DT_DeducteeDetails.Select("ChallanSerialNo = " & ChallanSerialNo)
-            Total = Total + Val("" & D(Column)) - Val("" & D(LastColumn))
-        Next
-        Return Total
+    Private Function RevisedDeducteeTotal(ByVal ChallanSerialNo As Double, ByVal ChallanColumn As String) As Double
+        Return Val(ChallanValue(ChallanSerialNo, ChallanColumn))
     End Function
 
     Private Function gettotalTaxDeposited(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "TotalTaxDepositedAsPerDeductee", "TotalTaxDeposited", "LasttotalTaxDeposited")
+        Return RevisedDeducteeTotal(ChallanSerialNo, "TotalTaxDepositedAsPerDeductee")
     End Function
 
     Private Function getRevisedTDS(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "TDSAsPerDeductee", "TDS", "LastTDS")
+        Return RevisedDeducteeTotal(ChallanSerialNo, "TDSAsPerDeductee")
     End Function
 
     Private Function getRevisedSURCHARGE(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "SurchargeAsPerDeductee", "Surcharge", "LastSurcharge")
+        Return RevisedDeducteeTotal(ChallanSerialNo, "SurchargeAsPerDeductee")
     End Function
 
     Private Function getRevisedCess(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "EducationCessAsPerDeducteeDetails", "EducationCess", "LastCess")
+        Return RevisedDeducteeTotal(ChallanSerialNo, "EducationCessAsPerDeducteeDetails")
     End Function
 
     Private Function getRevisedDeducted(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "TotalTaxDeductedasPerDeductee", "TotalAmountOfTaxDeducted", "LastTotalTaxDeducted")
+        Return RevisedDeducteeTotal(ChallanSerialNo, "TotalTaxDeductedasPerDeductee")
     End Function
 
     Private Function GetInterestAmtThisQtr(ByVal ChallanSerialNo As Double) As Double

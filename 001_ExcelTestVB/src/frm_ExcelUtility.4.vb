@@ -412,11 +412,10 @@ Partial Public Class Frm_ExcelUtility
             File2 = Replace(fileopenstring, "Settings", "Watermarkimage.pdf")
             Dim filename2 As String
             filename2 = "e-mudhra.cer"
-            ' Cuts savewhere at its last backslash to get the folder. For "C:\out\a.txt" (length
-            ' 12), the reversed string has "\" at position 6, and Left(12 - 6) gives "C:\out".
-            savewhere1 = Microsoft.VisualBasic.Left(savewhere, Len(savewhere) - InStr(1, StrReverse(savewhere), "\"))
+            ' The folder of savewhere: "C:\out" for "C:\out\a.txt", and on Mono "/out" for "/out/a.txt".
+            savewhere1 = Path.GetDirectoryName(savewhere)
             Dim folpath
-            folpath = Microsoft.VisualBasic.Left(savewhere, Len(savewhere) - InStr(1, StrReverse(savewhere), "\"))
+            folpath = Path.GetDirectoryName(savewhere)
             CreateLog("After savedailog.ShowDialog..2 ", "Excel -" & FormName, "File_Generation")
             ' Copy failures are only logged, and generation continues without these files.
             Try
@@ -465,11 +464,11 @@ Partial Public Class Frm_ExcelUtility
                 If IsNeedCSI = Windows.Forms.DialogResult.Yes Then
                     fileopenstring = SearchOSDrivePath()
                     Dim CSIConfigFilePath = Replace(fileopenstring, "Settings", "")
-                    TDSCSIFile = Microsoft.VisualBasic.Left(savewhere, Len(savewhere) - InStr(1, StrReverse(savewhere), "\"))
+                    TDSCSIFile = Path.GetDirectoryName(savewhere)
                     Dim csiFilePathmsg = Replace(fileopenstring, "Settings", "CSIPath.txt")
-                    ' Without csiconfig.txt in the settings folder, the frmcsidate dialog is shown
-                    ' instead of the utility. IsCSINeeded is reset first, so generation stops
-                    ' unless that dialog sets it to True.
+                    ' Without csiconfig.txt in the settings folder, the frmcsidate dialog asks the
+                    ' date range and fetches the file for it through the utility. IsCSINeeded is
+                    ' reset first, so generation stops unless that dialog sets it to True.
                     If System.IO.File.Exists(CSIConfigFilePath & "csiconfig.txt") = False Then
                         Threading.Thread.Sleep(2000)
                         IsCSINeeded = False
@@ -483,7 +482,7 @@ Partial Public Class Frm_ExcelUtility
                         CSIConfigFilePath = Replace(fileopenstring, "Settings", "")
 
 
-                        TDSCSIFile = Microsoft.VisualBasic.Left(savewhere, Len(savewhere) - InStr(1, StrReverse(savewhere), "\"))
+                        TDSCSIFile = Path.GetDirectoryName(savewhere)
                         csiFilePathmsg = Replace(fileopenstring, "Settings", "CSIPath.txt")
                         Threading.Thread.Sleep(2000)
 

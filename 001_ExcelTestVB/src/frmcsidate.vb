@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Asks the date range of the challan status enquiry (CSI) to download for the return being
-''' generated (TANNoForCSI, Global_FVUYear, into the folder TDSCSIFile). OK sets IsCSINeeded, which
-''' lets the generation go on; closing it any other way stops the generation.
+''' generated (TANNoForCSI, Global_FVUYear). OK fetches TDSCSI.csi of the TAN for those dates into
+''' the folder TDSCSIFile and sets IsCSINeeded, which lets the generation go on; closing it any
+''' other way, or a failed fetch, stops the generation.
 ''' </summary>
 Public Class frmcsidate
     Inherits Form
@@ -34,8 +35,17 @@ Public Class frmcsidate
             MsgBox("From Date should not be after To Date")
             Exit Sub
         End If
-        IsCSINeeded = True
-        DialogResult = DialogResult.OK
+        ' Fetched through tdscpcutility.exe of the install, as Generatefile fetches it when
+        ' csiconfig.txt is present, with the chosen dates after the folder.
+        Try
+            Process.Start(Replace(SearchOSDrivePath(), "Settings", "") & "tdscpcutility.exe", 0 & " " & 2017 & " " & 0 & " " & 10 & " " & 0 & " " & "A " & TANNoForCSI & " " & ControlChars.Quote & TDSCSIFile & ControlChars.Quote &
+                " " & Format(dtpFromDate.Value, "ddMMyyyy") & " " & Format(dtpToDate.Value, "ddMMyyyy")).WaitForExit()
+            IsCSINeeded = True
+            DialogResult = DialogResult.OK
+        Catch ex As Exception
+            CreateLog(ex, "frmcsidate", "btnOK_Click")
+            DialogResult = DialogResult.Cancel
+        End Try
     End Sub
 
 End Class

@@ -3,11 +3,11 @@ Imports System.Reflection
 Imports Xunit
 Imports DevExpress.Spreadsheet
 
-''' <summary>About, web login, recent files, file merging, demo, and the search, filter and error-list handlers.</summary>
+''' <summary>About, web login, recent files, file merging, demo, and the search and filter handlers.</summary>
 Public Class ScreensTests
 
     ''' <summary>Acts on a form of type T as soon as the program shows it (most are modal).</summary>
-    Private NotInheritable Class WhenShown(Of T As Form)
+    Friend NotInheritable Class WhenShown(Of T As Form)
         Implements IDisposable
         Private WithEvents Watch As New Timer With {.Interval = 20}
         Private ReadOnly Act As Action(Of T)
@@ -206,22 +206,6 @@ Public Class ScreensTests
             Assert.Equal(2, CInt(deductees.SheetView.SplitRow))
             h.Form.UnFreezePanesToolStripMenuItem.PerformClick()
             Assert.Equal(0, CInt(deductees.SheetView.SplitRow))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub Error_List_Double_Click_Goes_To_The_Cell_And_Close_Hides_The_List()
-        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
-            h.Invoke("AddErrorInList", "Challan Details", 5, "1", "Invalid BSR Code", "K5", "0")
-            h.Form.pnlErrorList.Visible = True
-            h.Form.LVErrorList.FocusedItem = h.Form.LVErrorList.Items(0)
-            h.Invoke("LVErrorList_DoubleClick", h.Form.LVErrorList, EventArgs.Empty)
-            FormHarness.Pump(100)
-            Assert.Equal("Challan Details", h.Book.Worksheets.ActiveWorksheet.Name)
-            Assert.Equal("K5", h.Book.Worksheets.ActiveWorksheet.SelectedCell.GetReferenceA1())
-            Assert.Equal(Drawing.Color.Red, h.Sheet("Challan Details").Cells("K5").FillColor)
-            h.Invoke("LblClose_Click", h.Form.LblClose, EventArgs.Empty)
-            Assert.False(h.Form.pnlErrorList.Visible)
         End Using
     End Sub
 

@@ -2,7 +2,7 @@
 Module TdsCpcUtility
     ' Arguments: 0 <year> 0 <job> 0 ..., by job:
     '   13 validate:      Server A "<statement>" "<TDSCSI.csi or empty>" "<consolidated>" "<FVU jar>" C <Y|N>
-    '   10 CSI download:  A <TAN> "<folder>"
+    '   10 CSI download:  A <TAN> "<folder>" [<from> <to>, ddMMyyyy]
     '   14 ADP:           A "<MySQL password>" "<statement>" "<ADP folder>"
     Function Main(ByVal args() As String) As Integer
         Select Case args(3)
@@ -15,9 +15,10 @@ Module TdsCpcUtility
                 Return p.ExitCode
             Case "10"
                 ' The challan status file of the TAN, written into the folder: nothing can be asked
-                ' of the bank here, so it holds the TAN and the date of the request only.
-                Log("10 CSI " & args(6) & " " & args(7))
-                File.WriteAllText(args(7) & "\TDSCSI.csi", args(6) & "^" & Date.Today.ToString("ddMMyyyy") & Environment.NewLine)
+                ' of the bank here, so it holds the TAN, the dates asked for (if any) and the date
+                ' of the request only.
+                Log("10 CSI " & String.Join(" ", args.Skip(6)))
+                File.WriteAllText(args(7) & "\TDSCSI.csi", String.Join("^", args.Skip(6).Where(Function(a, i) i <> 1)) & "^" & Date.Today.ToString("ddMMyyyy") & Environment.NewLine)
             Case "14"
                 ' Hands the statement to Web-TDSADP, which needs a statement without an error report.
                 If Not File.Exists(args(7)) Then Log("14 ADP: statement not found " & args(7)) : Return 1
