@@ -25,7 +25,7 @@ Partial Public Class liveupdate
         Dim url As String
         If IsNew4_5FW Then
             If LocalUpdate Then
-                url = CommonPath & "/LiveUpdate/Web-e-TDS.xml"
+                url = CommonPath & "/LiveUpdate/Web-e-TDS45.xml"
             Else
                 url = CommonPath & "/LiveUpdate/webetds/fw45/Web-e-TDS45.xml"
             End If

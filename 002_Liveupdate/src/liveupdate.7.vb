@@ -60,8 +60,12 @@ FolderSelect:
                 Do
                     System.Threading.Thread.Sleep(1000)
                 Loop Until download.State = BrasatiaDownload.Core.DownloaderState.Finished Or download.State = BrasatiaDownload.Core.DownloaderState.Stopped Or download.RemoteFileInfo IsNot Nothing
-                ProgressBar1.Maximum = CInt(download.RemoteFileInfo.FileSize) \ 1024
-                WriteLog("ProgressBar1.MaxValue = CInt(download.RemoteFileInfo.FileSize) \ 1024 == " + CInt(download.RemoteFileInfo.FileSize).ToString + "\ 1024 = " + (CInt(download.RemoteFileInfo.FileSize) \ 1024).ToString)
+                ' A download stopped before the server told its size has no RemoteFileInfo; it goes
+                ' on to the check below, where a missing file counts as damaged.
+                If download.RemoteFileInfo IsNot Nothing Then
+                    ProgressBar1.Maximum = CInt(download.RemoteFileInfo.FileSize) \ 1024
+                    WriteLog("ProgressBar1.MaxValue = CInt(download.RemoteFileInfo.FileSize) \ 1024 == " + CInt(download.RemoteFileInfo.FileSize).ToString + "\ 1024 = " + (CInt(download.RemoteFileInfo.FileSize) \ 1024).ToString)
+                End If
                 Do
                     Try
                         ProgressBar1.Value = CInt(download.Transfered) \ 1024

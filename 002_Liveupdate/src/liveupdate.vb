@@ -317,6 +317,8 @@ again:
                         Catch ex As Exception
                             Lbl_Source.Text = "Updating From : " & System.Environment.MachineName
                         End Try
+                        ' The version XML is copied from the share into Temp, once: the share has no backup.
+                        DownloadUpdatexml()
                     Else
                         CommonPath = ReadSetting("UpdateServer", "https://liveupdate.primary.example")
                         If IsNew4_5FW Then

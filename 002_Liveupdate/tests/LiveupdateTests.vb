@@ -149,14 +149,13 @@ Public Class LiveupdateTests
 
     <Fact>
     Public Sub RollBack_RestoresTheBackedUpFiles_WhenInstallingFails()
-        ' A client taking the update from the server's share (local.dll): the code copies into a Temp folder that it
-        ' creates only for web downloads, so unpacking fails and the install is rolled back.
-        Using site As New Site(start:=False), inst As New Install("MULTIUSER")
-            For Each zip As String In Directory.GetFiles(site.Fw45, "*.zip")
-                File.Copy(zip, Path.Combine(site.Fw45, "..", Path.GetFileName(zip)))
-            Next
-            inst.Config("ServerName", "otherhost", "ServerShare", site.Root)
-            inst.Write("local.dll", "the server")
+        ' An update from this machine's NewUpdate folder (PortTransfer.dll) whose folder is there under the name the start
+        ' checks (newupdate) but not under the one unpacking reads (NewUpdate; Mono does not fold case): unpacking fails
+        ' and the install is rolled back.
+        Using inst As New Install("MULTIUSER")
+            inst.Config("ServerName", "otherhost")
+            inst.Write("PortTransfer.dll", "")
+            Directory.CreateDirectory(Path.Combine(inst.Dir, "newupdate"))
             Dim installed As String() = {"Entity.dll", "DALC.dll", "BLL.dll", "Controllar.dll", "TDSeServer.exe", "BackupRestore.exe"}
             For Each name As String In installed
                 inst.Write(name, "old " & name)
@@ -164,15 +163,41 @@ Public Class LiveupdateTests
 
             Dim messages As String = inst.Run()
 
-            Assert.Matches("^Could not find a part of the path .*Temp.* -> OK" & vbLf & "$", messages)
+            Assert.Matches("^Could not find a part of the path .*NewUpdate.* -> OK" & vbLf & "$", messages)
             Assert.True(inst.Ended)
             For Each name As String In installed
                 Assert.Equal("old " & name, inst.Read(name))
             Next
             Assert.Equal(File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Web-e-TDS.exe")), File.ReadAllBytes(Path.Combine(inst.Dir, "Web-e-TDS.exe")))
             Assert.False(Directory.Exists(Path.Combine(inst.Dir, "UpdateVer/Ver0")))
-            Assert.Null(inst.Read("local.dll"))
             Assert.True(inst.WaitFor("Web-e-TDS.log", "started"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ShareClient_InstallsWhatTheServerMachineKept_FromItsFolder()
+        Using site As New Site(), server As New Install("MULTIUSER"), client As New Install("MULTIUSER")
+            ' The server keeps the update in Liveupdate/Webetds, which clients read as LiveUpdate/webetds (one folder on
+            ' Windows; Mono does not fold case).
+            Directory.CreateDirectory(Path.Combine(server.Dir, "Liveupdate", "Webetds"))
+            Process.Start(New ProcessStartInfo("sh", "-c 'ln -s Liveupdate LiveUpdate; ln -s Webetds Liveupdate/webetds'") With {.WorkingDirectory = server.Dir, .UseShellExecute = False}).WaitForExit()
+            server.Config("ServerName", "localhost", "UpdateServer", site.Url)
+            client.Config("ServerName", "otherhost", "ServerShare", server.Dir)
+            client.Write("local.dll", "the server")
+            For Each inst As Install In {server, client}
+                inst.Versions("1.0", "1.0")
+                inst.Write("Direct.txt", "")
+                inst.Write("Entity.dll", "old Entity")
+            Next
+
+            Assert.Equal("", server.Run())
+            Assert.Equal("", client.Run())
+
+            Assert.StartsWith("Entity.dll 2.0", client.Read("Entity.dll"))
+            Assert.Equal(File.ReadAllBytes(Path.Combine(server.Dir, "Entity.dll")), File.ReadAllBytes(Path.Combine(client.Dir, "Entity.dll")))
+            Assert.Equal(server.Read("Liveupdate/Web-e-TDS45.xml"), client.Read("Config/Web-e-TDS45.xml"))
+            Assert.Equal("old Entity", client.Read("UpdateVer/Ver1/Entity.dll"))
+            Assert.Null(client.Read("local.dll"))
         End Using
     End Sub
 
@@ -210,19 +235,22 @@ Public Class LiveupdateTests
     End Sub
 
     <Fact>
-    Public Sub MissingComponent_IsLoggedAndSkipped_TheUpdateGoingOn()
+    Public Sub MissingComponent_EndsInTheDamagedUpdateMessage_LeavingTheInstallAsItWas()
         Using site As New Site(), inst As New Install("SINGLEUSER")
             File.Delete(Path.Combine(site.Fw45, "Entity_45.zip"))
             inst.Config("UpdateServer", site.Url)
             inst.Versions("1.0", "1.0")
             inst.Write("Direct.txt", "")
+            inst.Write("Entity.dll", "old Entity")
+            Dim versions As String = inst.Read("Config/Web-e-TDS45.xml")
 
-            Assert.Equal("", inst.Run())
+            Assert.Equal("Downloaded update has been corrupted. Please contact to vender. -> OK" & vbLf, inst.Run())
 
             Assert.True(inst.Ended)
             Assert.NotEmpty(site.Requests("Entity_45.zip"))
             Assert.All(site.Requests("Entity_45.zip"), Sub(r) Assert.EndsWith("404 Not Found", r))
-            Assert.Contains(":Download", inst.Read("LiveUpdate.log"))
+            Assert.Equal("old Entity", inst.Read("Entity.dll"))
+            Assert.Equal(versions, inst.Read("Config/Web-e-TDS45.xml"))
             Assert.True(inst.WaitFor("Web-e-TDS.log", "started"))
         End Using
     End Sub
