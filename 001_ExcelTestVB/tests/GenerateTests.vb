@@ -100,6 +100,8 @@ Public Class GenerateTests
                 ' Beside the file: the install's certificate and watermark, and the CSI of the TAN for the dates chosen.
                 Assert.True(File.Exists(Path.Combine(h.Folder, "e-mudhra.cer")) And File.Exists(Path.Combine(h.Folder, "Watermarkimage.pdf")))
                 Assert.StartsWith("DELS12345C^01072024^30092024^", File.ReadAllText(Path.Combine(h.Folder, "TDSCSI.csi")))
+                ' The validation that follows passes the file.
+                Assert.True(File.Exists(Path.ChangeExtension(output, ".fvu")))
                 Assert.Contains("Exported Successfully to " & output & " ! Please Validate Your data. Caps Lock should be off.", h.Messages)
             End Using
         Finally

@@ -60,7 +60,7 @@ Module Fvu
                     deductees += 1
                     If Field(f, 2) <> CStr(batches) Then errors.Add(record & "batch number " & Field(f, 2) & ", expected " & batches)
                     If cdLine > 0 AndAlso Field(f, 3) <> challanNo Then errors.Add(record & "challan number " & Field(f, 3) & ", expected " & challanNo)
-                    If Not PanRule.IsMatch(Field(f, 7)) Then errors.Add(record & "invalid PAN " & Field(f, 7))
+                    If Not PanRule.IsMatch(Field(f, 9)) Then errors.Add(record & "invalid PAN " & Field(f, 9))
                 Case "SD", "C6A", "S16"
                 Case Else
                     errors.Add(record & "unknown record type")
