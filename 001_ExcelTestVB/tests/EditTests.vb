@@ -277,6 +277,20 @@ Public Class EditTests
 
     ' ---- Inline marking (J23) ----
 
+    ''' <summary>Types text as the message loop hands each character on: first to key pre-processing (where a form's
+    ''' mnemonics fire), then, unless taken there, to the focused control (the grid, then its cell editor).</summary>
+    Private Shared Sub TypeInCell(h As FormHarness, text As String)
+        For Each ch In text
+            Dim editor = h.Form.SpreadsheetControl1.Controls.OfType(Of TextBox)().First()
+            Dim target As Control = If(editor.Visible, editor, h.Form.SpreadsheetControl1)
+            Dim m = Message.Create(target.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero)
+            If target.PreProcessControlMessage(m) <> PreProcessControlState.MessageProcessed Then
+                GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {m})
+            End If
+            FormHarness.Pump(20)
+        Next
+    End Sub
+
     ''' <summary>Picks a value from the list of the selected cell, as a double-click and a pick in its drop-down do.</summary>
     Private Shared Sub PickInCell(h As FormHarness, value As String)
         Dim c = h.Form.SpreadsheetControl1
@@ -315,6 +329,24 @@ Public Class EditTests
             Assert.True(IsGreen(ws.Cells(6, 0)))
             Assert.False(ws.Cells(6, 33).Protection.Locked)
             Assert.True(ws.Cells(6, 23).Protection.Locked)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Typing_A_Name_With_Button_Letters_Enters_It_And_Presses_Nothing()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
+            ShowSheet(h, "Deductee Details")
+            SelectCell(h, "AB4")
+            h.Invoke("SpreadsheetControl1_SelectionChanged", h.Form.SpreadsheetControl1, EventArgs.Empty)
+            PickInCell(h, "Modify")
+            SelectCell(h, "E4")
+            Dim saved = IO.File.GetLastWriteTimeUtc(h.WorkbookPath)
+            TypeInCell(h, "SCVG Traders")
+            h.Form.SpreadsheetControl1.CloseCellEditor(CellEditorEnterValueMode.Default)
+            Assert.Equal("SCVG Traders", h.Sheet("Deductee Details").Cells(3, 4).DisplayText)
+            Assert.True(h.Form.Visible)
+            Assert.Empty(h.Messages)
+            Assert.Equal(saved, IO.File.GetLastWriteTimeUtc(h.WorkbookPath))
         End Using
     End Sub
 

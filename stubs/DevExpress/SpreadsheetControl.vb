@@ -176,6 +176,9 @@ Namespace DevExpress.XtraSpreadsheet
             Dim c = editing
             editing = Nothing
             Dim text = If(picker.Visible, CStr(picker.SelectedItem), editor.Text)
+            ' Typed into a list cell: only an item of the list (in any case) is entered.
+            Dim items = If(picker.Visible, Nothing, c.Sheet.DataValidations.ListItems(c.R1, c.C1))
+            If items IsNot Nothing Then text = items.FirstOrDefault(Function(i) String.Equals(i, text, StringComparison.OrdinalIgnoreCase))
             Dim before = If(c.Formula.StartsWith("="), c.Formula, c.DisplayText)
             editor.Visible = False
             picker.Visible = False
@@ -205,7 +208,7 @@ Namespace DevExpress.XtraSpreadsheet
             Dim bounds = CellBounds(c.R1, c.C1)
             editing = c
             Dim items = ws.DataValidations.ListItems(c.R1, c.C1)
-            If items IsNot Nothing Then
+            If items IsNot Nothing AndAlso initial Is Nothing Then
                 picker.Items.Clear()
                 picker.Items.AddRange(items.ToArray())
                 picker.SelectedItem = c.DisplayText
@@ -313,7 +316,8 @@ Namespace DevExpress.XtraSpreadsheet
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
-            painted = book.Version
+            ' A part repainted (under a closed dialog) does not show the whole change; the timer then repaints all.
+            If e.ClipRectangle.Contains(ClientRectangle) Then painted = book.Version
             Dim g = e.Graphics, ws = ActiveWorksheet
             Dim rows = Lanes(True), cols = Lanes(False), area = CellArea
             Dim last = ws.GetDataRange()
@@ -451,6 +455,11 @@ Namespace DevExpress.XtraSpreadsheet
                     Return True
             End Select
             Return MyBase.IsInputKey(keyData)
+        End Function
+
+        ''' <summary>A typed character is cell input; the form's mnemonics fire from this control only with Alt.</summary>
+        Protected Overrides Function IsInputChar(charCode As Char) As Boolean
+            Return Not Char.IsControl(charCode) OrElse MyBase.IsInputChar(charCode)
         End Function
 
         Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
