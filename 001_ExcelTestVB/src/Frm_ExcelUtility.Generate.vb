@@ -263,33 +263,27 @@ Partial Public Class Frm_ExcelUtility
         Return getNumberOfDeductee(ChallanRow) + DT_DeducteeDetails.Select("(TypeofChange = 'MODIFY' OR TypeofChange = 'ADD') AND ChallanSerialNo = 0 AND TDS = 0").Length
     End Function
 
-    ''' <summary>
-    ''' A total of the challan's deductees after this correction: the challan sheet's "as per
-    ''' deductee details" total, which already holds the deductee rows as they now stand, changed
-    ''' and added rows included (Verify checks the deducted and deposited totals against them).
-    ''' </summary>
-    Private Function RevisedDeducteeTotal(ByVal ChallanSerialNo As Double, ByVal ChallanColumn As String) As Double
-        Return Val(ChallanValue(ChallanSerialNo, ChallanColumn))
-    End Function
-
+    ' The challan's deductee totals below are the challan sheet's "as per deductee details" totals,
+    ' which already hold the deductee rows as they now stand, changed and added rows included
+    ' (Verify checks the deducted and deposited totals against them).
     Private Function gettotalTaxDeposited(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "TotalTaxDepositedAsPerDeductee")
+        Return Val(ChallanValue(ChallanSerialNo, "TotalTaxDepositedAsPerDeductee"))
     End Function
 
     Private Function getRevisedTDS(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "TDSAsPerDeductee")
+        Return Val(ChallanValue(ChallanSerialNo, "TDSAsPerDeductee"))
     End Function
 
     Private Function getRevisedSURCHARGE(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "SurchargeAsPerDeductee")
+        Return Val(ChallanValue(ChallanSerialNo, "SurchargeAsPerDeductee"))
     End Function
 
     Private Function getRevisedCess(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "EducationCessAsPerDeducteeDetails")
+        Return Val(ChallanValue(ChallanSerialNo, "EducationCessAsPerDeducteeDetails"))
     End Function
 
     Private Function getRevisedDeducted(ByVal ChallanSerialNo As Double) As Double
-        Return RevisedDeducteeTotal(ChallanSerialNo, "TotalTaxDeductedasPerDeductee")
+        Return Val(ChallanValue(ChallanSerialNo, "TotalTaxDeductedasPerDeductee"))
     End Function
 
     Private Function GetInterestAmtThisQtr(ByVal ChallanSerialNo As Double) As Double
