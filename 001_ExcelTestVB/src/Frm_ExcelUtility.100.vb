@@ -144,14 +144,17 @@ Partial Public Class Frm_ExcelUtility
                     ' This relies on D17 having no grouping. "1,234.00" would read as 1 in Val.
                     If Val(DD.D17) > 0 Then
                         ' Concatenating with "" turns a null cell into "", and CDate("") raises.
-                        ' The same applies to the deposit date below.
                         DD.D24 = DateToText(CDate("" & r("DateOnWhicheTaxDeducted")))
                     Else
                         DD.D24 = ""
                     End If
                     lineValue = lineValue & DD.D24 & AddDelimiter()
 
-                    DD.D25 = DateToText(CDate("" & r("DateofDepositOfTax")))
+                    If mdlregistrationcheck.NullCheckString(r("DateofDepositOfTax")) <> "" Then
+                        DD.D25 = DateToText(CDate("" & r("DateofDepositOfTax")))
+                    Else
+                        DD.D25 = ""
+                    End If
                     lineValue = lineValue & DD.D25 & AddDelimiter()
 
                     ' For 24Q the rate is blank. Other forms get four decimals, e.g. 10 becomes

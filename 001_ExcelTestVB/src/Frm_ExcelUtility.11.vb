@@ -111,13 +111,15 @@ Partial Public Class Frm_ExcelUtility
                     DT.Columns.Add("OtherAmount", GetType(Decimal))
                     DT.Columns.Add("TotalTaxDeducted", GetType(Decimal))
                     DT.Columns.Add("TotalTaxDeposited", GetType(Decimal))
-                    ' Column O gets the values of L + M + N for rows 4 to count + 2. A relative
-                    ' SUM formula is written into the scratch column AZ, only its values are
-                    ' pasted over O, and AZ is then cleared. With count = 10 this covers AZ4:AZ12
-                    ' and O4:O12.
-                    sheet.Range("AZ4:AZ" + (count + 2).ToString).Formula = "=SUM(L4,M4,N4)"
-                    sheet.Range("O4:O" + (count + 2).ToString).CopyFrom(sheet.Range("AZ4:AZ" + (count + 2).ToString), PasteSpecial.Values)
-                    sheet.Range("AZ4:AZ" + (count + 2).ToString).Clear()
+                    ' The total column (O, Q on the new sheet) gets the values of TCS + surcharge +
+                    ' cess (L + M + N, N + O + P) for rows 4 to count + 2. A relative SUM formula is
+                    ' written into the scratch column (AZ, BB on the new sheet), only its values are
+                    ' pasted over the total, and the scratch column is then cleared. With count = 10
+                    ' this covers rows 4 to 12.
+                    Dim scratchColumn As String = sheet.Cells(3, 51 + NewSectionColno).GetReferenceA1() & ":" & sheet.Cells(count + 1, 51 + NewSectionColno).GetReferenceA1()
+                    sheet.Range(scratchColumn).Formula = "=SUM(" & sheet.Cells(3, 11 + NewSectionColno).GetReferenceA1() & "," & sheet.Cells(3, 12 + NewSectionColno).GetReferenceA1() & "," & sheet.Cells(3, 13 + NewSectionColno).GetReferenceA1() & ")"
+                    sheet.Range(sheet.Cells(3, 14 + NewSectionColno).GetReferenceA1() & ":" & sheet.Cells(count + 1, 14 + NewSectionColno).GetReferenceA1()).CopyFrom(sheet.Range(scratchColumn), PasteSpecial.Values)
+                    sheet.Range(scratchColumn).Clear()
                 End If
                 ' Rows from index 2 (sheet row 3) to count are visited, and an empty column A ends
                 ' the loop early. dlTotalNoDeductee is set to i - 2 at the start of each pass, so

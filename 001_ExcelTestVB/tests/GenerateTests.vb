@@ -141,6 +141,26 @@ Public Class GenerateTests
         End Using
     End Sub
 
+    ''' <summary>An added challan with a deductee added under it (26Q, no deposit date on the deductee rows): C9 sends both.</summary>
+    <Fact>
+    Public Sub Generate_26Q_Sends_An_Added_Challan_With_Its_Deductee_In_C9()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
+            Dim ch = h.Sheet("Challan Details")
+            SetRow(ch, 5, {3, "194C", 3000, 0, 0, 0, 0, 0, 3000, "", "0510308", "15/09/2024", "N", "00301", "", "", "200", 1, 3000, 0, 0, 0, 0, 3000, 3000})
+            ch.Cells(5, 29).SetValue("Add")
+            Dim d = h.Sheet("Deductee Details")
+            SetRow(d, 6, {"194C", "2", "AHKPM1234Q", "", "MOHAN LAL", 30000, "10/09/2024", "N", 10, "N", 3000, 0, 0, 3000, "10/09/2024", 3000, "0510308", "00301", 3})
+            d.Cells(6, 27).SetValue("Add")
+            h.Invoke("VerifyData_Brasatia_ETDS")
+            Assert.Empty(h.Form.LVErrorList.Items)
+
+            Dim r = Generate(h, "FillDeductee26Q_Data", "CreateChallan26Q_Data")
+
+            Assert.Equal("FH BH:C9 CD DD", Kinds(r))
+            Assert.Equal({"1", "AHKPM1234Q", "MOHAN LAL", "3000.00", ""}, {r(2)(4), r(3)(9), r(3)(12), r(3)(13), r(3)(24)})
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Generate_27Q_Sends_A_Modified_Challan_Whose_Deductees_Changed_In_C3()
         Using h As New FormHarness("Sample27Q_Q2_2024-25.xlsm", "27Q")

@@ -154,6 +154,8 @@ Public Class VerifyTests
     ''' A 27EQ return of FY 2026-27 (the sample's year and its first two collectees moved to the new
     ''' collectee sheet, with collection codes B and O): the verify writes the Income-tax Act, 2025
     ''' section and code of each row, the code the one GetPartySection reads back as the collection code.
+    ''' The rows' totals are the new sheet's TCS + surcharge + cess (N + O + P into Q), so the challan
+    ''' matches and no surcharge is touched.
     ''' </summary>
     <Fact>
     Public Sub FY2026_27EQ_Gets_New_Act_Section_And_Code_Of_Collection_Code()
@@ -166,6 +168,10 @@ Public Class VerifyTests
             n.Range("A3").SetValue("B")
             n.Range("A4").SetValue("O")
             n.Range("AE3:AE4").SetValue("Modify")
+            ' In the FY 2026 quarter, under challan 1 (challan 2, left without collectees, goes), book entry "C".
+            n.Range("J3:J4").SetValue(New Date(2026, 7, 15)) : n.Range("R3:R4").SetValue(New Date(2026, 7, 15))
+            c.Document.Worksheets("Challan Details").Range("A5:AX5").Clear()
+            c.Document.Worksheets("Challan Details").Range("M4").SetValue("C")
             c.Document.SaveDocument(book, DocumentFormat.Xlsm)
         End Using
         Try
@@ -175,6 +181,8 @@ Public Class VerifyTests
                 Assert.Equal({"394(1) [Table: Sl. No. 3]", "1072", "394(1) [Table Sl.No. 8.D(a)]", "1088"},
                              {n.Range("B3").DisplayText, n.Range("C3").DisplayText, n.Range("B4").DisplayText, n.Range("C4").DisplayText})
                 Assert.Equal({"B", "O"}, {h.Invoke("GetPartySection", "1072"), h.Invoke("GetPartySection", "1088")})
+                Assert.Empty(Errors(h))
+                Assert.Equal({"0", "2000"}, {n.Range("O4").DisplayText, n.Range("Q4").DisplayText})
             End Using
         Finally
             File.Delete(book)
