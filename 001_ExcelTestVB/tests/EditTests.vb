@@ -291,8 +291,11 @@ Public Class EditTests
         Next
     End Sub
 
-    ''' <summary>Picks a value from the list of the selected cell, as a double-click and a pick in its drop-down do.</summary>
-    Private Shared Sub PickInCell(h As FormHarness, value As String)
+    ''' <summary>Shows the sheet, selects the cell and picks a value from its list, as a double-click and a pick in its drop-down do.</summary>
+    Private Shared Sub PickInCell(h As FormHarness, sheet As String, reference As String, value As String)
+        ShowSheet(h, sheet)
+        SelectCell(h, reference)
+        h.Invoke("SpreadsheetControl1_SelectionChanged", h.Form.SpreadsheetControl1, EventArgs.Empty)
         Dim c = h.Form.SpreadsheetControl1
         c.GetType().GetMethod("BeginEdit", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {Nothing})
         Dim picker = CType(c.GetType().GetField("picker", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(c), ComboBox)
@@ -303,10 +306,7 @@ Public Class EditTests
     <Fact>
     Public Sub Picking_Modify_In_Type_Of_Change_Opens_The_Row_In_Yellow()
         Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
-            ShowSheet(h, "Deductee Details")
-            SelectCell(h, "AB4")
-            h.Invoke("SpreadsheetControl1_SelectionChanged", h.Form.SpreadsheetControl1, EventArgs.Empty)
-            PickInCell(h, "Modify")
+            PickInCell(h, "Deductee Details", "AB4", "Modify")
             Dim ws = h.Sheet("Deductee Details")
             Assert.Equal("Modify", ws.Cells(3, 27).DisplayText)
             Assert.False(ws.Cells(3, 4).Protection.Locked)
@@ -319,10 +319,7 @@ Public Class EditTests
     <Fact>
     Public Sub Picking_Add_On_The_New_Deductee_Sheet_Opens_A_Blank_Row_In_Green()
         Using h As New FormHarness("Sample26Q_Q2_2026-27.xlsm", "26Q")
-            ShowSheet(h, "New Deductee Details")
-            SelectCell(h, "AD7")
-            h.Invoke("SpreadsheetControl1_SelectionChanged", h.Form.SpreadsheetControl1, EventArgs.Empty)
-            PickInCell(h, "Add")
+            PickInCell(h, "New Deductee Details", "AD7", "Add")
             Dim ws = h.Sheet("New Deductee Details")
             Assert.Equal("Add", ws.Cells(6, 29).DisplayText)
             Assert.False(ws.Cells(6, 22).Protection.Locked)
@@ -335,10 +332,7 @@ Public Class EditTests
     <Fact>
     Public Sub Typing_A_Name_With_Button_Letters_Enters_It_And_Presses_Nothing()
         Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
-            ShowSheet(h, "Deductee Details")
-            SelectCell(h, "AB4")
-            h.Invoke("SpreadsheetControl1_SelectionChanged", h.Form.SpreadsheetControl1, EventArgs.Empty)
-            PickInCell(h, "Modify")
+            PickInCell(h, "Deductee Details", "AB4", "Modify")
             SelectCell(h, "E4")
             Dim saved = IO.File.GetLastWriteTimeUtc(h.WorkbookPath)
             TypeInCell(h, "SCVG Traders")
