@@ -42,7 +42,7 @@ Partial Public Class Frm_ExcelUtility
             Select row)
 
             ' If any row throws, control jumps to the Catch before sw_txt.Write, so no line of
-            ' this challan is written. iLineCount keeps the increments already made.
+            ' this challan is written. iLineCount is then set back by the increments already made.
             For Each r As DataRow In filteredDataRows
                 If r("ChallanSerialNo") = ChallanNo Then
                     lineValue = ""
@@ -269,6 +269,7 @@ Partial Public Class Frm_ExcelUtility
             ' The message shows the running line number and the deductee sequence (D5) of the row
             ' that failed.
             MsgBox(ii & "," & "Line No:" & iLineCount & ", Deductee Sr.no:" & DD.D5)
+            iLineCount = iLineCount - oCount
         End Try
         Return DeducteeDetailC9
     End Function
