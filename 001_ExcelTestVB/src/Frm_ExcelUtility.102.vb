@@ -120,6 +120,8 @@ Partial Public Class Frm_ExcelUtility
                             Else
                                 DD.D7 = ""
                             End If
+                        Else
+                            DD.D7 = ""
                         End If
                     End If
                     str = str & DD.D7 & AddDelimiter()
@@ -377,7 +379,11 @@ Partial Public Class Frm_ExcelUtility
             CreateDeducteeDetail24Q_old = sRecord.ToString
         Catch ex As Exception
             FinishWaiting()
-            MsgBox("Error in Deductee Details - Line No:" & iLineCount & ", Deductee name: " & DeducteeC3(i).NameOfDeductee & " , PAN No : " & DeducteeC3(i).PermanentAccountNumber & "  , Error Type : " & ex.Message)
+            If DeducteeC3 IsNot Nothing AndAlso i >= 0 AndAlso i <= UBound(DeducteeC3) Then
+                MsgBox("Error in Deductee Details - Line No:" & iLineCount & ", Deductee name: " & DeducteeC3(i).NameOfDeductee & " , PAN No : " & DeducteeC3(i).PermanentAccountNumber & "  , Error Type : " & ex.Message)
+            Else
+                MsgBox("Error in Deductee Details - Line No:" & iLineCount & "  , Error Type : " & ex.Message)
+            End If
         End Try
 
     End Function
