@@ -56,14 +56,16 @@ Partial Public Class Frm_ExcelUtility
                         End If
                         str = str & DD.D4 & AddDelimiter()
                         DD.D5 = (RecordNumber) : str = str & DD.D5 & AddDelimiter()
-                        ' Change types are compared exactly. Only "MODIFY", "Delete" and "ADD" are
-                        ' handled, with this casing.
+                        ' MODIFY, Delete and ADD get U, D and A; any other type (e.g. PANMODIFY) gets an
+                        ' empty code.
                         If row.Item("TypeofChange") = "MODIFY" Then
                             DD.D6 = "U" : str = str & DD.D6 & AddDelimiter()
                         ElseIf row.Item("TypeofChange") = "Delete" Then
                             DD.D6 = "D" : str = str & DD.D6 & AddDelimiter()
                         ElseIf row.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A" : str = str & DD.D6 & AddDelimiter()
+                        Else
+                            DD.D6 = "" : str = str & DD.D6 & AddDelimiter()
                         End If
 
                         If row.Item("TypeofChange") = "ADD" Then
@@ -475,7 +477,7 @@ Partial Public Class Frm_ExcelUtility
                 If dlDeducteeNo = 0 Then
                     dlDeducteeCount = 1
                 End If
-                If cnt < 50000 Then
+                If cnt <= 50000 Then
                     cnt = 0
                     sw_txt.Write(Strstr)
                     Strstr.Clear()
@@ -483,7 +485,7 @@ Partial Public Class Frm_ExcelUtility
                 Strstr.Append(CreateNilDeducteeDetail26Q(ChallanNo, RecordNumber, AccYear, DeducteeCounter))
             End If
 
-            If cnt < 50000 Then
+            If cnt <= 50000 Then
                 cnt = 0
                 If Strstr.Length > 0 Then
                     sw_txt.Write(Strstr)
@@ -492,9 +494,7 @@ Partial Public Class Frm_ExcelUtility
             End If
 
 
-            ' By this point the buffer has normally gone to sw_txt, so the result is empty. It
-            ' holds text only when cnt ended at exactly 50000; the caller then receives lines that
-            ' were never written.
+            ' By this point the buffer has gone to sw_txt, so the result is empty.
             CreateDeducteeDetail26Q = Strstr.ToString
         Catch ex As Exception
             FinishWaiting()
