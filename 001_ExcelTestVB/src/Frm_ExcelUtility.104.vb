@@ -382,7 +382,13 @@ Partial Public Class Frm_ExcelUtility
             CreateDeducteeDetail26Q_old = sb.ToString()
         Catch ex As Exception
             FinishWaiting()
-            MsgBox("Error in Deductee Details - Line No:" & iLineCount & ", Deductee name: " & DeducteeC3(i).NameOfDeductee & " , PAN No : " & DeducteeC3(i).PermanentAccountNumber & "  , Error Type : " & ex.Message)
+            Dim strErrName As String = ""
+            Dim strErrPan As String = ""
+            If DeducteeC3 IsNot Nothing AndAlso i >= 0 AndAlso i <= UBound(DeducteeC3) Then
+                strErrName = "" & DeducteeC3(i).NameOfDeductee
+                strErrPan = "" & DeducteeC3(i).PermanentAccountNumber
+            End If
+            MsgBox("Error in Deductee Details - Line No:" & iLineCount & ", Deductee name: " & strErrName & " , PAN No : " & strErrPan & "  , Error Type : " & ex.Message)
             CreateLog(ex.Message.ToString(), "Excel " & FormName, "CreateDeducteeDetail26Q")
         End Try
 
