@@ -143,7 +143,7 @@ Partial Public Class Frm_ExcelUtility
                         DD.D15 = ReplaceSplChr(Trim(drow.Item("CodeNewITAct")))
                         str = str & DD.D15 & AddDelimiter()
 
-                        If DD.D15 = "1040" Or DD.D15 = "1041" Or DD.D15 = "1042" And DD.D15 = "1043" Or DD.D15 = "1044" Or DD.D15 = "1045" Or DD.D15 = "1046" Or DD.D15 = "1048" Or DD.D15 = "1049" Or DD.D15 = "1050" Or DD.D15 = "1051" Or DD.D15 = "1052" Or DD.D15 = "1053" Or DD.D15 = "1053" Or DD.D15 = "1054" Or DD.D15 = "1055" Or DD.D15 = "1056" Or DD.D15 = "1057" Then
+                        If DD.D15 = "1040" Or DD.D15 = "1041" Or DD.D15 = "1042" Or DD.D15 = "1043" Or DD.D15 = "1044" Or DD.D15 = "1045" Or DD.D15 = "1046" Or DD.D15 = "1048" Or DD.D15 = "1049" Or DD.D15 = "1050" Or DD.D15 = "1051" Or DD.D15 = "1052" Or DD.D15 = "1053" Or DD.D15 = "1053" Or DD.D15 = "1054" Or DD.D15 = "1055" Or DD.D15 = "1056" Or DD.D15 = "1057" Then
                             RemittanceCode = getRemittanceCode(Trim(drow.Item("Remittancecode")))
                         Else
                             RemittanceCode = ""
@@ -343,6 +343,7 @@ Partial Public Class Frm_ExcelUtility
                             DD.D46 = ""
                             DD.D47 = ""
                             DD.D48 = ""
+                            DD.D49 = ""
                             DD.D50 = ""
                             DD.D51 = ""
                             DD.D52 = ""
