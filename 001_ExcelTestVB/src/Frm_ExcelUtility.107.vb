@@ -605,13 +605,14 @@ Partial Public Class Frm_ExcelUtility
                         End If
 
                         ' The challan number and payment date are filled whenever
-                        ' whetherTDSDeducted is YES or Y, whatever the reason code. CDate raises
-                        ' an error when DateofPaymentforFG is empty or not a date.
+                        ' whetherTDSDeducted is YES or Y, whatever the reason code. An empty
+                        ' DateofPaymentforFG gives an empty date, and CDate raises an error when
+                        ' it is not a date.
                         If (Trim("" & Deductee.Item("whetherTDSDeducted"))).ToUpper = "YES" Or (Trim("" & Deductee.Item("whetherTDSDeducted"))).ToUpper = "Y" Then
                             DD.D36 = PreAddZero(Trim("" & Deductee.Item("ChallanNumberforFG")), 5)
                             ' The "ddMMyyyy" format yields eight digits, day then month then year,
                             ' with no separators.
-                            Dim D371 As String = CDate("" & Deductee.Item("DateofPaymentforFG")).ToString("ddMMyyyy")
+                            Dim D371 As String = If(Trim("" & Deductee.Item("DateofPaymentforFG")) = "", "", CDate("" & Deductee.Item("DateofPaymentforFG")).ToString("ddMMyyyy"))
                             DD.D37 = Replace(CStr(Replace(CStr(Replace(D371, "/", "")), "\", "")), "-", "")
                         Else
                             DD.D36 = ""
@@ -719,7 +720,7 @@ Partial Public Class Frm_ExcelUtility
             ' The error is shown to the user and not rethrown. The caller gets Txt as it stood,
             ' which is Nothing if the failure came before the buffer was read.
             FinishWaiting()
-            MsgBox("Error in Collectee Details - Line No:" & iLineCount & ", Collectee name: " & DeducteeC3(TextLength).NameOfDeductee & " , PAN No : " & Deductee.Item("PermanentAccountNumber") & "  , Error Type : " & ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox("Error in Collectee Details - Line No:" & iLineCount & ", Collectee name: " & If(Deductee Is Nothing, "", "" & Deductee.Item("NameOfDeductee")) & " , PAN No : " & If(Deductee Is Nothing, "", "" & Deductee.Item("PermanentAccountNumber")) & "  , Error Type : " & ex.Message, MsgBoxStyle.OkOnly)
         End Try
 
         Return Txt
