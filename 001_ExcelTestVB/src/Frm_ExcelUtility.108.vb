@@ -430,7 +430,13 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' The wait indicator is closed first so the message box is not hidden behind it.
             FinishWaiting()
-            MsgBox("Error in Collectee Details - Line No:" & iLineCount & ", Collectee name: " & DeducteeC3(i).NameOfDeductee & " , PAN No : " & DeducteeC3(i).PermanentAccountNumber & "  , Error Type : " & ex.Message)
+            Dim errName As String = ""
+            Dim errPan As String = ""
+            If DeducteeC3 IsNot Nothing AndAlso i <= UBound(DeducteeC3) Then
+                errName = DeducteeC3(i).NameOfDeductee
+                errPan = DeducteeC3(i).PermanentAccountNumber
+            End If
+            MsgBox("Error in Collectee Details - Line No:" & iLineCount & ", Collectee name: " & errName & " , PAN No : " & errPan & "  , Error Type : " & ex.Message)
             Exit Function
         End Try
 
