@@ -95,7 +95,8 @@ Partial Public Class Frm_ExcelUtility
                 ' The layout is chosen by assessment year: from 2026 the deductee serial number
                 ' comes before the record number, while earlier years put the record number first.
                 If Val(AccYear) >= 2026 Then
-                    ' This layout uses iLineCount as it stands and does not advance it.
+                    ' This layout advances the shared line counter before use.
+                    iLineCount = iLineCount + 1
                     D1 = iLineCount
                     tmpStr = tmpStr & D1 & AddDelimiter()
 
@@ -474,7 +475,7 @@ Partial Public Class Frm_ExcelUtility
                         D18 = ""
                         tmpStr = tmpStr & D18 & AddDelimiter()
                     Else
-                        D18 = FormatNumber(Val("" & Part1Row.Item("DeducteeC3(I).LastTotalTaxDeducted")), 2, TriState.True, TriState.False, TriState.False)
+                        D18 = FormatNumber(Val("" & Part1Row.Item("LastTotalTaxDeducted")), 2, TriState.True, TriState.False, TriState.False)
                         tmpStr = tmpStr & D18 & AddDelimiter()
                     End If
 
@@ -713,7 +714,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 g = g + 1
             Next
-            If g < 10000 Then
+            If g <= 10000 Then
                 g = 0
                 sw_txt.Write(buildstring)
                 buildstring.Clear()
