@@ -347,6 +347,7 @@ Partial Public Class Frm_ExcelUtility
                         DD.D46 = ("")
                         DD.D47 = ("")
                         DD.D48 = ("")
+                        DD.D49 = ("")
                         DD.D50 = ("")
                         DD.D51 = ("")
                         DD.D52 = ("")
