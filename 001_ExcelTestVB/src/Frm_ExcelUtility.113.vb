@@ -732,7 +732,7 @@ Partial Public Class Frm_ExcelUtility
 ' final write.
 EXIT_ND:
 
-        If I < 10000 Then
+        If I <= 10000 Then
             I = 0
             sw_txt.Write(s)
             s.Clear()
