@@ -298,7 +298,7 @@ Partial Public Class Frm_ExcelUtility
             ElseIf UCase(section) = "2AA" Then
                 GetPartySection = "192A"
             ElseIf UCase(section) = "92A" Then
-                GetPartySection = "192A"
+                GetPartySection = "192"
             ElseIf UCase(section) = "LBB" Then
                 GetPartySection = "194LBB"
             ElseIf UCase(section) = "LBC" Then
@@ -320,8 +320,8 @@ Partial Public Class Frm_ExcelUtility
                 GetPartySection = "194LBA-B"
 
             ElseIf UCase(section) = "BA3" Then
-                ' "BA2" and "BA3" both give "194LBA-B".
-                GetPartySection = "194LBA-B"
+                ' "BA3" gives the third sub-section, "194LBA-C".
+                GetPartySection = "194LBA-C"
             ElseIf UCase(section) = "195" Then
                 GetPartySection = "195"
             ElseIf UCase(section) = "4LB" Then
