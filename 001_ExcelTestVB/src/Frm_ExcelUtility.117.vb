@@ -10,12 +10,13 @@ Partial Public Class Frm_ExcelUtility
     ''' Writes one CD record for each challan marked MODIFY that has no deductee rows. All records
     ''' are built first and written to sw_txt in a single call. The method returns an empty string
     ''' on success, because the builder is cleared before ToString. If an exception occurs, it shows
-    ''' iLineCount and returns Nothing.
+    ''' the error and iLineCount, sets iLineCount back and returns Nothing.
     ''' </summary>
     Private Function CreateChallanDetail_C2(AccYear As String) As String
 
         Dim sbbbb As New StringBuilder
         Dim fso As New Scripting.FileSystemObject
+        Dim startLineCount = mdlData.iLineCount
 
         Try
             Dim m As String
@@ -451,14 +452,15 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             ' Nothing from this call reaches the file until every row has been built. If an
-            ' exception is thrown partway, no records from this call are written, yet iLineCount
-            ' has already been advanced for the rows built before it.
+            ' exception is thrown partway, no records from this call are written, and iLineCount
+            ' is set back to its value from before this call.
             sw_txt.Write(sbbbb)
             sbbbb.Clear()
             Return sbbbb.ToString
         Catch ex As Exception
-            ' The message box shows the line counter reached when the error occurred.
-            MsgBox(iLineCount)
+            ' The message box shows the error and the line counter reached when it occurred.
+            MsgBox(ex.Message & " (" & iLineCount & ")")
+            mdlData.iLineCount = startLineCount
         End Try
     End Function
 End Class
