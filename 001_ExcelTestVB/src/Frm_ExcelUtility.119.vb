@@ -15,8 +15,8 @@ Partial Public Class Frm_ExcelUtility
         Dim objFileSystemObject As New Scripting.FileSystemObject
         Dim intRowCount As Double
 
-        ' Any exception ends the loop without a message; the remaining rows are not written and
-        ' the function returns Nothing.
+        ' Any exception ends the loop and is passed on to the caller; the remaining rows are not
+        ' written.
         Try
 
             Dim dv As DataView
@@ -303,9 +303,9 @@ Partial Public Class Frm_ExcelUtility
 
             Next
 
-            ' When the counter is below 10000, the lines buffered since the last write are flushed
+            ' When the counter is at most 10000, the lines buffered since the last write are flushed
             ' here.
-            If intRowCount < 10000 Then
+            If intRowCount <= 10000 Then
                 intRowCount = 0
                 sw_txt.Write(sbStringData)
                 sbStringData.Clear()
@@ -316,6 +316,7 @@ Partial Public Class Frm_ExcelUtility
             CreateDeducteeDetailC5 = sbStringData.ToString
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
@@ -388,6 +389,8 @@ Partial Public Class Frm_ExcelUtility
                     CD.C11 = ""
                 ElseIf Len(Trim(ChallanC5(intloop).BankChallanNo)) > 0 And Len(Trim(ChallanC5(intloop).LastBSRCode)) > 0 Then
                     CD.C11 = Trim(ChallanC5(intloop).BankChallanNo)
+                Else
+                    CD.C11 = ""
                 End If
                 stbChunk = stbChunk & CD.C11 & AddDelimiter()
 
