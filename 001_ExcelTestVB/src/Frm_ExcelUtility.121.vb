@@ -54,7 +54,7 @@ Partial Public Class Frm_ExcelUtility
                         ' carries the numbers of the next real line.
                         aNilChallan(iNilChallan).DD1 = iLineCount & UtilityFunction.AddDelimiter()
                         aNilChallan(iNilChallan).DD2 = "DD" & UtilityFunction.AddDelimiter()
-                        aNilChallan(iNilChallan).DD3 = BH3
+                        aNilChallan(iNilChallan).DD3 = BH3 & UtilityFunction.AddDelimiter()
                         aNilChallan(iNilChallan).DD4 = CD4
                         aNilChallan(iNilChallan).DD5 = tempDld & UtilityFunction.AddDelimiter()
                         aNilChallan(iNilChallan).DD6 = "O" & UtilityFunction.AddDelimiter()
