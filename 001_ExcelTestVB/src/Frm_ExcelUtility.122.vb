@@ -98,21 +98,21 @@ Partial Public Class Frm_ExcelUtility
 
                         ind = Trim(ind)
                         DD13 = xplace(xplace(xplace(Trim(ind), vbTab, ""), vbLf, ""), vbCr, "") & AddDelimiter()
-                        DD14 = FormatNumber(Trim(sheet.Cells(r, 10).DisplayText), 2) & AddDelimiter()
-                        DD15 = FormatNumber(Trim(sheet.Cells(r, 11).DisplayText), 2) & AddDelimiter()
-                        DD16 = FormatNumber(Trim(sheet.Cells(r, 12).DisplayText), 2) & AddDelimiter()
-                        DD17 = FormatNumber(Trim(sheet.Cells(r, 13).DisplayText), 2) & AddDelimiter()
+                        DD14 = FormatAmount27Q(Trim(sheet.Cells(r, 10).DisplayText), 2) & AddDelimiter()
+                        DD15 = FormatAmount27Q(Trim(sheet.Cells(r, 11).DisplayText), 2) & AddDelimiter()
+                        DD16 = FormatAmount27Q(Trim(sheet.Cells(r, 12).DisplayText), 2) & AddDelimiter()
+                        DD17 = FormatAmount27Q(Trim(sheet.Cells(r, 13).DisplayText), 2) & AddDelimiter()
                         DD18 = "" & AddDelimiter()
-                        DD19 = FormatNumber(Trim(sheet.Cells(r, 15).DisplayText), 2) & AddDelimiter()
+                        DD19 = FormatAmount27Q(Trim(sheet.Cells(r, 15).DisplayText), 2) & AddDelimiter()
                         DD20 = "" & AddDelimiter()
                         DD21 = "" & AddDelimiter()
-                        DD22 = FormatNumber(Trim(sheet.Cells(r, 5).DisplayText), 2) & AddDelimiter()
+                        DD22 = FormatAmount27Q(Trim(sheet.Cells(r, 5).DisplayText), 2) & AddDelimiter()
                         ' CDate reads the displayed date by the current culture. 5 April 2016
                         ' becomes "05042016".
                         DD23 = xplace(xplace(xplace(CDate(sheet.Cells(r, 6).DisplayText).ToString("ddMMyyyy"), "/", ""), "\", ""), "-", "") & AddDelimiter()
                         DD24 = xplace(xplace(xplace(CDate(sheet.Cells(r, 14).DisplayText).ToString("ddMMyyyy"), "/", ""), "\", ""), "-", "") & AddDelimiter()
                         DD25 = "" & AddDelimiter()
-                        DD26 = FormatNumber(Trim(sheet.Cells(r, 8).DisplayText), 4) & AddDelimiter()
+                        DD26 = FormatAmount27Q(Trim(sheet.Cells(r, 8).DisplayText), 4) & AddDelimiter()
                         DD27 = DBNullToStr(sheet.Cells(r, 9).DisplayText) & AddDelimiter()
                         ' Years up to 2012 carry column 7 here. From 2013 this field is empty and
                         ' fields 33–38 take the section, remittance and country data instead.
@@ -212,6 +212,11 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
         End Try
+    End Function
+
+    Private Function FormatAmount27Q(ByVal sText As String, ByVal iDigits As Integer) As String
+        If sText = "" Then sText = "0"
+        Return FormatNumber(sText, iDigits, GroupDigits:=TriState.False)
     End Function
 #End Region
 
