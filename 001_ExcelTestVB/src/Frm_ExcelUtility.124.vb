@@ -313,6 +313,11 @@ Partial Public Class Frm_ExcelUtility
 
                             End If
 
+                        Else
+                            DD39 = AddDelimiter() & ""
+                            DD40 = AddDelimiter() & ""
+                            DD41 = AddDelimiter() & ""
+                            DD42 = AddDelimiter() & ""
                         End If
 
                         ' Tabs and line breaks are stripped from the whole line so that cell text
