@@ -31,7 +31,7 @@ Partial Public Class Frm_ExcelUtility
 
             fs094 = New Scripting.FileSystemObject
             ' Rows 0 and 1 are headings; data starts at row 2.
-            For r = 2 To sheet.GetDataRange().BottomRowIndex - 1
+            For r = 2 To sheet.GetDataRange().BottomRowIndex
                 ' isNilChallan persists across calls, so nil rows are collected only by the first
                 ' call that finds one. Later calls skip them, while bNilChallanExecuting lets the
                 ' collecting call keep going.
