@@ -8,7 +8,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Builds the deductee lines for voucher iChallanSeqNo from the sheet rows. Zero-deduction rows
     ''' are stored in aNilChallan instead of being returned.
     ''' </summary>
-    Private Function setNILDeducteeInfo(iChallanSeqNo As Integer, BH3 As String, LineCount As Integer, Optional CD4 As String = "", Optional bAbondon As Boolean = False, Optional NilChallan As Boolean = False) As String
+    Private Function setNILDeducteeInfo(iChallanSeqNo As Integer, BH3 As String, LineCount As Integer, Optional CD4 As String = "", Optional ByRef bAbondon As Boolean = False, Optional NilChallan As Boolean = False) As String
         Try
             Dim iCD4 As Integer
             Dim iLine As Integer
