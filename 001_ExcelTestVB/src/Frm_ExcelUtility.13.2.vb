@@ -144,6 +144,7 @@ Partial Public Class Frm_ExcelUtility
         workbook = SpreadsheetControl1.Document
         sheet = workbook.Worksheets("Collectee Details")
         workbook.BeginUpdate()
+        Try
         With sheet
             For i = 0 To partyCounter - 1
                 ' Before 2013 every row gets section 206C, whatever SectionDetail holds.
@@ -240,7 +241,9 @@ Partial Public Class Frm_ExcelUtility
                 r += 1
             Next
         End With
-        workbook.EndUpdate()
+        Finally
+            workbook.EndUpdate()
+        End Try
 
     End Sub
 End Class
