@@ -103,8 +103,8 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Dim ChallanFileName As String
     ''' <summary>
-    ''' The return text file passed to the validator. FVUtilityValidate overwrites it with the
-    ''' consolidated file when it has to prompt for one.
+    ''' The return text file passed to the validator. FVUtilityValidate keeps a prompted
+    ''' consolidated file in SaveConsilidat.
     ''' </summary>
     Dim SaveFileName As String
     ''' <summary>
@@ -215,14 +215,14 @@ Partial Public Class Frm_ExcelUtility
                     dg.Title = "Select Consolidated TDS/FVU File"
                     dg.FileName = ""
                     dg.Filter = "TDS File|*.TDS| FVU File|*.FVU"
-                    SaveFileName = ""
+                    SaveConsilidat = ""
                     If dg.ShowDialog() = DialogResult.OK Then
-                        ' The chosen consolidated path replaces SaveFileName and is written to the
+                        ' The chosen consolidated path is kept in SaveConsilidat and is written to the
                         ' sheet: for 24Q at row index 23, column index 4, and for other forms at
                         ' row index 15, column index 5.
-                        SaveFileName = dg.FileName
+                        SaveConsilidat = dg.FileName
                     End If
-                    If Len(SaveFileName) <= 0 Then
+                    If Len(SaveConsilidat) <= 0 Then
                         MsgBox("Please Select Consolidated File Name")
                         Exit Sub
                     End If
@@ -231,9 +231,9 @@ Partial Public Class Frm_ExcelUtility
                     ' update.
                     .BeginUpdate()
                     If FormName = "24Q" Then
-                        sheetDeductor.Cells(23, 4).SetValue(SaveFileName)
+                        sheetDeductor.Cells(23, 4).SetValue(SaveConsilidat)
                     Else
-                        sheetDeductor.Cells(15, 5).SetValue(SaveFileName)
+                        sheetDeductor.Cells(15, 5).SetValue(SaveConsilidat)
                     End If
                     .EndUpdate()
                 End If
@@ -274,7 +274,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Each pass looks for the validator window by its exact title, chosen by the same
                 ' year split as the jar. A handle that is found is shown, brought to the
                 ' foreground and ends the loop; otherwise the loop waits two seconds.
-                Do While Val(hWnd) > 0
+                Do Until Val(hWnd) > 0
                     If AccYear > 2009 Then
                         hWnd = FindWindow(vbNullString, "TDS/TCS File Validation Utility - Version 6.8")
                         If Val(hWnd) > 0 Then
@@ -363,7 +363,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 FVUPath1 = Strings.Replace(fPath, UCase("Settings"), "TDS_FVU_STANDALONE.jar")
-                TDSUtilityPath = Strings.Replace(fPath, "\Settings", "")
+                TDSUtilityPath = Strings.Replace(fPath, UCase("\Settings"), "")
             End If
 
             ' Stays "N" unless the challan check below finds no row flagged N or C.
