@@ -87,17 +87,17 @@ Partial Public Class Frm_ExcelUtility
                     aNilChallan(CInt(iNilChallan)).DD13 = xplace(xplace(xplace(Trim(qry), vbTab, ""), vbLf, ""), vbCr, "") & AddDelimiter()                      '/*Address */
 
                     ' FormatNumber with 2 decimals, a leading zero and no grouping turns "1500"
-                    ' into "1500.00" and ".5" into "0.50". A blank or text cell cannot convert
-                    ' here and throws, and the Catch at the end then ends the whole call.
-                    aNilChallan(CInt(iNilChallan)).DD14 = FormatNumber(Trim(sheet.Cells(r, 7).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()              '/* Total amount of Tax Deducted */
-                    aNilChallan(CInt(iNilChallan)).DD15 = FormatNumber(Trim(sheet.Cells(r, 8).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()              '/*amount of tax deposited from previous statement */
-                    aNilChallan(CInt(iNilChallan)).DD16 = FormatNumber(Trim(sheet.Cells(r, 9).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()            '/*amount of tax deposited(corre/
-                    aNilChallan(CInt(iNilChallan)).DD17 = FormatNumber(Trim(sheet.Cells(r, 10).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()         '/*amount of interset deducted under section 234-E */
+                    ' into "1500.00" and ".5" into "0.50". A blank cell gives "0.00". A
+                    ' text cell cannot convert here and throws, and the Catch at the end then ends the whole call.
+                    aNilChallan(CInt(iNilChallan)).DD14 = FormatNilAmount(sheet.Cells(r, 7).DisplayText) & AddDelimiter()              '/* Total amount of Tax Deducted */
+                    aNilChallan(CInt(iNilChallan)).DD15 = FormatNilAmount(sheet.Cells(r, 8).DisplayText) & AddDelimiter()              '/*amount of tax deposited from previous statement */
+                    aNilChallan(CInt(iNilChallan)).DD16 = FormatNilAmount(sheet.Cells(r, 9).DisplayText) & AddDelimiter()            '/*amount of tax deposited(corre/
+                    aNilChallan(CInt(iNilChallan)).DD17 = FormatNilAmount(sheet.Cells(r, 10).DisplayText) & AddDelimiter()         '/*amount of interset deducted under section 234-E */
                     aNilChallan(CInt(iNilChallan)).DD18 = "" & AddDelimiter()               ' /*Amount of fee deducted under section 234 when,*/
-                    aNilChallan(CInt(iNilChallan)).DD19 = FormatNumber(Trim(sheet.Cells(r, 12).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()       '/*total of late fee deducted */
+                    aNilChallan(CInt(iNilChallan)).DD19 = FormatNilAmount(sheet.Cells(r, 12).DisplayText) & AddDelimiter()       '/*total of late fee deducted */
                     aNilChallan(CInt(iNilChallan)).DD20 = "" & AddDelimiter()
                     aNilChallan(CInt(iNilChallan)).DD21 = "" & AddDelimiter()             '/*Remark*/
-                    aNilChallan(CInt(iNilChallan)).DD22 = FormatNumber(Trim(sheet.Cells(r, 6).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+                    aNilChallan(CInt(iNilChallan)).DD22 = FormatNilAmount(sheet.Cells(r, 6).DisplayText) & AddDelimiter()
                     Dim sNilDatetobank As String
                     ' CDate parses the text by the current culture before it is formatted as
                     ' ddMMyyyy, so 15 June 2014 becomes "15062014". Text that is not a date throws
@@ -364,6 +364,11 @@ Partial Public Class Frm_ExcelUtility
             ' reached.
             MsgBox(ex.Message.ToString)
         End Try
+    End Function
+
+    Private Function FormatNilAmount(ByVal sText As String) As String
+        If Trim(sText) = "" Then sText = "0"
+        Return FormatNumber(Trim(sText), 2, TriState.True, TriState.False, TriState.False)
     End Function
 
 End Class
