@@ -77,12 +77,12 @@ Partial Public Class Frm_ExcelUtility
                     aNilChallan(iNilChallan).DD13 = xplace(xplace(xplace(Trim(strDetail), vbTab, ""), vbLf, ""), vbCr, "") & AddDelimiter()
                     ' Two decimals, a leading zero, a plain minus sign for negatives and no digit
                     ' grouping. For example "1234.5" gives "1234.50" and ".5" gives "0.50".
-                    aNilChallan(iNilChallan).DD14 = FormatNumber(Trim(sheet.Cells(r, 7).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
-                    aNilChallan(iNilChallan).DD15 = FormatNumber(Trim(sheet.Cells(r, 8).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
-                    aNilChallan(iNilChallan).DD16 = FormatNumber(Trim(sheet.Cells(r, 9).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
-                    aNilChallan(iNilChallan).DD17 = FormatNumber(Trim(sheet.Cells(r, 10).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD14 = FormatNilAmount(sheet.Cells(r, 7).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD15 = FormatNilAmount(sheet.Cells(r, 8).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD16 = FormatNilAmount(sheet.Cells(r, 9).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD17 = FormatNilAmount(sheet.Cells(r, 10).DisplayText) & AddDelimiter()
                     aNilChallan(iNilChallan).DD18 = AddDelimiter()
-                    aNilChallan(iNilChallan).DD19 = FormatNumber(Trim(sheet.Cells(r, 12).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD19 = FormatNilAmount(sheet.Cells(r, 12).DisplayText) & AddDelimiter()
                     aNilChallan(iNilChallan).DD20 = AddDelimiter()
                     aNilChallan(iNilChallan).DD21 = AddDelimiter()
                     aNilChallan(iNilChallan).DD22 = FormatNumber(Trim(sheet.Cells(r, 6).DisplayText), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
@@ -215,7 +215,7 @@ Partial Public Class Frm_ExcelUtility
                         DD9 = AddDelimiter()     'LAST NAME
                         DD10 = Trim(sheet.Cells(r, 3).DisplayText) & AddDelimiter()   'PAN 
                         DD11 = AddDelimiter() 'PAN REF NO
-                        DD12 = AddZero(Trim(sheet.Cells(r, 3).DisplayText), 10) & AddDelimiter() 'REF NO. OR craeted for party
+                        If nQuarter <> "Q4" Then DD12 = AddZero(Trim(sheet.Cells(r, 3).DisplayText), 10) & AddDelimiter() 'REF NO. OR craeted for party
 
                         strTemp = xplace(Trim(CStr(sheet.Cells(r, 4).DisplayText)), vbTab, "")
                         strTemp = xplace(strTemp, vbLf, "")
@@ -240,10 +240,13 @@ Partial Public Class Frm_ExcelUtility
                         Dim dtTemp As String
                         dtTemp = CDate(sheet.Cells(r, 5).DisplayText).ToString("ddMMyyyy")
                         DD23 = xplace(xplace(xplace(dtTemp, "/", ""), "\", ""), "-", "") & AddDelimiter()
-                        ' Column 13 must hold a date here. A blank cell raises an error and the
-                        ' whole call ends in the Catch block.
-                        dtTemp = CDate(sheet.Cells(r, 13).DisplayText).ToString("ddMMyyyy")
-                        DD24 = xplace(xplace(xplace(dtTemp, "/", ""), "\", ""), "-", "") & AddDelimiter() 'ACT DT.
+                        ' Column 13 is optional here. A blank cell leaves the field empty.
+                        If (sheet.Cells(r, 13).DisplayText.ToString) <> "" Then
+                            dtTemp = CDate(sheet.Cells(r, 13).DisplayText).ToString("ddMMyyyy")
+                            DD24 = xplace(xplace(xplace(dtTemp, "/", ""), "\", ""), "-", "") & AddDelimiter() 'ACT DT.
+                        Else
+                            DD24 = AddDelimiter()   'ACT DT.
+                        End If
                         DD25 = AddDelimiter() 'ACT REF NO
                         DD26 = AddDelimiter() 'TRG Reference no. for quarterly update of PAN
                         DD27 = AddDelimiter() 'TVC
