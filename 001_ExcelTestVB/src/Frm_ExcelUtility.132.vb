@@ -83,7 +83,7 @@ Partial Public Class Frm_ExcelUtility
         ref = New CNetGet
 
 
-        If Not sUrl.ToLower.Contains("http://") Then
+        If Not sUrl.ToLower.Contains("http://") AndAlso Not sUrl.ToLower.Contains("https://") Then
             Try
                 File.Copy(sUrl, sFilePath, True)
             Catch ex As Exception
@@ -105,7 +105,7 @@ Partial Public Class Frm_ExcelUtility
             ' The proxy is set only when both host and port are present; otherwise any earlier
             ' proxy is cleared.
             If proxyString.Length > 0 And portIndex > 0 Then
-                CreateLog("Start", Me.Name, "proxy = " + proxyString.ToString + "\nport = " + portIndex.ToString + "\nUid = " + username + "\nPwd = ****")
+                CreateLog("Start", Me.Name, "proxy = " + proxyString.ToString + vbCrLf + "port = " + portIndex.ToString + vbCrLf + "Uid = " + username + vbCrLf + "Pwd = ****")
                 p.setProxy(proxyString, portIndex, username, password)
             Else
                 p.ResetProxy()
@@ -146,7 +146,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Each node is read in its own Try, so a missing node resets only that one value.
                 Try
                     xnode = doc.SelectSingleNode("root/name")
-                    name = xnode.InnerXml
+                    name = xnode.InnerText
                 Catch ex As Exception
                     name = ""
                 End Try
@@ -161,13 +161,13 @@ Partial Public Class Frm_ExcelUtility
 
                 Try
                     xnode = doc.SelectSingleNode("root/username")
-                    uname = xnode.InnerXml
+                    uname = xnode.InnerText
                 Catch ex As Exception
                     uname = ""
                 End Try
                 Try
                     xnode = doc.SelectSingleNode("root/password")
-                    pwd = xnode.InnerXml
+                    pwd = xnode.InnerText
                 Catch ex As Exception
                     pwd = ""
                 End Try
