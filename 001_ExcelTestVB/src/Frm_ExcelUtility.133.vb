@@ -21,6 +21,7 @@ Partial Public Class Frm_ExcelUtility
 	Inherits System.Windows.Forms.Form
 
 	Public Sub BtnVerify_Click(sender As Object, e As EventArgs) Handles VerifyDataToolStripMenuItem.Click, BtnVerifyData.Click
+		Dim updateSuspended As Boolean = False
 		Try
 
 			Dim fso = New FileSystemObject
@@ -153,6 +154,7 @@ Partial Public Class Frm_ExcelUtility
 				' BeginUpdate suspends redrawing while many ranges are formatted. It is paired
 				' with the EndUpdate before verification.
 				SpreadsheetControl1.BeginUpdate()
+				updateSuspended = True
 				workbook = SpreadsheetControl1.Document
 				If FormName = "27EQ" Then
 					sheetChallan = workbook.Worksheets("Challan Details")
@@ -385,6 +387,7 @@ Partial Public Class Frm_ExcelUtility
 				LVErrorList.Items.Clear()
 				CreateLog("Step 1", "Step 1", "Step 1 b")
 				SpreadsheetControl1.EndUpdate()
+				updateSuspended = False
 
 				VerifyData_Brasatia_ETDS()
 				FinishWaiting()
@@ -496,10 +499,13 @@ SKIP_VERIFY:
 
 		Catch ex As Exception
 
-			' Exceptions are only logged; the user sees no message.
+			' Exceptions are logged and shown to the user.
 			FinishWaiting()
+			If updateSuspended Then SpreadsheetControl1.EndUpdate() : updateSuspended = False
+			VerifySuccessfully = False
 
 			CreateLog(ex, Me.Name, "BtnVerifyData_Click")
+			MessageBox.Show(ex.Message, "Web-e-Tds", MessageBoxButtons.OK, MessageBoxIcon.Error)
 		End Try
 	End Sub
 
