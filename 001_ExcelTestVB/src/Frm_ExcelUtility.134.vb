@@ -109,12 +109,12 @@ Partial Public Class Frm_ExcelUtility
                 ofSelect2.Title = "Select Consolidated TDS/FVU File"
                 ofSelect2.FileName = ""
                 ofSelect2.Filter = "TDS File|*.TDS| FVU File|*.FVU"
-                SaveFileName = ""
+                SaveConsilidat = ""
                 If ofSelect2.ShowDialog = Windows.Forms.DialogResult.OK Then
-                    SaveFileName = ofSelect2.FileName
+                    SaveConsilidat = ofSelect2.FileName
                 End If
 
-                If Len(SaveFileName) > 0 Then
+                If Len(SaveConsilidat) > 0 Then
 
                 Else
                     MsgBox("Please Select Consolidated File Name")
@@ -127,9 +127,9 @@ Partial Public Class Frm_ExcelUtility
                 ' 24Q keeps the path in a different cell from the other forms. The same cells are
                 ' used in FVUtilityValidate1.
                 If FormName = "24Q" Then
-                    sheetDeductor.Cells(23, 4).SetValue(SaveFileName)
+                    sheetDeductor.Cells(23, 4).SetValue(SaveConsilidat)
                 Else
-                    sheetDeductor.Cells(15, 5).SetValue(SaveFileName)
+                    sheetDeductor.Cells(15, 5).SetValue(SaveConsilidat)
                 End If
                 curDocument.EndUpdate()
             End If
@@ -165,7 +165,7 @@ Partial Public Class Frm_ExcelUtility
 
             Threading.Thread.Sleep(GetDelayTimeFromFile())
             Try
-                Do While Val(pid) > 0
+                Do While Val(pid) = 0
                     If AccYear > 2009 Then
                         ' FindWindow matches the whole caption exactly, so this title must carry
                         ' the utility's exact version text.
@@ -259,7 +259,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 FVUPath1 = Replace(fPath, UCase("Settings"), "TDS_FVU_STANDALONE.jar")
-                TDSUtilityPath = Replace(fPath, "\Settings", "")
+                TDSUtilityPath = Replace(fPath, UCase("\Settings"), "")
             End If
 
 
