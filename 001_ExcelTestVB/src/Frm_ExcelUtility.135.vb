@@ -68,6 +68,7 @@ Partial Public Class Frm_ExcelUtility
 
                         ' B54:B57 are not touched in this layout, so they keep their previous lock
                         ' flags and colours.
+                        MdlMain.sheetDeductor.Protect("SHEET_PASSWORD_PLACEHOLDER", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
                         MdlMain.workbook.EndUpdate()
                     Else
                         MdlMain.workbook.BeginUpdate()
@@ -155,6 +156,7 @@ Partial Public Class Frm_ExcelUtility
                         MdlMain.sheetDeductor.Range("B45:B45").Protection.Locked = True
                         MdlMain.sheetDeductor.Range("B45:B45").FillColor = Color.Gray
 
+                        MdlMain.sheetDeductor.Protect("SHEET_PASSWORD_PLACEHOLDER", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
                         MdlMain.workbook.EndUpdate()
                     Else
                         MdlMain.workbook.BeginUpdate()
@@ -225,6 +227,7 @@ Partial Public Class Frm_ExcelUtility
                         MdlMain.sheetDeductor.Range("B45:B45").Protection.Locked = True
                         MdlMain.sheetDeductor.Range("B45:B45").FillColor = Color.Gray
 
+                        MdlMain.sheetDeductor.Protect("SHEET_PASSWORD_PLACEHOLDER", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
                         MdlMain.workbook.EndUpdate()
                     Else
                         MdlMain.workbook.BeginUpdate()
@@ -298,6 +301,7 @@ Partial Public Class Frm_ExcelUtility
                         MdlMain.sheetDeductor.Range("B45:B45").Protection.Locked = True
                         MdlMain.sheetDeductor.Range("B45:B45").FillColor = Color.Gray
 
+                        MdlMain.sheetDeductor.Protect("SHEET_PASSWORD_PLACEHOLDER", WorksheetProtectionPermissions.Objects Or WorksheetProtectionPermissions.Scenarios)
                         MdlMain.workbook.EndUpdate()
                     Else
                         MdlMain.workbook.BeginUpdate()
