@@ -100,6 +100,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Range("B54:B57").Protection.Locked = True
                         sheetDeductor.Range("B54:B57").FillColor = Color.White
 
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default - WorksheetProtectionPermissions.FormatCells)
                         workbook.EndUpdate()
                     End If
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
