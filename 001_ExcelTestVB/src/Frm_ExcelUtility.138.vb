@@ -23,6 +23,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetChallan = workbook.Worksheets("Challan Details")
 
                         workbook.BeginUpdate()
+                        Try
                         With sheetChallan
                             ' For a multi-cell selection, only the top row decides the action.
                             If .Cells(sr.TopRowIndex, 25).DisplayText = "" Then
@@ -48,7 +49,9 @@ Partial Public Class Frm_ExcelUtility
                                 .Cells(3, 30).SetValue("Modify")
                             End If
                         End With
+                        Finally
                         workbook.EndUpdate()
+                        End Try
                     End If
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Then
                     Dim sr As Range = sheet.SelectedCell
@@ -198,9 +201,8 @@ Partial Public Class Frm_ExcelUtility
 
                         workbook.BeginUpdate()
                         With sheetChallan
-                            ' Add is decided by column 31, but Modify requires column 28 to be
-                            ' filled. When 31 is filled and 28 is empty, row 3 keeps whatever
-                            ' value it already held.
+                            ' Add is decided by column 31, and Modify is offered when column 31
+                            ' is filled.
                             If .Cells(sr.TopRowIndex, 31).DisplayText = "" Then
                                 Dim Deductor_Nature As String = sheetDeductor.Cells(15, 1).DisplayText
 
@@ -210,7 +212,7 @@ Partial Public Class Frm_ExcelUtility
                                 Else
                                     .Cells(3, 30).SetValue("")
                                 End If
-                            ElseIf .Cells(sr.TopRowIndex, 28).DisplayText <> "" Then
+                            ElseIf .Cells(sr.TopRowIndex, 31).DisplayText <> "" Then
                                 .Cells(3, 30).SetValue("Modify")
                             End If
                         End With
@@ -253,6 +255,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.DataValidations.Add(sheet(rowm), DataValidationType.List, "YES,NO")
                     End If
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Then
+                    sheet = workbook.Worksheets("Deductee Details")
                     Dim sr As Range = sheet.SelectedCell
 
                     Dim curcell As DevExpress.Spreadsheet.Cell = SpreadsheetControl1.ActiveCell
@@ -325,6 +328,7 @@ Partial Public Class Frm_ExcelUtility
                     workbook.EndUpdate()
 
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "New Deductee Details" Then
+                    sheet = workbook.Worksheets("New Deductee Details")
                     Dim sr As Range = sheet.SelectedCell
                     Dim c As Integer = SpreadsheetControl1.ActiveCell.ColumnIndex
 
@@ -352,7 +356,7 @@ Partial Public Class Frm_ExcelUtility
                         Dim rng As Range = sheet.Range(rowm)
                         Dim sec_code As String = ""
 
-                        Dim s() As Integer = {
+                        Dim s() As String = {
                             "1040", "1041", "1042", "1043", "1044", "1045", "1046", "1048", "1049", "1050", "1051", "1052", "1053", "1054", "1055", "1056", "1057"}
                         ' A blank section leaves the AT cell without any list from this code.
                         If sec.Trim <> "" Then
@@ -433,6 +437,7 @@ Partial Public Class Frm_ExcelUtility
                     End With
                     workbook.EndUpdate()
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Collectee Details" Then
+                    sheet = workbook.Worksheets("Collectee Details")
                     Dim sr As Range = sheet.SelectedCell
 
                     workbook = SpreadsheetControl1.Document
