@@ -74,11 +74,11 @@ Partial Public Class Frm_ExcelUtility
                     .Cells(24, iCouter).SetValue(Deductordetails.RespPIN) 'BD>Pin Code
                     .Cells(25, iCouter).SetValue(Deductordetails.RespSTD) 'BDT>T3
                     .Cells(25, 2).SetValue(Deductordetails.RespTelephone1) 'BDT> by default 
-                    ' Order matters here. The write two lines below puts RespTelephone into this
-                    ' same cell, so row 26 column B ends holding RespTelephone, not MobileNo.
-                    .Cells(26, iCouter).SetValue(Deductordetails.MobileNo) 'BDT>
+                    ' Order matters here. MobileNo is written after RespTelephone goes into this
+                    ' same cell, so row 26 column B ends holding MobileNo.
                     .Cells(26, 2).SetValue(Deductordetails.RespTelephone) 'BDT> by default 
                     .Cells(26, 1).SetValue(Deductordetails.RespTelephone) 'BDT> by default 
+                    .Cells(26, iCouter).SetValue(Deductordetails.MobileNo) 'BDT>
                     .Cells(27, iCouter).SetValue(Deductordetails.RespEmail) 'BDE>
                     .Cells(31, iCouter).SetValue(Deductordetails.Period) 'BDR>
                     ' Turns a six-character year pair into a span, for example "202526" becomes
@@ -194,7 +194,7 @@ Partial Public Class Frm_ExcelUtility
                     .Cells(24, iCouter).SetValue(Deductordetails.RespPIN) 'BD>Pin Code
                     .Cells(25, iCouter).SetValue(Deductordetails.RespSTD) 'BDT>T3
                     ' The next line writes MobileNo to this same cell, so in this form row 26
-                    ' column B ends holding MobileNo. This is the opposite of the 24Q branch.
+                    ' column B ends holding MobileNo, as in the 24Q branch.
                     .Cells(26, iCouter).SetValue(Deductordetails.RespTelephone) 'BDT> by default 
                     .Cells(26, iCouter).SetValue(Deductordetails.MobileNo) 'BDT>
                     .Cells(27, iCouter).SetValue(Deductordetails.RespEmail) 'BDE>
