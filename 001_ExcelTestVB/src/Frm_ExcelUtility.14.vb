@@ -130,6 +130,7 @@ Partial Public Class Frm_ExcelUtility
                         ' without TAN" branch never touches those cells.
                         sheetDeductor.Range.Item("B54:B57").Protection.Locked = True
                         sheetDeductor.Range.Item("B54:B57").FillColor = Color.White
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                         ' Ends the batched update so the control applies the whole reset at once.
                         workbook.EndUpdate()
                     End If
