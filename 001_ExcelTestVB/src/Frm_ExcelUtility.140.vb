@@ -27,12 +27,12 @@ Partial Public Class Frm_ExcelUtility
                 End If
             Else
                 If workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
-                    ' BottomRowIndex is zero-based, but lastrow1 is used unchanged as the end row
+                    ' BottomRowIndex is zero-based, so lastrow1 adds 1 to give the end row
                     ' number in the range addresses below.
                     Dim lastrow As Integer = sheetChallan.GetDataRange.BottomRowIndex
                     Dim lastrow1 As Integer = 0
                     Dim ord As Integer = 0
-                    lastrow1 = lastrow
+                    lastrow1 = lastrow + 1
 
                     ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                     ' Challan sheets start data one row lower than the other sheets, so Tab never
@@ -67,7 +67,7 @@ Partial Public Class Frm_ExcelUtility
                         Dim lastrow As Integer = sheet.GetDataRange.BottomRowIndex
                         Dim lastrow1 As Integer = 0
                         Dim ord As Integer = 0
-                        lastrow1 = lastrow
+                        lastrow1 = lastrow + 1
 
                         ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                         If ord < 3 Then
@@ -243,13 +243,14 @@ Partial Public Class Frm_ExcelUtility
                 If ord < 3 Then
                     ord = 3
                 End If
-                ' Same gate as 26Q. Under it, every key other than Tab is swallowed.
+                ' Same gate as 26Q. Under it, a key other than Tab is swallowed only when AB of the
+                ' active row is also empty.
                 If sheet.Cells(ord, 27).DisplayText = "" Then
                     If e.KeyChar = Convert.ToChar(9) Then  'Checks whether entered key is TAB.
                         SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Range.Item("AB" & ord)
                         SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
                     Else
-                        If sheet.Cells(ord, 27).DisplayText = "" Then
+                        If sheet.Cells(ord, 27).DisplayText = "" And sheet.Cells(ord - 1, 27).DisplayText = "" Then
                             e.KeyChar = Convert.ToChar(0)
                         Else
                             workbook.BeginUpdate()
@@ -418,10 +419,9 @@ Partial Public Class Frm_ExcelUtility
                         End If
                         workbook.EndUpdate()
                     ElseIf msgc = "Modify" And msgc1 = "M" Then
-                        ' ord2 is used directly as a one-based row number, so this targets column
-                        ' U of the row above the active one. For example, an active cell on row 10
-                        ' gives U9.
-                        rowno1 = ord2
+                        ' ord2 plus 1 is the one-based row number, so this targets column U of
+                        ' the active row. For example, an active cell on row 10 gives U10.
+                        rowno1 = ord2 + 1
                         cellloc = "U" & rowno1 & ":U" & rowno1
                         workbook.BeginUpdate()
                         If sheetChallan.IsProtected = True Then
