@@ -23,6 +23,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub Frm_ExcelUtility_KeyUp(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         workbook = SpreadsheetControl1.Document
         CreateLog("Step -1 -Start", "Frm_ExcelUtility_KeyUp", "Revise26QNew")
+        Dim batchOpen As Boolean = False
         Try
             If (e.KeyCode = Keys.F2) Then
                 If workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
@@ -114,6 +115,7 @@ Partial Public Class Frm_ExcelUtility
                     ' The header filter row is row 3 for this form and row 2 for the others.
                     Dim r As Range = sheet.Range("A3:P3")
                     workbook.BeginUpdate()
+                    batchOpen = True
                     ' Zero-based bottom index plus 100, so the format also covers 100 spare rows.
                     ' For example, data ending at index 49 gives "L3:L150" below.
                     Dim lastRow As Integer = sheet.GetDataRange().BottomRowIndex + 100
@@ -178,6 +180,7 @@ Partial Public Class Frm_ExcelUtility
                         Next c
 
                         ' Closes the batch opened by BeginUpdate above.
+                        batchOpen = False
                         workbook.EndUpdate()
                         MsgBox("Successfully Modifed")
                     End If
@@ -187,6 +190,7 @@ Partial Public Class Frm_ExcelUtility
                     sheet.AutoFilter.Disable()
                     Dim r As Range = sheet.Range("A2:U2")
                     workbook.BeginUpdate()
+                    batchOpen = True
                     Dim lastRow As Integer = sheet.GetDataRange().BottomRowIndex + 100
                     sheet.AutoFilter.Apply(r)
                     If workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Then
@@ -234,6 +238,7 @@ Partial Public Class Frm_ExcelUtility
                             End If
                         Next c
 
+                        batchOpen = False
                         workbook.EndUpdate()
                         MsgBox("Successfully Modifed")
                     End If
@@ -259,6 +264,7 @@ Partial Public Class Frm_ExcelUtility
                     ' Here the batch update starts only after the filter, selection and scroll are
                     ' done.
                     workbook.BeginUpdate()
+                    batchOpen = True
                     Dim searchText As String
                     Dim Rowno As Integer
                     Rowno = 0
@@ -285,6 +291,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Cells(c.RowIndex, 27).SetValue("Modify")
                         End If
                     Next c
+                    batchOpen = False
                     workbook.EndUpdate()
                     MsgBox("Successfully Modifed")
 
@@ -294,6 +301,7 @@ Partial Public Class Frm_ExcelUtility
                     sheet.AutoFilter.Disable()
                     Dim r As Range = sheet.Range("A2:U2")
                     workbook.BeginUpdate()
+                    batchOpen = True
                     Dim lastRow As Integer = sheet.GetDataRange().BottomRowIndex + 100
                     sheet.Range("T2:T" & lastRow + 1).NumberFormat = "#####"
                     sheet.AutoFilter.Apply(r)
@@ -322,10 +330,10 @@ Partial Public Class Frm_ExcelUtility
 
                         ' Find all cells containing the challan serial number.
                         Dim foundCells As IEnumerable(Of Cell) = sheet.Search(searchText, options)
-                        ' Unlike the other forms, found rows are not checked against column T. Any
-                        ' cell whose whole value equals the number puts its row in scope.
+                        ' Only rows whose challan cell in column T shows the same text are zeroed.
                         For Each c In foundCells
                             Rowno = c.RowIndex
+                            If sheet.Cells(Rowno, 19).DisplayText.Trim = Val(ChallanNo).ToString Then
                             sheet.Cells(Rowno, 5).SetValue("0.00")
                             sheet.Cells(Rowno, 6).SetValue("0.00")
                             sheet.Cells(Rowno, 9).SetValue("0.00")
@@ -340,9 +348,14 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range("AI" & Rowno + 1 & ":" & "AS" & Rowno + 1).FillColor = Color.Yellow
                             ' Column 28 is AC, which flags the row as modified.
                             sheet.Cells(Rowno, 28).SetValue("Modify")
+                            End If
                         Next c
+                        batchOpen = False
                         workbook.EndUpdate()
                         MsgBox("Successfully Modifed")
+                    Else
+                        batchOpen = False
+                        workbook.EndUpdate()
                     End If
                 End If
             ElseIf (e.KeyCode = Keys.F9) Then
@@ -359,8 +372,8 @@ Partial Public Class Frm_ExcelUtility
                         ' Only the first row of each challan number is kept. For example, rows 3,
                         ' 4 and 5 holding 1, 1 and 2 give {3:1, 5:2}.
                         If ChallanNoList.ContainsValue(CInt(sheetChallan.Cells(j, 0).DisplayText)) = False Then
-                            ' A non-numeric cell makes CInt throw. The empty Catch then ends the
-                            ' handler before the import runs.
+                            ' A non-numeric cell makes CInt throw. The Catch then reports it and
+                            ' the handler ends before the import runs.
                             ChallanNoList.Add(j, CInt(sheetChallan.Cells(j, 0).DisplayText))
                         End If
                     End If
@@ -368,9 +381,14 @@ Partial Public Class Frm_ExcelUtility
                 ' The import starts only after ChallanNoList is rebuilt.
                 ImportDeducteeTemplate()
             End If
-            ' The end log line is written only when nothing threw, because the Catch is empty.
+            ' The end log line is written only when nothing threw.
             CreateLog("Step -1 -End", "Frm_ExcelUtility_KeyUp", "Revise26QNew")
         Catch ex As Exception
+            If batchOpen Then
+                batchOpen = False
+                workbook.EndUpdate()
+            End If
+            MsgBox(ex.Message)
         End Try
     End Sub
 End Class
