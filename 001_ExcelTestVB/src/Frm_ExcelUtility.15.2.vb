@@ -64,7 +64,7 @@ Partial Public Class Frm_ExcelUtility
                 SearchDeducteebyFilter(cboChallanNo.Text.Substring(0, Len(cboChallanNo.Text)), "CHALLANNO")
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub 'Search Text Box
     Private Sub txtPAN_EditValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtPAN.TextChanged
