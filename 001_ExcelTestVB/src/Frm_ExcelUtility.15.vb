@@ -36,6 +36,7 @@ Partial Class Frm_ExcelUtility
                         workbook = SpreadsheetControl1.Document
                         sheetChallan = workbook.Worksheets("Challan Details")
                         workbook.BeginUpdate()
+                        Try
                         With sheetChallan
                             ' Column index 25 of the selected row decides the choice: blank means
                             ' a new challan row and any text means an existing one. The result
@@ -61,7 +62,9 @@ Partial Class Frm_ExcelUtility
                                 .Cells(3, 30).SetValue("Modify")
                             End If
                         End With
-                        workbook.EndUpdate()
+                        Finally
+                            workbook.EndUpdate()
+                        End Try
                     End If
 
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Then
@@ -202,8 +205,7 @@ Partial Class Frm_ExcelUtility
 
 
                 ' The 26Q Challan branch uses the same trigger column as 24Q. A blank column index
-                ' 31 leads to the year-gated Add, but the Modify test reads column index 28, so a
-                ' row with text in 31 and a blank 28 leaves the choice cell unchanged.
+                ' 31 leads to the year-gated Add, and text in column index 31 leads to Modify.
                 If workbook.Worksheets.ActiveWorksheet.Name = "Challan Details" Then
 
                     Dim selectedRangeSalary As Range = sheetChallan.SelectedCell
@@ -224,7 +226,7 @@ Partial Class Frm_ExcelUtility
                                     .Cells(3, 30).SetValue("")
                                 End If
 
-                            ElseIf .Cells(selectedRangeSalary.TopRowIndex, 28).DisplayText <> "" Then
+                            ElseIf .Cells(selectedRangeSalary.TopRowIndex, 31).DisplayText <> "" Then
                                 .Cells(3, 30).SetValue("Modify")
                             End If
                         End With
@@ -264,7 +266,7 @@ Partial Class Frm_ExcelUtility
                         sheet.DataValidations.Add(sheet(ROw), DataValidationType.List, "YES,NO")
                     End If
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Deductee Details" Then
-                    Dim selectedRangeDeductee As Range = sheet.SelectedCell
+                    Dim selectedRangeDeductee As Range = workbook.Worksheets("Deductee Details").SelectedCell
                     Dim data As Cell = SpreadsheetControl1.ActiveCell
                     Dim ColumnNo As Integer = data.ColumnIndex
                     ' For 26Q Deductee Details, column index 27 is the trigger. The indicator is
@@ -316,7 +318,7 @@ Partial Class Frm_ExcelUtility
 
                     ' The 27Q Deductee Details branch also runs for any column and writes its
                     ' choices to column index 41.
-                    Dim selectedRangeDeductee As Range = sheet.SelectedCell
+                    Dim selectedRangeDeductee As Range = workbook.Worksheets("Deductee Details").SelectedCell
                     workbook = SpreadsheetControl1.Document
                     sheet = workbook.Worksheets("Deductee Details")
                     workbook.BeginUpdate()
@@ -334,7 +336,7 @@ Partial Class Frm_ExcelUtility
 
                     ' For 27Q New Deductee Details, the AD validation is refreshed on every
                     ' selection, and the column-specific lists below are added on top of it.
-                    Dim selectedRangeDeductee As Range = sheet.SelectedCell
+                    Dim selectedRangeDeductee As Range = workbook.Worksheets("New Deductee Details").SelectedCell
                     Dim data As Cell
                     data = SpreadsheetControl1.ActiveCell
                     Dim ColumnNo As Integer = data.ColumnIndex
@@ -467,8 +469,8 @@ Partial Class Frm_ExcelUtility
                 ElseIf workbook.Worksheets.ActiveWorksheet.Name = "Collectee Details" Then
 
                     ' Collectee Details writes its choices to row indexes 2 and 3 of column index
-                    ' 37. The selection is read from sheet before that field is reassigned.
-                    Dim selectedRangeDeductee As Range = sheet.SelectedCell
+                    ' 37. The selection is read from this sheet itself.
+                    Dim selectedRangeDeductee As Range = workbook.Worksheets("Collectee Details").SelectedCell
                     workbook = SpreadsheetControl1.Document
                     sheet = workbook.Worksheets("Collectee Details")
                     workbook.BeginUpdate()
