@@ -25,6 +25,8 @@ Partial Public Class Frm_ExcelUtility
             If FormName = "24Q" Then
                 If Not File.Exists(Application.StartupPath & "\ReviseAddedDeducteeTemplate.xlsm") Then
                     MsgBox("ReviseAddedDeducteeTemplate.xlsm Does Not Exists", vbInformation)
+                    cApp.Quit()
+                    FinalReleaseComObject(cApp)
                     Exit Sub
                 End If
                 ' The existence check uses StartupPath but the open uses the assembly directory.
@@ -33,7 +35,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim csavefiledilog As New SaveFileDialog()
                 csavefiledilog.FileName = "Template Deductee Revise24QNew " & Format(Now, "dd MMM yyyy hh mm ss")
                 csavefiledilog.Filter = "Excel Files |*.xlsm"
-                csavefiledilog.ShowDialog()
+                If csavefiledilog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then csavefiledilog.FileName = ""
                 ' The sheet index depends on the form: 4 for 24Q, 3 for 27Q, 2 for 27EQ. The
                 ' chosen sheet is made visible before sheet 1 is hidden, because Excel will not
                 ' hide a workbook's last visible sheet.
@@ -50,8 +52,10 @@ Partial Public Class Frm_ExcelUtility
                     cWork.SaveAs(csavefiledilog.FileName)
                     cWork.Application.DisplayAlerts = True
 
+                    MsgBox("Exported Successfully")
                 End If
-                MsgBox("Exported Successfully")
+                cWork.Close(False)
+                cApp.Quit()
                 ' A collection runs before the release so that leftover interop wrappers are
                 ' finalized and Excel can exit.
                 GC.Collect()
@@ -69,18 +73,20 @@ Partial Public Class Frm_ExcelUtility
                 Dim csavefiledilog As New SaveFileDialog()
                 csavefiledilog.FileName = "Template Deductee Revise26QNew " & Format(Now, "dd MMM yyyy hh mm ss")
                 csavefiledilog.Filter = "Excel Files |*.xlsm"
-                csavefiledilog.ShowDialog()
+                If csavefiledilog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then csavefiledilog.FileName = ""
                 CreateLog("Step 3", "Frm_ExcelUtility", "btnExportTemplate_Click")
                 If Trim(csavefiledilog.FileName) <> "" Then
 
                     ' For 26Q the template is copied byte for byte, with no sheet renamed or
                     ' hidden.
                     FileSystem.FileCopy(Application.StartupPath & "\ReviseAddedDeducteeTemplate.xlsm", csavefiledilog.FileName)
+                    MsgBox("Exported Successfully")
                 End If
                 CreateLog("Step 7", "Frm_ExcelUtility", "btnExportTemplate_Click")
-                MsgBox("Exported Successfully")
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
+                cApp.Quit()
+                FinalReleaseComObject(cApp)
             ElseIf FormName = "27Q" Then
                 If Not File.Exists(Application.StartupPath & "\ReviseAddedDeducteeTemplate.xlsm") Then
                     MsgBox("ReviseAddedDeducteeTemplate.xlsm Does Not Exists", vbInformation)
@@ -90,7 +96,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim csavefiledilog As New SaveFileDialog()
                 csavefiledilog.FileName = "Template Deductee Revise27QNew " & Format(Now, "dd MMM yyyy hh mm ss")
                 csavefiledilog.Filter = "Excel Files |*.xlsm"
-                csavefiledilog.ShowDialog()
+                If csavefiledilog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then csavefiledilog.FileName = ""
                 cSheet = cWork.Sheets(3)
                 cSheet.Name = "Deductee Details 27Q"
                 cSheet.Activate()
@@ -100,8 +106,10 @@ Partial Public Class Frm_ExcelUtility
                     cWork.Application.DisplayAlerts = False
                     cWork.SaveAs(csavefiledilog.FileName)
                     cWork.Application.DisplayAlerts = True
+                    MsgBox("Exported Successfully")
                 End If
-                MsgBox("Exported Successfully")
+                cWork.Close(False)
+                cApp.Quit()
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 FinalReleaseComObject(cWork)
@@ -115,7 +123,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim csavefiledilog As New SaveFileDialog()
                 csavefiledilog.FileName = "Template Collectee Revise27EQNew " & Format(Now, "dd MMM yyyy hh mm ss")
                 csavefiledilog.Filter = "Excel Files |*.xlsm"
-                csavefiledilog.ShowDialog()
+                If csavefiledilog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then csavefiledilog.FileName = ""
                 cSheet = cWork.Sheets(2)
                 cSheet.Name = "Collectee Details"
                 cSheet.Activate()
@@ -123,8 +131,10 @@ Partial Public Class Frm_ExcelUtility
                 cWork.Sheets(1).Visible = Microsoft.Office.Interop.Excel.XlSheetVisibility.xlSheetHidden
                 If Trim(csavefiledilog.FileName) <> "" Then
                     cWork.SaveAs(csavefiledilog.FileName)
+                    MsgBox("Exported Successfully")
                 End If
-                MsgBox("Exported Successfully")
+                cWork.Close(False)
+                cApp.Quit()
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 FinalReleaseComObject(cWork)
@@ -139,7 +149,7 @@ Partial Public Class Frm_ExcelUtility
             Dim csavefiledilog As New SaveFileDialog()
             csavefiledilog.FileName = "Template Salary Revise24QNew " & Format(Now, "dd MMM yyyy hh mm ss")
             csavefiledilog.Filter = "Excel Files |*.xlsm"
-            csavefiledilog.ShowDialog()
+            If csavefiledilog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then csavefiledilog.FileName = ""
             'Year Checking 
             If CDbl(sheetDeductor.Cells(30, 1).DisplayText.Substring(0, 4)) >= 2018 Then
                 ' The year is the first four characters of the deductor sheet's row 30, column 1
@@ -178,8 +188,10 @@ Partial Public Class Frm_ExcelUtility
             End If
             If Trim(csavefiledilog.FileName) <> "" Then
                 cWork.SaveAs(csavefiledilog.FileName)
+                MsgBox("Exported Successfully")
             End If
-            MsgBox("Exported Successfully")
+            cWork.Close(False)
+            cApp.Quit()
             GC.Collect()
             GC.WaitForPendingFinalizers()
             ' Only the salary path releases the sheet reference.
