@@ -25,6 +25,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function GetChallanBalanceAmount(ChallanNo As Integer) As Double
         'This is Used in FVU Check
+        Dim Updating As Boolean = False
         Try
             '===============================================================
             Dim DeducteeAmount As Double = 0
@@ -37,6 +38,7 @@ Partial Public Class Frm_ExcelUtility
                 sheet.GetDataRange()
                 Dim rng As DevExpress.Spreadsheet.Range = sheet.GetDataRange()
                 workbook.BeginUpdate()
+                Updating = True
                 Dim Last_Row As Integer = rng.BottomRowIndex
                 ' Data rows start at the third row. The scan stops at the first row with columns
                 ' A, C and E all blank, so rows below a gap are never counted.
@@ -51,9 +53,9 @@ Partial Public Class Frm_ExcelUtility
                                 DeducteeAmount = DeducteeAmount + Val(sheet.Cells(r, 12).DisplayText.ToString)
                             End If
                         Else
-                            ' CInt throws on a blank or non-numeric challan cell, which ends the
-                            ' whole calculation with a result of 0.
-                            If CInt(sheet.Cells(r, 18).DisplayText.ToString) = ChallanNo Then
+                            ' Val turns non-numeric text into 0, so a blank challan cell cannot
+                            ' match a real challan number.
+                            If Val(sheet.Cells(r, 18).DisplayText.ToString) = Val(ChallanNo) Then
                                 DeducteeAmount = DeducteeAmount + Val(sheet.Cells(r, 15).DisplayText.ToString)
                             End If
                         End If
@@ -86,6 +88,7 @@ Partial Public Class Frm_ExcelUtility
                     End If
                 Next
                 workbook.EndUpdate()
+                Updating = False
                 '==========================================================================================
             ElseIf FormName = "27EQ" Then
                 '================================= Challan Amount Calculation ============================================
@@ -95,6 +98,7 @@ Partial Public Class Frm_ExcelUtility
                 sheet.GetDataRange()
                 Dim rng As DevExpress.Spreadsheet.Range = sheet.GetDataRange()
                 workbook.BeginUpdate()
+                Updating = True
                 Dim Last_Row As Integer = rng.BottomRowIndex
                 For r = 2 To Last_Row
                     If Trim(sheet.Cells(r, 0).DisplayText.ToString) = "" And Trim(sheet.Cells(r, 4).DisplayText.ToString) = "" And Trim(sheet.Cells(r, 2).DisplayText.ToString) = "" Then
@@ -121,6 +125,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
 
                 workbook.EndUpdate()
+                Updating = False
             End If
 
             ' For example, a challan of 5000 against 4200 booked returns 800, and against 5200
@@ -131,6 +136,7 @@ Partial Public Class Frm_ExcelUtility
                 Return 0
             End If
         Catch ex As Exception
+            If Updating Then workbook.EndUpdate()
         End Try
     End Function
 
