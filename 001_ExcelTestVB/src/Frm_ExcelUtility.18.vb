@@ -109,6 +109,7 @@ Partial Public Class Frm_ExcelUtility
                                 ' NewDate is the last day of the financial year that starts in
                                 ' AccYear. AccYear 2009 gives NewYear 2010 and "31/03/2010". It is
                                 ' built only when column 14 holds a date.
+                                NewDate = ""
                                 If DBNullToStr(Tmpsheet.Cells(r, 14).DisplayText) <> "" Then
                                     NewYear = Val(AccYear) + 1
                                     NewDate = "31/03/" & NewYear
@@ -877,6 +878,7 @@ Partial Public Class Frm_ExcelUtility
 
                             Case 7
 
+                                NewDate = ""
                                 If DBNullToStr(Tmpsheet.Cells(r, 14).DisplayText) <> "" Then
                                     NewYear = Val(AccYear) + 1
                                     NewDate = "31/03/" & NewYear
@@ -1140,7 +1142,7 @@ Partial Public Class Frm_ExcelUtility
                                                 If Trim(CT_Of_Goods) = UCase("FEES FOR TECHNICAL SERVICES/ FEES FOR INCLUDED SERVICES") Or Trim(CT_Of_Goods) = UCase("LONG TERM CAPITAL GAINS") Or Trim(CT_Of_Goods) = UCase("SHORT TERM CAPITAL GAINS") Or Trim(CT_Of_Goods) = UCase("INTEREST PAYMENT") Or Trim(CT_Of_Goods) = "ROYALTY" Then
 
                                                     If UCase(Trim(allpancondition)) = "PANNOTAVBL" Or UCase(Trim(allpancondition)) = "PANINVALID" Or UCase(Trim(allpancondition)) = "PANAPPLIED" Then
-                                                        If DetailsText = "" Then
+                                                        If Trim(DetailsText) = "" Then
                                                             Tmpsheet.Cells(r, 21).FillColor = Color.Red
                                                             Tmpsheet.Cells(r, 22).FillColor = Color.Red
                                                             Tmpsheet.Cells(r, 23).FillColor = Color.Red
@@ -1168,6 +1170,7 @@ Partial Public Class Frm_ExcelUtility
                     Next
                     iDeducteeInfo = iDeducteeInfo + 1
                 Next
+                tmpworkbook.EndUpdate()
                 tmpworkbook.EndUpdate()
 
             ElseIf FormName = "27EQ" Then
@@ -1647,9 +1650,15 @@ Partial Public Class Frm_ExcelUtility
             Return CheckStatus
         Catch ex As Exception
             ' Any exception ends the whole check here, for example CDate on a date cell holding
-            ' text that is not a date. The function then leaves without a Return, so the caller
-            ' receives False, the Boolean default, and nothing is saved.
+            ' text that is not a date. The update lock (opened twice in the 27Q branch) is
+            ' released, the caller receives False and shows its own message; nothing is saved.
             FinishWaiting()
+            Try
+                tmpworkbook.EndUpdate()
+                tmpworkbook.EndUpdate()
+            Catch
+            End Try
+            Return False
         End Try
     End Function
 
