@@ -23,6 +23,7 @@ Partial Public Class Frm_ExcelUtility
     ''' 27EQ it hands over to ImportDeducteeTemplate instead.
     ''' </summary>
     Private Sub btnImportTemplate_Click(sender As Object, e As EventArgs) Handles btnImportTemplate.Click
+        Dim xlApp As Object = Nothing
         Try
             'For Import 
             'Date : 06-01-2018
@@ -55,7 +56,6 @@ Partial Public Class Frm_ExcelUtility
             opWorksheeet.FileName = ""
             opWorksheeet.ShowDialog()
             Dim SelectFile As String = opWorksheeet.FileName
-            Dim xlApp As Object = Nothing
             ' GetObject with a file path returns the workbook through late-bound COM. Worksheets,
             ' Cells and Close are resolved only at run time, so a misspelt member fails then, not
             ' at compile time.
@@ -100,6 +100,7 @@ Partial Public Class Frm_ExcelUtility
                     BottomRow = 0
                 End If
                 workbook.BeginUpdate()
+                Try
                 Dim xlWorksheet2 As Object = xlApp.Worksheets("SalaryDetailsNew")
                 ' Target rows start at BottomRowIndex + 1, the first row below the used range. The
                 ' loop runs TotalSalaryDetails - 3 times, once per source data row. Example:
@@ -256,6 +257,9 @@ Partial Public Class Frm_ExcelUtility
                     Next i
                     TopRowImport = TopRowImport + 1
                 Next
+                Finally
+                    workbook.EndUpdate()
+                End Try
 
             ElseIf CDbl(sheetDeductor.Cells(30, 1).DisplayText.Substring(0, 4)) < 2018 Then
                 xlApp.Worksheets("Salary Details New")
@@ -384,9 +388,14 @@ Partial Public Class Frm_ExcelUtility
             MessageBox.Show("File Imported Successfully." & Environment.NewLine & "Please restart revise excel application.", "Web-e-TDS", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             End
         Catch ex As Exception
-            ' Any failure only closes the progress indicator. No message is shown, and rows
+            ' Any failure closes the progress indicator and shows the error message, and rows
             ' already written stay in the control without being saved.
             FinishWaiting()
+            MessageBox.Show(ex.Message, "Web-e-TDS", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If xlApp IsNot Nothing Then
+                xlApp.Close(savechanges:=False)
+                xlApp = Nothing
+            End If
         End Try
     End Sub
 

@@ -131,7 +131,8 @@ Public Class TemplateTests
 
             ' The import saves the workbook, shows its message and then ends the program. The test
             ' host must go on, so the message box is left by an exception (the handler's Catch takes
-            ' it) instead of OK, and the file saved before it is read.
+            ' it and shows it; the closer, started again, closes that box) instead of OK, and the file
+            ' saved before it is read.
             Dim closer = CType(GetType(FormHarness).GetField("_Closer", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(h), Timer)
             closer.Stop()
             Dim shown As String = Nothing
@@ -142,6 +143,7 @@ Public Class TemplateTests
                                              stopper.Stop()
                                              shown = CStr(box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box))
                                              box.Hide()
+                                             closer.Start()
                                              Throw New OperationCanceledException("left before End")
                                          End Sub
                 stopper.Start()
