@@ -20,7 +20,7 @@ Partial Public Class Frm_ExcelUtility
 
         Try
             Dim totDeductAmt As Double = 0.0
-            Dim ChallanTotDeductAmt As Integer = 0
+            Dim ChallanTotDeductAmt As Double = 0
 
             If FormName = "24Q" Or FormName = "26Q" Or FormName = "27Q" Then
                 workbook = SpreadsheetControl1.Document
@@ -36,6 +36,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Every BeginUpdate in this method is paired with an EndUpdate after the challan
                 ' scan.
                 workbook.BeginUpdate()
+                Try
                 Dim lastrow As Integer = fs.BottomRowIndex
 
                 ' Deductee rows are read from row index 2 onward.
@@ -58,11 +59,11 @@ Partial Public Class Frm_ExcelUtility
                         If Val(AccYear) >= 2026 Then
                             ' In the 2026 layout the challan number is in column 20 and the amount
                             ' is in column 17. Older years use columns 18 and 15.
-                            If CInt(sheet.Cells(r, 20).DisplayText.ToString()) = ChallanNo Then
+                            If Val(sheet.Cells(r, 20).DisplayText.ToString()) = Val(ChallanNo) Then
                                 totDeductAmt = totDeductAmt + Val(sheet.Cells(r, 17).DisplayText.ToString())
                             End If
                         Else
-                            If CInt(sheet.Cells(r, 18).DisplayText.ToString()) = ChallanNo Then
+                            If Val(sheet.Cells(r, 18).DisplayText.ToString()) = Val(ChallanNo) Then
 
 
                                 totDeductAmt = totDeductAmt + Val(sheet.Cells(r, 15).DisplayText.ToString())
@@ -93,14 +94,16 @@ Partial Public Class Frm_ExcelUtility
                             Exit For
                         End If
                     Else
-                        If CInt(sheetChallan.Cells(r, 0).DisplayText.ToString()) = ChallanNo Then
+                        If Val(sheetChallan.Cells(r, 0).DisplayText.ToString()) = Val(ChallanNo) Then
                             ' For 26Q and 27Q the challan total is column 8 plus column 32.
                             ChallanTotDeductAmt = Val(sheetChallan.Cells(r, 8).DisplayText.ToString() & "") + Val(sheetChallan.Cells(r, 32).DisplayText.ToString() & "")
                             Exit For
                         End If
                     End If
                 Next
+                Finally
                 workbook.EndUpdate()
+                End Try
             ElseIf FormName = "27EQ" Then
 
                 workbook = SpreadsheetControl1.Document
