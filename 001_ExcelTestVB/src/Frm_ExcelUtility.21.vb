@@ -227,7 +227,7 @@ Partial Public Class Frm_ExcelUtility
     End Function
 
     Private Sub BtnSearchEmp_Click(sender As Object, e As EventArgs) Handles BtnSearchEmp.Click
-' Any exception in the search is caught and dropped, and no message is shown.
+' Any exception in the search is caught and its message is shown.
 Try
 
         If rdoNameofEmployee.Checked = True Then
@@ -251,7 +251,7 @@ Try
                 TxtEmpPan.Text = TxtEmpPan.Text.ToUpper
                 ' Only the first five characters of the PAN are searched. For example,
                 ' "ABCDE1234F" searches "ABCDE". Text shorter than five characters throws in
-                ' Substring, and the Catch below drops it silently.
+                ' Substring, and the Catch below shows its message.
                 SearchDeducteebyFilter(TxtEmpPan.Text.ToUpper.Substring(0, 5), "EMPPAN")
             End If
 
@@ -269,7 +269,7 @@ Try
             MsgBox("Please Select Employee Name")
         End If
 Catch ex As Exception
-
+            MsgBox(ex.Message)
 End Try
 
     End Sub
