@@ -176,23 +176,18 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(MdfyUnLoockRange).Protection.Locked = False
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
-                        ' When the match is by name or challan, AlldedRange is unlocked only for
-                        ' years before 2026. A PAN match and the fallback branch unlock it for
-                        ' every year.
-                        If Val(AccYear) < 2026 Then
-                            sheet.Range(AlldedRange).Protection.Locked = False
-                            sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
-                        End If
+                        ' When the match is by name or challan, AlldedRange is unlocked for every
+                        ' year, as it is for a PAN match and the fallback branch.
+                        sheet.Range(AlldedRange).Protection.Locked = False
+                        sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
                     ElseIf Val(sheet.Cells(Srno - 1, 18 + NewSectionColno).DisplayText.Trim) = Val(cboChallanNo.Text) And rbochallanno.Checked = True Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(MdfyUnLoockRange).Protection.Locked = False
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
-                        If Val(AccYear) < 2026 Then
-                            sheet.Range(AlldedRange).Protection.Locked = False
-                            sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
-                        End If
+                        sheet.Range(AlldedRange).Protection.Locked = False
+                        sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
                     ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
@@ -215,10 +210,9 @@ Partial Public Class Frm_ExcelUtility
                         MdfyUnLoockRange = "T" & Srno & ":U" & Srno
                         AlldedRange = "AD" & Srno & ":AD" & Srno
                     End If
-                    ' In the unprotected 26Q branch, PAN is read from Cells(row, 2) and name from
-                    ' Cells(row, 4), and challan from column 18, all without the NewSectionColno
-                    ' offset, while the marker column still uses it.
-                    If DeducteePAN.Trim <> "" And sheet.Cells(Srno - 1, 2).DisplayText.Trim = DeducteePAN And rdoPAN.Checked = True Then
+                    ' In the unprotected 26Q branch, PAN, name and challan are read with the
+                    ' NewSectionColno offset, as is the marker column.
+                    If DeducteePAN.Trim <> "" And sheet.Cells(Srno - 1, 2 + NewSectionColno).DisplayText.Trim = DeducteePAN And rdoPAN.Checked = True Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -226,7 +220,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(AlldedRange).Protection.Locked = False
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf Deducteename.Trim <> "" And sheet.Cells(Srno - 1, 4).DisplayText.Trim = Deducteename And rdoNameofParty.Checked = True Then
+                    ElseIf Deducteename.Trim <> "" And sheet.Cells(Srno - 1, 4 + NewSectionColno).DisplayText.Trim = Deducteename And rdoNameofParty.Checked = True Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -234,13 +228,13 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(AlldedRange).Protection.Locked = False
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf Val(sheet.Cells(Srno - 1, 18).DisplayText.Trim) = Val(cboChallanNo.Text) And rbochallanno.Checked = True Then
+                    ElseIf Val(sheet.Cells(Srno - 1, 18 + NewSectionColno).DisplayText.Trim) = Val(cboChallanNo.Text) And rbochallanno.Checked = True Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(MdfyUnLoockRange).Protection.Locked = False
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
-                        ' Here AlldedRange is unlocked for all years in every branch, unlike the
+                        ' Here AlldedRange is unlocked for all years in every branch, as in the
                         ' protected branch above.
                         sheet.Range(AlldedRange).Protection.Locked = False
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
@@ -343,10 +337,8 @@ Partial Public Class Frm_ExcelUtility
                         MdfyUnLoockRange = "V" & Srno & ":W" & Srno
                         othdedrange = "AE" & Srno & ":AM" & Srno
 
-                        ' This line replaces the AE:AM value from the line before. In the
-                        ' unprotected 27Q branch, only AS:BA is unlocked in that column group for
-                        ' 2026 and later.
-                        othdedrange = "AS" & Srno & ":BA" & Srno
+                        ' AS:BA is unlocked after AE:AM inside the match blocks below, as in the
+                        ' protected 27Q branch.
                     Else
                         MdfyLoockRange = "A" & Srno & ":R" & Srno
                         MdfyUnLoockRange = "T" & Srno & ":U" & Srno
