@@ -312,8 +312,9 @@ Partial Public Class Frm_ExcelUtility
                         Amtasperitrule = "T" + z.ToString + ":U" + z.ToString
                     End If
 
-                    ' The tax ID is read from column index 2 (C) and the party name from 4 (E).
-                    If PNC.Trim <> "" And sheet.Cells.Item(z - 1, 2).DisplayText.Trim = PNC And rdoPAN.Checked Then
+                    ' The tax ID is read from column index 2 + NewSectionColno (C or E) and the
+                    ' party name from 4 + NewSectionColno (E or G).
+                    If PNC.Trim <> "" And sheet.Cells.Item(z - 1, 2 + NewSectionColno).DisplayText.Trim = PNC And rdoPAN.Checked Then
                         ' Column index 27 is AB in the older layout. With NewSectionColno = 2 it
                         ' becomes 29, which is AD.
                         CType(sheet.Cells.Item(z - 1, 27 + NewSectionColno), Cell).SetValue("Modify")
@@ -330,7 +331,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Partycess).SetValue("0.00")
                         sheet.Range(PartyAcctypeandname).SetValue("0.00")
 
-                    ElseIf partyname.Trim <> "" And sheet.Cells.Item(z - 1, 4).DisplayText.Trim = partyname And rdoNameofParty.Checked Then
+                    ElseIf partyname.Trim <> "" And sheet.Cells.Item(z - 1, 4 + NewSectionColno).DisplayText.Trim = partyname And rdoNameofParty.Checked Then
 
                         CType(sheet.Cells.Item(z - 1, 27 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
@@ -385,14 +386,25 @@ Partial Public Class Frm_ExcelUtility
                 sheet.Protect("<sheet-password>", WorksheetProtectionPermissions.Objects + WorksheetProtectionPermissions.Scenarios)
             Else
                 For z = start_Range To end_Range
-                    Partytds = "F" + z.ToString + ":F" + z.ToString
-                    TDSCredited = "K" + z.ToString + ":N" + z.ToString
-                    Partysur = "I" + z.ToString + ":I" + z.ToString
-                    Partycess = "P" + z.ToString + ":P" + z.ToString
-                    PartyAcctypeandname = "F" + z.ToString + ":F" + z.ToString
-                    cellreadonly = "A" + z.ToString + ":P" + z.ToString
-                    enteredtds = "AD" + z.ToString + ":AF" + z.ToString
-                    Amtasperitrule = "T" + z.ToString + ":U" + z.ToString
+                    If Val(AccYear) >= 2026 Then
+                        Partytds = "H" + z.ToString + ":H" + z.ToString
+                        TDSCredited = "K" + z.ToString + ":M" + z.ToString
+                        Partysur = "R" + z.ToString + ":R" + z.ToString
+                        Partycess = "P" + z.ToString + ":P" + z.ToString
+                        PartyAcctypeandname = "H" + z.ToString + ":H" + z.ToString
+                        cellreadonly = "A" + z.ToString + ":M" + z.ToString
+                        enteredtds = "AF" + z.ToString + ":AG" + z.ToString
+                        Amtasperitrule = "V" + z.ToString + ":W" + z.ToString
+                    Else
+                        Partytds = "F" + z.ToString + ":F" + z.ToString
+                        TDSCredited = "K" + z.ToString + ":N" + z.ToString
+                        Partysur = "I" + z.ToString + ":I" + z.ToString
+                        Partycess = "P" + z.ToString + ":P" + z.ToString
+                        PartyAcctypeandname = "F" + z.ToString + ":F" + z.ToString
+                        cellreadonly = "A" + z.ToString + ":P" + z.ToString
+                        enteredtds = "AD" + z.ToString + ":AF" + z.ToString
+                        Amtasperitrule = "T" + z.ToString + ":U" + z.ToString
+                    End If
 
                     ' Index 2 + NewSectionColno is C, or E in the newer layout; the name at 4 +
                     ' NewSectionColno is E or G.
