@@ -28,6 +28,7 @@ Partial Public Class Frm_ExcelUtility
 
         Dim ObjXmlDoc As XmlDocument
         ObjXmlDoc = New XmlDocument()
+        Dim updateStarted As Boolean = False
         Try
 
             ' When a copy of the settings file sits beside the executable, it replaces the one in
@@ -75,6 +76,7 @@ Partial Public Class Frm_ExcelUtility
             ' Batches the many header, visibility and format changes below so the control does not
             ' redraw after each one. The branches that format the sheets call EndUpdate.
             workbook.BeginUpdate()
+            updateStarted = True
             btnImportTemplate.Visible = False
             btnExportTemplate.Visible = False
             Label7.Visible = True
@@ -115,8 +117,8 @@ Partial Public Class Frm_ExcelUtility
                 rowLast = sheet.GetDataRange.BottomRowIndex + 100
 
                 ' After a successful import, formatting only runs while rowLast is below
-                ' txtfilelength. If an import succeeded and rowLast is not below it, nothing in
-                ' this block runs, including EndUpdate.
+                ' txtfilelength. If an import succeeded and rowLast is not below it, only
+                ' EndUpdate runs.
                 If ImportSuccess = True And rowLast < txtfilelength Then
                     sheetChallan.Range("K4:K1000").NumberFormat = "dd/MM/yyyy"
                     sheetChallan.Range("B4:B1000").Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
@@ -304,6 +306,8 @@ Partial Public Class Frm_ExcelUtility
                     sheet.Range("L2:L" & rowLast + 1).NumberFormat = "#####.00"
                     sheet.Range("G3:M" & rowLast).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                     sheet.Range("L2:L" & rowLast + 1).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
+                    workbook.EndUpdate()
+                Else
                     workbook.EndUpdate()
                 End If
 
@@ -594,6 +598,8 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     workbook.EndUpdate()
+                Else
+                    workbook.EndUpdate()
                 End If
             ElseIf FormName = "27Q" Then
                 sheet = workbook.Worksheets("Deductee Details")
@@ -615,9 +621,9 @@ Partial Public Class Frm_ExcelUtility
                 Dim rowLast As Integer
                 sheetChallan.Range("L4:L1000").NumberFormat = "dd/MM/yyyy"
                 sheetChallan.Range("C4:I1000").NumberFormat = "#####0.00"
-                ' This rowLast is read from "Deductee Details" before the sheet switch below, and
-                ' it has no 100-row margin. A year of 2026 or later therefore formats "New
-                ' Deductee Details" up to the last used row of the other sheet.
+                ' This first reading is taken before the sheet switch below. rowLast is read
+                ' again after the switch, from the sheet actually shown and with the same
+                ' 100-row margin as 26Q.
                 rowLast = sheet.GetDataRange.BottomRowIndex
                 FinYear = Strings.Left(lblFinYear.Text, 4)
                 If Val(FinYear) >= 2026 Then
@@ -642,6 +648,7 @@ Partial Public Class Frm_ExcelUtility
                     Tmpsheet1.VisibilityType = WorksheetVisibilityType.Hidden
 
                 End If
+                rowLast = sheet.GetDataRange.BottomRowIndex + 100
                 ' Row index 1 is sheet row 2, made visible here regardless of year.
                 sheet.Rows(1).Visible = True
                 If ImportSuccess = True And rowLast < txtfilelength Then
@@ -793,6 +800,8 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells(29, 2).FillColor = Color.White
                     End If
                     workbook.EndUpdate()
+                Else
+                    workbook.EndUpdate()
                 End If
             Else
                 ' Any FormName other than 24Q, 26Q and 27Q is treated as a collection return and
@@ -838,9 +847,9 @@ Partial Public Class Frm_ExcelUtility
                 sheet.SelectedCell = sheet.Range("A3")
                 sheetChallan = workbook.Worksheets("Challan Details")
                 Dim rowLast As Integer
-                ' Unlike 24Q and 26Q, rowLast here has no 100-row margin. Formats stop at the last
-                ' used row index of the visible collectee sheet.
-                rowLast = sheet.GetDataRange.BottomRowIndex
+                ' As in 24Q and 26Q, rowLast keeps a 100-row margin past the last used row of the
+                ' visible collectee sheet.
+                rowLast = sheet.GetDataRange.BottomRowIndex + 100
                 sheet.Rows(1).Visible = True
                 If ImportSuccess = True And rowLast < txtfilelength Then
                     sheetChallan.Range("L4:L1000").NumberFormat = "dd/MM/yyyy"
@@ -967,6 +976,10 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range("Q3:Q" & rowLast).NumberFormat = "#####0.00"
                         sheet.Range("J3:J" & rowLast).NumberFormat = "#####0.0000"
                         sheet.Range("T2:T2").NumberFormat = "#####.00"
+                        sheetChallan.Columns(3).Visible = True
+                        sheetChallan.Columns(4).Visible = True
+                        sheetChallan.Columns(9).Visible = True
+                        sheetChallan.Columns(15).Visible = True
                         sheetChallan.Cells("C1").Value = "TCS  in Challan (Rs.)"
                         sheetChallan.Cells("F1").Value = "Interest in Challan(Rs.) "
                         sheetChallan.Cells("G1").Value = "Other Amount in Challan(Rs.)"
@@ -989,8 +1002,11 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
                     workbook.EndUpdate()
+                Else
+                    workbook.EndUpdate()
                 End If
             End If
+            updateStarted = False
 
             ' For 24Q the year sits in row index 30 and the quarter is also kept. Other forms use
             ' row index 29. Substring throws on text shorter than four characters. Strings.Left in
@@ -1078,6 +1094,7 @@ Partial Public Class Frm_ExcelUtility
             FinishWaiting()
 
         Catch ex As Exception
+            If updateStarted Then workbook.EndUpdate()
 
             ' sheet is whatever was last assigned before the failure, so the logged name shows how
             ' far the load got.

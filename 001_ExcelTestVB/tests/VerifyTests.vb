@@ -182,7 +182,7 @@ Public Class VerifyTests
                              {n.Range("B3").DisplayText, n.Range("C3").DisplayText, n.Range("B4").DisplayText, n.Range("C4").DisplayText})
                 Assert.Equal({"B", "O"}, {h.Invoke("GetPartySection", "1072"), h.Invoke("GetPartySection", "1088")})
                 Assert.Empty(Errors(h))
-                Assert.Equal({"0", "2000"}, {n.Range("O4").DisplayText, n.Range("Q4").DisplayText})
+                Assert.Equal({"0.00", "2000.00"}, {n.Range("O4").DisplayText, n.Range("Q4").DisplayText})
             End Using
         Finally
             File.Delete(book)
