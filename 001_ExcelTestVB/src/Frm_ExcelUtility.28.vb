@@ -220,20 +220,27 @@ Partial Public Class Frm_ExcelUtility
             cboChallanNo.DataBindings.Clear()
 
             If FormName = "27EQ" Then
-                ' The sheet here is chosen by form only. AccYear and NewSectionColno are not
-                ' consulted.
-                sheet = docWorkbook.Worksheets("Collectee Details")
+                ' The sheet here is chosen by form and by AccYear, as in FillDeducteeCombo.
+                If Val(AccYear) >= 2026 Then
+                    sheet = docWorkbook.Worksheets("New Collectee Details")
+                    NewSectionColno = 2
+                    strSheetname = "New Collectee Details"
+                Else
+                    sheet = docWorkbook.Worksheets("Collectee Details")
+                    NewSectionColno = 0
+                    strSheetname = "Collectee Details"
+                End If
                 Dim WS As DevExpress.Spreadsheet.Worksheet = SpreadsheetControl1.Document.Worksheets(4)
                 Dim myRange1 As DevExpress.Spreadsheet.Range = sheet.GetDataRange
                 Dim strDeductee As String = ""
 
                 I = myRange1.BottomRowIndex
                 For J = 2 To I
-                    If Not sheet.Cells(J, 19).DisplayText.Trim = "" Then
+                    If Not sheet.Cells(J, 19 + NewSectionColno).DisplayText.Trim = "" Then
                         Dim rowcol1 As DataRow = dtChallan.NewRow()
                         ' Val turns text that does not start with a number into 0, so such cells
                         ' add a challan 0 to the list.
-                        rowcol1("SNo") = Val(sheet.Cells(J, 19).DisplayText.Trim)
+                        rowcol1("SNo") = Val(sheet.Cells(J, 19 + NewSectionColno).DisplayText.Trim)
                         dtChallan.Rows.Add(rowcol1)
                     End If
                 Next
@@ -253,16 +260,24 @@ Partial Public Class Frm_ExcelUtility
                         End If
                     Next
                 Else
-                    sheet = docWorkbook.Worksheets("Deductee Details")
+                    If Val(AccYear) >= 2026 Then
+                        sheet = docWorkbook.Worksheets("New Deductee Details")
+                        NewSectionColno = 2
+                        strSheetname = "New Deductee Details"
+                    Else
+                        sheet = docWorkbook.Worksheets("Deductee Details")
+                        NewSectionColno = 0
+                        strSheetname = "Deductee Details"
+                    End If
                     Dim WS As DevExpress.Spreadsheet.Worksheet = SpreadsheetControl1.Document.Worksheets(4)
                     Dim myRange1 As DevExpress.Spreadsheet.Range = sheet.GetDataRange
                     Dim strDeductee As String = ""
 
                     I = myRange1.BottomRowIndex
                     For J = 2 To I
-                        If Not sheet.Cells(J, 18).DisplayText.Trim = "" Then
+                        If Not sheet.Cells(J, 18 + NewSectionColno).DisplayText.Trim = "" Then
                             Dim rowcol1 As DataRow = dtChallan.NewRow()
-                            rowcol1("SNo") = Val(sheet.Cells(J, 18).DisplayText.Trim)
+                            rowcol1("SNo") = Val(sheet.Cells(J, 18 + NewSectionColno).DisplayText.Trim)
                             dtChallan.Rows.Add(rowcol1)
                         End If
                     Next
