@@ -122,7 +122,7 @@ Partial Public Class Frm_ExcelUtility
                 If Columnvalue = "PARTY NAME" Then
                     If Val(AccYear) >= 2026 Then
                         CellAddress = "G2"
-                        Dim column = sheet.AutoFilter.Columns(5)
+                        Dim column = sheet.AutoFilter.Columns(6)
                         searchvalue = "*" + searchvalue + "*"
                         column.ApplyCustomFilter(searchvalue, FilterComparisonOperator.Contains, DevExpress.Spreadsheet.FilterValue.FilterByBlank, FilterComparisonOperator.Contains, False)
                     Else
@@ -191,7 +191,7 @@ Partial Public Class Frm_ExcelUtility
                 If Columnvalue = "PARTY NAME" Then
                     If Val(AccYear) >= 2026 Then
                         CellAddress = "G2"
-                        Dim column = sheet.AutoFilter.Columns(5)
+                        Dim column = sheet.AutoFilter.Columns(6)
                         searchvalue = "*" + searchvalue + "*"
                         column.ApplyCustomFilter(searchvalue, FilterComparisonOperator.Contains, DevExpress.Spreadsheet.FilterValue.FilterByBlank, FilterComparisonOperator.Contains, False)
                     Else
@@ -214,8 +214,14 @@ Partial Public Class Frm_ExcelUtility
                         column.ApplyCustomFilter(searchvalue, FilterComparisonOperator.Contains, DevExpress.Spreadsheet.FilterValue.FilterByBlank, FilterComparisonOperator.Contains, False)
                     End If
                 ElseIf Columnvalue = "CHALLANNO" Then
-                    CellAddress = "S2"
-                    Dim column = sheet.AutoFilter.Columns(18)
+                    Dim column As AutoFilterColumn
+                    If Val(AccYear) >= 2026 Then
+                        CellAddress = "U2"
+                        column = sheet.AutoFilter.Columns(20)
+                    Else
+                        CellAddress = "S2"
+                        column = sheet.AutoFilter.Columns(18)
+                    End If
                     column.ApplyCustomFilter(searchvalue, FilterComparisonOperator.Contains, DevExpress.Spreadsheet.FilterValue.FilterByBlank, FilterComparisonOperator.Contains, False)
                 End If
 
@@ -233,7 +239,7 @@ Partial Public Class Frm_ExcelUtility
                 If Columnvalue = "PARTY NAME" Then
                     If Val(AccYear) >= 2026 Then
                         CellAddress = "G2"
-                        Dim column = sheet.AutoFilter.Columns(5)
+                        Dim column = sheet.AutoFilter.Columns(6)
                         searchvalue = "*" + searchvalue + "*"
                         column.ApplyCustomFilter(searchvalue, FilterComparisonOperator.Contains, DevExpress.Spreadsheet.FilterValue.FilterByBlank, FilterComparisonOperator.Contains, False)
                     Else
@@ -258,6 +264,7 @@ Partial Public Class Frm_ExcelUtility
                 ElseIf Columnvalue = "CHALLANNO" Then
                     CellAddress = "T2"
                     Dim column = sheet.AutoFilter.Columns(19)
+                    If Val(AccYear) >= 2026 Then CellAddress = "V2" : column = sheet.AutoFilter.Columns(21)
                     column.ApplyCustomFilter(searchvalue, FilterComparisonOperator.Contains, DevExpress.Spreadsheet.FilterValue.FilterByBlank, FilterComparisonOperator.Contains, False)
                 End If
             End If
@@ -270,6 +277,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' Any failure in the search, including a bad year cell or a missing sheet name, ends
             ' here as a message box.
+            FinishWaiting()
             MsgBox(ex.Message.ToString)
         End Try
 
