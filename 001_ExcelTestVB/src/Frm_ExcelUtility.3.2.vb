@@ -38,8 +38,8 @@ Partial Public Class Frm_ExcelUtility
             ' This runs only after the import routine returns, so the spreadsheet is built from
             ' the freshly imported data.
             Excel_Load()
-            ' This is set only when Excel_Load returns without throwing. Nothing here resets it to
-            ' False.
+            ' This is set only when Excel_Load returns without throwing. The Catch below resets
+            ' it to False.
             blExcel_Load = True
             CreateLog("Step -2 End ", "Excel_Load", "ImportTextData")
 
@@ -52,9 +52,12 @@ Partial Public Class Frm_ExcelUtility
             MessageBox.Show("File Imported Successfully", "Web-e-TDS", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             CreateLog("Step -2 End ", "MSG - Excel_Load", "ImportTextData")
         Catch ex As Exception
-            ' A failure at any step is only logged. FinishWaiting and the success message are
-            ' skipped, and blExcel_Load keeps its previous value.
+            ' A failure at any step is logged and reported. The wait indicator is closed and
+            ' blExcel_Load is reset to False.
             CreateLog(ex.Message, Me.Name, "ImportTextData")
+            blExcel_Load = False
+            FinishWaiting()
+            MessageBox.Show("File Import Failed: " & ex.Message, "Web-e-TDS", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
         End Try
     End Sub
 	
