@@ -283,6 +283,7 @@ Partial Public Class Frm_ExcelUtility
                             AmtPaidCredRange = "P" & i & ":" & "P" & i
                             IT_Depositedis = "H" & i & ":" & "H" & i
                             range1 = "A" & i & ":" & "K" & i
+                            range2 = "M" & i & ":" & "P" & i
                             DateRange = "V" & i & ":" & "W" & i
                         End If
                     Else
@@ -297,10 +298,10 @@ Partial Public Class Frm_ExcelUtility
                         range2 = "AD" & i & ":" & "AF" & i
                         DateRange = "T" & i & ":" & "U" & i
                     End If
-                    ' Here the PAN test reads column index 2 (C). The name test reads column E,
-                    ' and the challan test reads index 18 plus NewSectionColno: S on old sheets, U
+                    ' Here the PAN and name tests read indexes 2 and 4 plus NewSectionColno, and
+                    ' the challan test reads index 18 plus NewSectionColno: S on old sheets, U
                     ' on new ones.
-                    If (DeducteePan.Trim() <> "") And sheet.Cells(i - 1, 2).DisplayText.Trim() = DeducteePan And rdoPAN.Checked = True Then
+                    If (DeducteePan.Trim() <> "") And sheet.Cells(i - 1, 2 + NewSectionColno).DisplayText.Trim() = DeducteePan And rdoPAN.Checked = True Then
 
                         ' "Modify" goes to index 27 plus the offset; with NewSectionColno 2 that
                         ' is index 29, column AD.
@@ -318,7 +319,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(tdsrange).SetValue("0.00")
                         sheet.Range(AmtPaidCredRange).SetValue("0.00")
                         sheet.Range(IT_Depositedis).SetValue("0.00")
-                    ElseIf (DeducteeName.Trim() <> "") And sheet.Cells(i - 1, 4).DisplayText.Trim() = DeducteeName And rdoNameofParty.Checked = True Then
+                    ElseIf (DeducteeName.Trim() <> "") And sheet.Cells(i - 1, 4 + NewSectionColno).DisplayText.Trim() = DeducteeName And rdoNameofParty.Checked = True Then
                         sheet.Cells(i - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(range1).Protection.Locked = False
                         sheet.Range(range1).FillColor = System.Drawing.Color.Yellow
@@ -373,17 +374,39 @@ Partial Public Class Frm_ExcelUtility
                 ' Restores protection with the same password and permissions as the 24Q branch.
                 sheet.Protect("456webtel123", WorksheetProtectionPermissions.DefaultDesktop)
             Else
-                ' This path builds the same addresses as the old layout in the protected path.
-                ' Only the lookup and status columns are shifted by NewSectionColno.
+                ' This path builds the same addresses as the protected path for the same year.
+                ' The lookup and status columns are shifted by NewSectionColno.
                 For i = ch To ck
-                    IT_Deducatbleis = "F" & i & ":" & "F" & i
-                    othrange = "K" & i & ":" & "N" & i
-                    tdsrange = "I" & i & ":" & "I" & i
-                    AmtPaidCredRange = "P" & i & ":" & "P" & i
-                    IT_Depositedis = "F" & i & ":" & "F" & i
-                    range1 = "A" & i & ":" & "P" & i
-                    range2 = "AD" & i & ":" & "AF" & i
-                    DateRange = "T" & i & ":" & "U" & i
+                    If Val(AccYear) >= 2026 Then
+                        If FormName = "26Q" Then
+                            IT_Deducatbleis = "H" & i & ":" & "H" & i
+                            othrange = "K" & i & ":" & "M" & i
+                            tdsrange = "R" & i & ":" & "R" & i
+                            AmtPaidCredRange = "M" & i & ":" & "M" & i
+                            IT_Depositedis = "H" & i & ":" & "H" & i
+                            range1 = "A" & i & ":" & "M" & i
+                            range2 = "AF" & i & ":" & "AG" & i
+                            DateRange = "V" & i & ":" & "W" & i
+                        ElseIf FormName = "27Q" Then
+                            IT_Deducatbleis = "H" & i & ":" & "H" & i
+                            othrange = "K" & i & ":" & "K" & i
+                            tdsrange = "R" & i & ":" & "R" & i
+                            AmtPaidCredRange = "P" & i & ":" & "P" & i
+                            IT_Depositedis = "H" & i & ":" & "H" & i
+                            range1 = "A" & i & ":" & "K" & i
+                            range2 = "M" & i & ":" & "P" & i
+                            DateRange = "V" & i & ":" & "W" & i
+                        End If
+                    Else
+                        IT_Deducatbleis = "F" & i & ":" & "F" & i
+                        othrange = "K" & i & ":" & "N" & i
+                        tdsrange = "I" & i & ":" & "I" & i
+                        AmtPaidCredRange = "P" & i & ":" & "P" & i
+                        IT_Depositedis = "F" & i & ":" & "F" & i
+                        range1 = "A" & i & ":" & "P" & i
+                        range2 = "AD" & i & ":" & "AF" & i
+                        DateRange = "T" & i & ":" & "U" & i
+                    End If
                     ' The PAN, name and challan tests read column indexes 2, 4 and 18, each plus
                     ' NewSectionColno, and the status column is 27 plus the same offset.
                     If (DeducteePan.Trim() <> "") And sheet.Cells(i - 1, 2 + NewSectionColno).DisplayText.Trim() = DeducteePan And rdoPAN.Checked = True Then
