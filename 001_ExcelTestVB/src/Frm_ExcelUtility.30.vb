@@ -23,7 +23,7 @@ Partial Public Class Frm_ExcelUtility
         CurrentVal = DBNullToStr(MdlMain.sheetChallan.Cells(r, c).DisplayText)
         If Len(CurrentVal) > 0 Then
             'Convert the Value separator to fnd the numeric value 
-            CurrentVal = Val(CurrentVal)
+            If IsNumeric(CurrentVal) Then CurrentVal = Val(CurrentVal)
             If (IsNumeric(CurrentVal) = False) Then ' If value in cell is not numeric then make rectangle red
                 MdlMain.sheetChallan.Cells(r, c).FillColor = Color.Red
             Else ' if value in cell is numeric then check for negative
@@ -70,7 +70,7 @@ Partial Public Class Frm_ExcelUtility
         CurrentVal = sheet.Cells(r, c).DisplayText
         If Len(CurrentVal) > 0 Then
             'Convert the Value separator to fnd the numeric value 
-            CurrentVal = Val(CurrentVal)
+            If IsNumeric(CurrentVal) Then CurrentVal = Val(CurrentVal)
             If (IsNumeric(CurrentVal) = False) Then ' If value in cell is not numeric then make rectangle red
                 sheet.Cells(r, c).FillColor = Color.Red
             Else ' if value in cell is numeric then check for negative
@@ -88,7 +88,7 @@ Partial Public Class Frm_ExcelUtility
         CurrentVal = DBNullToStr(Sheetsalary.Cells(r, c).DisplayText)
         If Len(CurrentVal) > 0 Then
             'Convert the Value separator to fnd the numeric value 
-            CurrentVal = Val(CurrentVal)
+            If IsNumeric(CurrentVal) Then CurrentVal = Val(CurrentVal)
             If (IsNumeric(CurrentVal) = False) Then ' If value in cell is not numeric then make rectangle red
                 Sheetsalary.Cells(r, c).FillColor = Color.Red
             Else ' if value in cell is numeric then check for negative
@@ -121,7 +121,7 @@ Partial Public Class Frm_ExcelUtility
         Else
             If Len(CurrentVal) > 0 Then
                 'Convert the Value separator to fnd the numeric value 
-                CurrentVal = Val(CurrentVal)
+                If IsNumeric(CurrentVal) Then CurrentVal = Val(CurrentVal)
                 If (IsNumeric(CurrentVal) = False) Then ' If value in cell is not numeric then make rectangle red
                     sheet.Cells(r, c).FillColor = Color.Red
                 Else ' if value in cell is numeric then check for negative
