@@ -138,10 +138,10 @@ Partial Public Class Frm_ExcelUtility
                             End If
                         Case 8 'Book Identification numbers BIN (In the event errors the nature of request will be rectified by A %<Update/Delete>%.)
                         Case 9 'BSR Code
-                            ' When column 10 holds "Y", a blank BSR code is only reported when
+                            ' When column 11 holds "Y", a blank BSR code is only reported when
                             ' AccYear compares at or after "2011-2012". A non-blank code, or any
                             ' code in a row without the "Y", goes to checkBSRCode.
-                            If Trim(sheetChallan.Cells(CInt(ch), 10).DisplayText.ToString()) = "Y" Then
+                            If Trim(sheetChallan.Cells(CInt(ch), 11).DisplayText.ToString()) = "Y" Then
                                 If Trim(sheetChallan.Cells(CInt(ch), CInt(i)).DisplayText.ToString()) = "" Then
                                     If AccYear >= "2011-2012" Then
                                         AddErrorInList("Challan Details", ch + 1, sheetChallan.Cells(CInt(ch), CInt(i)).DisplayText.ToString(), "Invalid BSR Code", sheetChallan.Cells(CInt(ch), CInt(i)).GetReferenceA1.ToString(), "0")
@@ -182,7 +182,7 @@ Partial Public Class Frm_ExcelUtility
                             ' Val("0.00") is 0, so challans with no deposit skip the bank challan
                             ' check.
                             CurrentVal = UtilityFunction.DBNullToStr(sheetChallan.Cells(CInt(ch), 7).DisplayText)
-                            If Val(CurrentVal) > 0 Then
+                            If Val(CurrentVal) > 0 AndAlso i <> 13 Then
                                 CheckBankChallan(ch, i)
                             End If
                         Case 14 'Transfer Voucher Date
