@@ -188,7 +188,7 @@ Partial Public Class Frm_ExcelUtility
                                     checkChallanDate(iRow, iCol)
                                     ' The date gets the second check only when there is a challan
                                     ' amount and the date is not blank.
-                                    If Val((Trim(sheetChallan.Cells(iRow, 8).DisplayText.ToString()) > 0)) And sheetChallan.Cells(iRow, iCol).DisplayText.ToString() <> "" Then
+                                    If Val(Trim(sheetChallan.Cells(iRow, 8).DisplayText.ToString())) > 0 And sheetChallan.Cells(iRow, iCol).DisplayText.ToString() <> "" Then
                                         CheckDate(iRow, iCol)
                                     End If
                                 Case Is = 12
