@@ -31,6 +31,7 @@ Partial Public Class Frm_ExcelUtility
         Dim Message As String
         Dim sb As New StringBuilder
         Dim i As Integer = 0
+        Dim isUpdating As Boolean = False
 
         Try
             iDeducteeInfo = 0
@@ -44,13 +45,14 @@ Partial Public Class Frm_ExcelUtility
                 NewSectionColno = 2
                 strSheetname = "New Collectee Details"
             Else
-                sheet = workbook.Worksheets.Item(strSheetname)
+                sheet = workbook.Worksheets.Item("Collectee Details")
                 NewSectionColno = 0
                 strSheetname = "Collectee Details"
             End If
 
             Dim range1 As Range = sheet.GetDataRange()
             workbook.BeginUpdate()
+            isUpdating = True
             Dim MaxRowCount As Integer = 0
             ' This is only an upper bound, the last data row plus 100. The loop normally stops
             ' earlier at the first fully blank row. Scanning starts at row index 2, below the
@@ -245,6 +247,7 @@ Partial Public Class Frm_ExcelUtility
                 DT_DeducteeDetails.AcceptChanges()
             End If
             workbook.EndUpdate()
+            isUpdating = False
 
             ' If the total is still 0 but row 2 has section, name and PAN, one collectee is
             ' assumed so the warning below is not shown.
@@ -259,6 +262,7 @@ Partial Public Class Frm_ExcelUtility
                 MsgBox(" Their should be atleast one Deductee ", MsgBoxStyle.Information, " No Data Available ")
             End If
         Catch ex As Exception
+            If isUpdating Then workbook.EndUpdate()
             FinishWaiting()
             CreateLog(ex, Me.Name, "FillDeductee27EQ_Data")
             MsgBox(ex.Message.ToString)
