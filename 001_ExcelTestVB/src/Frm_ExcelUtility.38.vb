@@ -31,7 +31,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Runs the whole export. It checks activation and the permitted financial year, reads the
     ''' deductor sheet and prompts for a save path. It copies the certificate and watermark beside
     ''' the output, can fetch the challan status file, then writes the text file and revalidates.
-    ''' Any exception closes the wait screen and is only logged, with no message to the user.
+    ''' Any exception closes the wait screen, is logged and is reported to the user.
     ''' </summary>
     Private Sub Generatefile(sender As Object, e As EventArgs)
         Try
@@ -154,7 +154,7 @@ Partial Public Class Frm_ExcelUtility
             ' accepted. If no flag is set, generation is refused.
             If boolPermit20262027 = True Then
                 ' CDbl throws on a non-numeric AccYear, such as an empty year cell. The outer
-                ' Catch then logs it and the user sees no message.
+                ' Catch then logs it and shows the user a message.
                 If CDbl(AccYear) > 2026 Then
                     MsgBox("You are not authorised to generate your file for F.Y. 2027-2028")
                     Exit Sub
@@ -353,10 +353,12 @@ Partial Public Class Frm_ExcelUtility
 
                 savewhere = savedailog.FileName
 
+            Else
+                savewhere = ""
             End If
 
-            ' savewhere is a form field. A cancelled dialog leaves whatever it held from an
-            ' earlier export, so this check only stops an empty value.
+            ' savewhere is a form field. A cancelled dialog clears it, so this check stops the
+            ' export when no name was chosen.
             If Len(savewhere) > 0 Then
 
             Else
@@ -383,7 +385,7 @@ Partial Public Class Frm_ExcelUtility
                     fsoGen1.CopyFile(cerfilepath, copypath & "\" & cername, True)
                 Else
                     cerfilepath = Replace(TDSCPCfilepath, "Settings", cername, 1, -1, CompareMethod.Binary)
-                    fsoGen1.CopyFile(cerfilepath, copypath & "\" & cername, True)
+                    If fsoGen1.FileExists(cerfilepath) Then fsoGen1.CopyFile(cerfilepath, copypath & "\" & cername, True)
                 End If
 
                 If fsoGen1.FileExists(wartermarkpdfpath) Then
@@ -500,6 +502,7 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             FinishWaiting()
             CreateLog(ex, Me.Name, "Generatefile")
+            MsgBox("File generation failed: " & ex.Message)
         End Try
     End Sub
 
