@@ -30,7 +30,8 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Returns the handle of the last process whose main window title contains wName. The match is
     ''' a case-sensitive substring match, and the loop does not stop at the first hit. If nothing
-    ''' matches, or enumeration throws before a match, the result is IntPtr.Zero.
+    ''' matches, the result is IntPtr.Zero. A process whose title cannot be read is logged and
+    ''' skipped.
     ''' </summary>
     Public Function GetWindowHandleByTitle(wName As String) As IntPtr
         Dim hwnd As IntPtr = IntPtr.Zero
@@ -39,14 +40,19 @@ Partial Public Class Frm_ExcelUtility
             LocalByName = Process.GetProcesses()
 
             For Each p As Process In LocalByName
-                If p.MainWindowTitle.Contains(wName) Then
-                    hwnd = p.MainWindowHandle
-                End If
-                ' This logs every process title scanned, not only the matching ones.
-                CreateLog("running For Each = " & p.MainWindowTitle.ToString, "GetWindowHandleByTitle", "cmdExport_click")
+                Try
+                    If p.MainWindowTitle.Contains(wName) Then
+                        hwnd = p.MainWindowHandle
+                    End If
+                    ' This logs every process title scanned, not only the matching ones.
+                    CreateLog("running For Each = " & p.MainWindowTitle.ToString, "GetWindowHandleByTitle", "cmdExport_click")
+                Catch ex As Exception
+                    CreateLog(ex, Me.Name, "GetWindowHandleByTitle")
+                End Try
             Next
 
         Catch ex As Exception
+            CreateLog(ex, Me.Name, "GetWindowHandleByTitle")
         End Try
         Return hwnd
     End Function
