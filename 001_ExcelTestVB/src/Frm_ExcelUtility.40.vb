@@ -70,13 +70,13 @@ Partial Public Class Frm_ExcelUtility
 
     Private Sub checkChallanDate(r As Double, c As Double)
         Try
-            ' Any text that CDate cannot parse raises an error, and the Catch swallows it, so the
-            ' cell keeps its colour.
+            ' Any text that CDate cannot parse raises an error, and the Catch marks the cell
+            ' red.
             If Trim(sheetChallan.Cells(r, c).DisplayText.ToString()) = "" Or CDate(sheetChallan.Cells(r, c).DisplayText.ToString()) > Date.Today Then
                 sheetChallan.Cells(r, c).FillColor = Color.Red
             End If
         Catch ex As Exception
-
+            sheetChallan.Cells(r, c).FillColor = Color.Red
         End Try
     End Sub
     ''' <summary>
