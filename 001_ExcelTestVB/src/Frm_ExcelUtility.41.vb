@@ -371,9 +371,9 @@ Partial Public Class Frm_ExcelUtility
                 Pr = False
             End If
         Else
-            ' For section A this period only a rate equal to 1 passes: the string "1" is converted
-            ' to the number 1 for the comparison, so both 0.5 and 2 return False.
-            If section = "A" And Val(rate) <> "1" Then 'Before 14.05.2020.
+            ' For section A this period the minimum is 1, so 0.5 returns False while 1 and 2
+            ' pass.
+            If section = "A" And Val(rate) < 1 Then 'Before 14.05.2020.
                 Pr = False
             ElseIf section = "B" And Val(rate) < 2.5 Then
                 Pr = False
