@@ -27,19 +27,18 @@ Partial Public Class Frm_ExcelUtility
         ifValueIsZeroChallan(r, c)
 
         CurrentVal = Trim(sheetChallan.Cells(r, c).DisplayText.ToString)
-        ' Val keeps only the leading number, so "250.50 Rs" becomes "250.5".
-        CurrentVal = Val(CurrentVal)
 
         If Len(CurrentVal) > 0 Then
-            CurrentVal = Val(CurrentVal)
-            If Len(CurrentVal) = 0 Then
-                CurrentVal = 0
-            End If
-
             If Not IsNumeric(CurrentVal) Then
                 sheetChallan.Cells(r, c).FillColor = Color.Red
                 AddErrorInList("Challan Details", r + 1, sheetChallan.Cells(r, c).DisplayText.ToString, "Invalid Amount of payment.", sheetChallan.Cells(r, c).GetReferenceA1.ToString, "0")
 
+            End If
+
+            ' Val keeps only the leading number, so "250.50 Rs" becomes "250.5".
+            CurrentVal = Val(CurrentVal)
+            If Len(CurrentVal) = 0 Then
+                CurrentVal = 0
             End If
 
         Else
