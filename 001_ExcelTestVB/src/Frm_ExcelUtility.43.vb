@@ -34,7 +34,7 @@ Partial Public Class Frm_ExcelUtility
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
                             ' Logged row is cnt + 1 to match the 1-based row the user sees, e.g.
                             ' cnt 0 is reported as row 1, cell B1.
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid TAN.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid TAN.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
 
                         ' Stored upper-cased and written back whether or not the TAN passed, so
@@ -51,7 +51,7 @@ Partial Public Class Frm_ExcelUtility
                             If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) <> "" Then
                                 If IsValidPAN(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = False Then
                                     sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                                    AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid PAN.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                                    AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid PAN.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                                 End If
                             End If
                         End If
@@ -62,16 +62,16 @@ Partial Public Class Frm_ExcelUtility
                         ' Name must be 1 to 75 characters after trimming.
                         If Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) <= 0 Or Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) > 75 Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Name of Deductor", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Name of Deductor", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 3
                         ' AccYear is a String compared with a number. Non-numeric text throws
-                        ' here, the outer Catch swallows it, and rows from 3 on stay unchecked.
+                        ' here, the outer Catch records it, and rows from 3 on stay unchecked.
                         ' Branch/Division is required only before 2026.
                         If AccYear < 2026 Then
                             If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" Then
                                 sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                                AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Branch/ Division", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Branch/ Division", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                             End If
                         End If
 
@@ -80,27 +80,27 @@ Partial Public Class Frm_ExcelUtility
                         ' below only enforce the 25-character limit and may be blank.
                         If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" Or Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Flat / Door/ Block No.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Flat / Door/ Block No.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 5
                         If Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Name of Premises / Building", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Name of Premises / Building", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 6
                         If Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Road / Street / Lane", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Road / Street / Lane", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 7
                         If Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Area / Locality", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Area / Locality", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 9 'state
                         If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid STATE", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid STATE", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         Else
                             ' Non-empty state is passed by position, not text, so CheckStateName
                             ' reads and colours the cell itself.
@@ -111,13 +111,13 @@ Partial Public Class Frm_ExcelUtility
                         ' here.
                         If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid PIN", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid PIN", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 14
                         ' Only emptiness is checked; any non-blank value passes.
                         If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Change of Address of Deductor ", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Change of Address of Deductor ", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 15
 
@@ -125,7 +125,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.White
                         If Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) <= 0 Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Status of Deductor.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Status of Deductor.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                         ' "O" is rewritten to "K" before the "C" test below, so the value written
                         ' here is what that test sees.
@@ -135,7 +135,7 @@ Partial Public Class Frm_ExcelUtility
                         ' "C" is rejected even though it is non-empty.
                         If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString.ToUpper) = "C" Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Status of Deductor.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Status of Deductor.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 16
@@ -146,26 +146,26 @@ Partial Public Class Frm_ExcelUtility
 
                         If Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) <= 0 Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Name of the Person Responsible for Deduction.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Name of the Person Responsible for Deduction.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 17
                         If Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString())) <= 0 Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Designation of the Person Responsible.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Designation of the Person Responsible.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                         ' Column C of this row is checked with IsValidPAN unconditionally, with no
                         ' PANNOTREQD exemption as row 1 has.
                         If IsValidPAN(sheetDeductor.Cells(cnt, 2).DisplayText.ToString()) = False Then
                             sheetDeductor.Cells(cnt, 2).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, 2).DisplayText.ToString(), "Invalid PAN of Responsible Person.", sheet.Cells(cnt, 2).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, 2).DisplayText.ToString(), "Invalid PAN of Responsible Person.", sheetDeductor.Cells(cnt, 2).GetReferenceA1.ToString, "0")
                         End If
                         sheetDeductor.Cells(cnt, 2).SetValue(Trim(sheetDeductor.Cells(cnt, 2).DisplayText.ToString()).ToUpper)
                     Case 18
                         sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.White
                         If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Address of Responsible Person.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Address of Responsible Person.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 19
                         Dim STD As String = Len(Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()))
@@ -207,7 +207,7 @@ Partial Public Class Frm_ExcelUtility
 
                         If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid State.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid State.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         Else
                             CheckStateName(cnt, cntcol)
                         End If
@@ -222,7 +222,7 @@ Partial Public Class Frm_ExcelUtility
 
                         If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid PIN.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid PIN.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                         End If
                     Case 26  'telephone
                         sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.White
@@ -234,7 +234,7 @@ Partial Public Class Frm_ExcelUtility
                             ' either one is enough.
                             If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" And Trim(sheetDeductor.Cells(12, cntcol).DisplayText.ToString()) = "" Then
                                 sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                                AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Telephone No.", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid Telephone No.", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                             End If
 
                             ' A value in row 12 makes row 11 (STD) required. The error is logged
@@ -242,7 +242,7 @@ Partial Public Class Frm_ExcelUtility
                             If Trim(sheetDeductor.Cells(12, cntcol).DisplayText.ToString()) <> "" Then
                                 If Trim(sheetDeductor.Cells(11, cntcol).DisplayText.ToString()) = "" Then 'STD
                                     sheetDeductor.Cells(11, cntcol).FillColor = System.Drawing.Color.Red
-                                    AddErrorInList("Deductor Detail", 12, sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid STD No.", sheet.Cells(11, cntcol).GetReferenceA1.ToString, "0")
+                                    AddErrorInList("Deductor Detail", 12, sheetDeductor.Cells(11, cntcol).DisplayText.ToString(), "Invalid STD No.", sheetDeductor.Cells(11, cntcol).GetReferenceA1.ToString, "0")
                                 End If
                             End If
                         End If
@@ -257,14 +257,14 @@ Partial Public Class Frm_ExcelUtility
                             ' Error only when both this row and row 13 are blank.
                             If Trim(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString()) = "" And Trim(sheetDeductor.Cells(13, cntcol).DisplayText.ToString()) = "" Then
                                 sheetDeductor.Cells(cnt, cntcol).FillColor = System.Drawing.Color.Red
-                                AddErrorInList("Deductor Detail", (cnt + 1), sheet.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid EMAIL", sheet.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", (cnt + 1), sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString(), "Invalid EMAIL", sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
                             End If
 
                             ' Row 13 goes through IsValidEmail whenever AccYear is after 2009,
                             ' independent of the blank test above. It is logged as row 14.
                             If IsValidEmail(sheetDeductor.Cells(13, cntcol).DisplayText.ToString()) = False Then
                                 sheetDeductor.Cells(13, cntcol).FillColor = System.Drawing.Color.Red
-                                AddErrorInList("Deductor Detail", 14, sheet.Cells(13, cntcol).DisplayText.ToString(), "Invalid EMAIL", sheet.Cells(13, cntcol).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", 14, sheetDeductor.Cells(13, cntcol).DisplayText.ToString(), "Invalid EMAIL", sheetDeductor.Cells(13, cntcol).GetReferenceA1.ToString, "0")
                             End If
                         End If
 
@@ -302,10 +302,10 @@ Partial Public Class Frm_ExcelUtility
                         If Val(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString) <= 0 Then
                             sheetDeductor.Cells(cnt, cntcol).Value = 0
                         End If
-                        If Val(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString) <> Val(dlTotalNoDeductee) Then
-                            ' Only rewritten when the cell differs from dlTotalNoDeductee, and
-                            ' then set to one more than it. With dlTotalNoDeductee = 4, a cell
-                            ' showing 4 stays 4, while a cell showing 3 or 5 becomes 5.
+                        If Val(sheetDeductor.Cells(cnt, cntcol).DisplayText.ToString) <> Val(dlTotalNoDeductee + 1) Then
+                            ' Only rewritten when the cell differs from one more than
+                            ' dlTotalNoDeductee, and then set to that value. With dlTotalNoDeductee
+                            ' = 4, a cell showing 5 stays 5, while a cell showing 3 or 4 becomes 5.
                             sheetDeductor.Cells(cnt, cntcol).SetValue(Val(dlTotalNoDeductee + 1))
                         End If
 
@@ -333,6 +333,7 @@ Partial Public Class Frm_ExcelUtility
             ' earlier marks and values in place.
             CreateLog("verify_Deductor Checking.. End", "Excel 26Q", "verify_Deductor")
         Catch ex As Exception
+            AddErrorInList("Deductor Detail", (cnt + 1), "", ex.Message, sheetDeductor.Cells(cnt, cntcol).GetReferenceA1.ToString, "0")
         End Try
     End Sub
 
