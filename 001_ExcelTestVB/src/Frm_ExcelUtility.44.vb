@@ -98,7 +98,7 @@ Partial Public Class Frm_ExcelUtility
                             AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Name of Premises / Building", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 6
-
+                        sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
                             AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Road / Street / Lane", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
@@ -153,7 +153,7 @@ Partial Public Class Frm_ExcelUtility
 
                         End If
                     Case 16
-                        sheetDeductor.Cells(i, 2).FillColor = Color.White
+                        sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) <= 0 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
                             AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Name of the Person Responsible for Deduction.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
@@ -249,7 +249,7 @@ Partial Public Class Frm_ExcelUtility
                             ' logged as row 12, the one-based number of index 11.
                             If Trim(sheetDeductor.Cells(12, j).DisplayText.ToString()) <> "" AndAlso Trim(sheetDeductor.Cells(11, j).DisplayText.ToString()) = "" Then
                                 sheetDeductor.Cells(11, j).FillColor = Color.Red
-                                AddErrorInList("Deductor Detail", 12, sheet.Cells(i, j).DisplayText.ToString(), "Invalid STD No.", sheet.Cells(11, j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", 12, sheet.Cells(11, j).DisplayText.ToString(), "Invalid STD No.", sheet.Cells(11, j).GetReferenceA1.ToString, "0")
                             End If
                         End If
                     Case 27
