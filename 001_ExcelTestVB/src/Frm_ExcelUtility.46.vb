@@ -171,6 +171,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub DeleteAllWithinChallanMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteAllWithinChallanMenu.Click
         Dim CellStartRefValue As String
         Dim ChallanSerialNo As String
+        Dim UpdateLocked As Boolean = False
         ' Cancelling the box or entering no digits makes Val return 0, so the search then looks
         ' for "0". Val also keeps only the leading number, so "12A" is treated as 12.
         ChallanSerialNo = InputBox("Please enter challan serial number", "Delete multiple deductee", "")
@@ -186,6 +187,7 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Lock the spreadsheet.
                 workbook.BeginUpdate()
+                UpdateLocked = True
                 ' Goes 100 rows past the data so the number format also covers rows just below it.
                 Dim LastRowNum As Integer = sheet.GetDataRange().BottomRowIndex + 100
 
@@ -238,6 +240,7 @@ Partial Public Class Frm_ExcelUtility
                     Next
                     ' Unlock the spreadsheet.
                     workbook.EndUpdate()
+                    UpdateLocked = False
                 End If
 
             ElseIf FormName = "27EQ" Then
@@ -249,6 +252,7 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Lock the spreadsheet.
                 workbook.BeginUpdate()
+                UpdateLocked = True
                 Dim LastRowNum As Integer = sheet.GetDataRange().BottomRowIndex + 100
                 sheet.Range("T2:T" & LastRowNum + 1).NumberFormat = "#####"
 
@@ -274,6 +278,8 @@ Partial Public Class Frm_ExcelUtility
                     Rno = 0
                     For Each cell As DevExpress.Spreadsheet.Cell In sheet.Search(searchText, searchOptions)
                         Rno = cell.RowIndex
+                        Dim challno As String = sheet.Cells(Rno, 19).DisplayText.Trim().ToUpper()
+                        If challno = Val(ChallanSerialNo).ToString Then
                         ' Zeroes the amount columns F, G, J, L, M, N, O and Q.
                         sheet.Cells(Rno, 5).SetValue("0.00")
                         sheet.Cells(Rno, 6).SetValue("0.00")
@@ -287,15 +293,18 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range("AI" & Rno + 1 & ":AS" & Rno + 1).FillColor = Color.Yellow
                         ' Column AC marks the row as "Modify".
                         sheet.Cells(Rno, 28).SetValue("Modify")
+                        End If
                     Next
-                    ' Unlock the spreadsheet.
-                    workbook.EndUpdate()
                 End If
+                ' Unlock the spreadsheet.
+                workbook.EndUpdate()
+                UpdateLocked = False
                 MsgBox("Successfully Modifed")
             End If
 
         Catch ex As Exception
-
+            If UpdateLocked Then workbook.EndUpdate()
+            MsgBox(ex.Message)
         End Try
 
     End Sub
