@@ -31,7 +31,7 @@ Partial Public Class Frm_ExcelUtility
         SheetSalary = DocumentX.Worksheets("Salary Detail")
         Dim AreaX As CellRange = SheetSalary.GetDataRange()
         Dim LastRow As Integer = AreaX.BottomRowIndex
-        ' Updates are suspended while the sheet is read, and EndUpdate after the loop resumes
+        ' Updates are suspended while the sheet is read, and EndUpdate in Finally resumes
         ' them.
         DocumentX.BeginUpdate()
         CreateLog("Filling Salary .. start", "Excel 24Q", "FillSalaryDetails_DT")
@@ -107,7 +107,6 @@ Partial Public Class Frm_ExcelUtility
                     iDeducteeInfo = iDeducteeInfo + 1
                 Next
             End With
-            DocumentX.EndUpdate()
             ' AcceptChanges marks the loaded rows as Unchanged, so anything that later looks for
             ' Added rows will not see them. It is skipped when the sheet holds data only in its
             ' first row.
@@ -121,6 +120,8 @@ Partial Public Class Frm_ExcelUtility
             CreateLog(ex, Me.Name, "FillSalaryDetails_DT")
             MsgBox(ex.Message.ToString)
 
+        Finally
+            DocumentX.EndUpdate()
         End Try
     End Sub
     ''' <summary>
@@ -267,7 +268,7 @@ Partial Public Class Frm_ExcelUtility
                             NewRow("TypeOfChange") = "D"
                         ElseIf CType(SheetSalary.Cells.Item(CurRow, 59), Range).DisplayText.ToString.ToUpper = "ADD" Then
                             NewRow("TypeOfChange") = "A"
-                        ElseIf CType(SheetSalary.Cells.Item(CurRow, 59), Range).DisplayText.ToString = "Pan Modify" Then
+                        ElseIf CType(SheetSalary.Cells.Item(CurRow, 59), Range).DisplayText.ToString.ToUpper = "Pan Modify".ToUpper Then
                             NewRow("TypeOfChange") = "PM"
                         End If
                         ' The record number sits at column 80, past the superannuation columns.
@@ -277,7 +278,6 @@ Partial Public Class Frm_ExcelUtility
                     iDeducteeInfo = iDeducteeInfo + 1
                 Next
             End With
-            DocumentX.EndUpdate()
             If LastRow > 0 Then
                 DT_SalaryDetails.AcceptChanges()
             End If
@@ -288,6 +288,8 @@ Partial Public Class Frm_ExcelUtility
             CreateLog(ex, Me.Name, "FillSalaryDetailsNew_DT")
             MsgBox(ex.Message.ToString)
 
+        Finally
+            DocumentX.EndUpdate()
         End Try
     End Sub
     Private Sub Label11_Click(sender As Object, e As EventArgs) Handles Label11.Click
