@@ -24,6 +24,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub FillSalarySection194P_DT()
         Dim currRow As Double, RowsCnt As Integer
         Dim dtTmp As DataTable
+        Dim bUpdating As Boolean = False
         Dim sPAN, sAmt, sTmp, sQry As String
 
         CreateSalaryDetails194P_table()
@@ -53,8 +54,9 @@ Partial Public Class Frm_ExcelUtility
             ' 2 up is a candidate. Rows 0 and 1 are never read.
             RowsCnt = SheetSalary194P.GetDataRange.BottomRowIndex
 
-            ' Batches sheet access until EndUpdate, which runs only after the loop has finished.
+            ' Batches sheet access until EndUpdate, which runs after the loop or in the Catch block.
             workbook.BeginUpdate()
+            bUpdating = True
 
             Dim dRow As DataRow
             For currRow = 2 To RowsCnt
@@ -156,12 +158,14 @@ Partial Public Class Frm_ExcelUtility
 
 
             workbook.EndUpdate()
+            bUpdating = False
             ' Marks the imported rows as Unchanged, so a later GetChanges on this table returns
             ' only edits made after the import.
             If iDeducteeInfo > 0 Then DT_SalarySection194P.AcceptChanges()
             CreateLog("Filling Salary .. End", "Excel 24Q", "FillSalarySection194P_DT")
 
         Catch ex As Exception
+            If bUpdating Then workbook.EndUpdate()
             ' Ends the waiting state before the modal message box is shown.
             FinishWaiting()
             CreateLog(ex, Me.Name, "FillSalarySection194P_DT")
