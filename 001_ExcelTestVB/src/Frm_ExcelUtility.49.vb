@@ -25,6 +25,7 @@ Partial Public Class Frm_ExcelUtility
         iDeducteeInfo = 0
         Dim dr As DataRow
         Dim i As Double
+        Dim batchUpdating As Boolean = False
         Try
             SalaryRows = 0
 
@@ -37,6 +38,7 @@ Partial Public Class Frm_ExcelUtility
             ' read.
             Dim RowNo As Integer = SheetSalary.GetDataRange.BottomRowIndex
             CType(workbook, DevExpress.Utils.IBatchUpdateable).BeginUpdate()
+            batchUpdating = True
             CreateLog("Filling Salary .. start", "Excel 24Q", "FillSalaryNewfromfy2018_DT")
             StartWaiting("")
 
@@ -184,14 +186,14 @@ Partial Public Class Frm_ExcelUtility
                     ' Column 95 is not read. The record number comes from column 96.
                     dr("EmpRecordNo") = Val(SheetSalary.Cells(i, 96).DisplayText.ToString)
 
-                    ' "Delete" and "ADD" are matched case-insensitively, but "Pan Modify" must
-                    ' match exactly. Any other text in column 94 leaves TypeOfChange unset, and
+                    ' "Delete", "ADD" and "Pan Modify" are matched case-insensitively.
+                    ' Any other text in column 94 leaves TypeOfChange unset, and
                     ' the row is still added.
                     If SheetSalary.Cells(i, 94).DisplayText.ToString.ToUpper() = "Delete".ToUpper() Or SheetSalary.Cells(i, 94).DisplayText.ToString.ToUpper() = "Delete".ToUpper() Then
                         dr("TypeOfChange") = "D"
                     ElseIf SheetSalary.Cells(i, 94).DisplayText.ToString.ToUpper() = "ADD" Or SheetSalary.Cells(i, 94).DisplayText.ToString.ToUpper() = "ADD" Then
                         dr("TypeOfChange") = "A"
-                    ElseIf SheetSalary.Cells(i, 94).DisplayText.ToString() = "Pan Modify" Or SheetSalary.Cells(i, 94).DisplayText.ToString() = "Pan Modify" Then
+                    ElseIf SheetSalary.Cells(i, 94).DisplayText.ToString.ToUpper() = "Pan Modify".ToUpper() Or SheetSalary.Cells(i, 94).DisplayText.ToString.ToUpper() = "Pan Modify".ToUpper() Then
                         dr("TypeOfChange") = "PM"
                     End If
 
@@ -205,6 +207,7 @@ Partial Public Class Frm_ExcelUtility
 
             Next
 
+            batchUpdating = False
             CType(workbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
             If RowNo > 0 Then
                 ' AcceptChanges sets the new rows to Unchanged, so their RowState no longer
@@ -214,6 +217,10 @@ Partial Public Class Frm_ExcelUtility
             FinishWaiting()
             CreateLog("Filling Salary .. End", "Excel 24Q", "FillSalaryNewfromfy2018_DT")
         Catch ex As Exception
+            If batchUpdating Then
+                batchUpdating = False
+                CType(workbook, DevExpress.Utils.IBatchUpdateable).EndUpdate()
+            End If
 
             ' Closes the wait indicator on failure as well. Rows added before the error stay in
             ' the table without AcceptChanges.
