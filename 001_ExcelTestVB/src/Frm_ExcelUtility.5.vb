@@ -446,9 +446,8 @@ Partial Public Class Frm_ExcelUtility
             End If
 
         Else
-            ' Comparing Val's number with the string "1" converts "1" to a number, so "A" passes
-            ' only when the rate is exactly 1: "1" and "1.0" pass, while "0.5" and "2" fail.
-            If section = "A" And Val(rate) <> "1" Then
+            ' "A" needs a rate of at least 1: "1" and "2" pass, while "0.5" fails.
+            If section = "A" And Val(rate) < 1 Then
                 res = False
             ElseIf section = "B" And Val(rate) < 2.5 Then
                 res = False
