@@ -38,6 +38,7 @@ Partial Public Class Frm_ExcelUtility
         Dim newDR14 As DataRow
         Dim iRowCount As Integer = 0
         Dim tmpIsModify As String = ""
+        Dim isUpdating As Boolean = False
         Try
             TotalError = 0
             dlDeducteeTotal = 0
@@ -50,6 +51,7 @@ Partial Public Class Frm_ExcelUtility
             If sheet.IsProtected Then sheet.Unprotect("YOUR_SHEET_PASSWORD")
             sheetDeductor = workbook.Worksheets("Deductor Details")
             workbook.BeginUpdate()
+            isUpdating = True
             ' A section code typed in the deductor sheet wins. Otherwise the deductor type letter
             ' picks it: the listed letters give 92A, and any other letter or a blank gives 92B.
             If Trim(sheetDeductor.Cells(15, 11).DisplayText) <> "" Then
@@ -185,6 +187,7 @@ Partial Public Class Frm_ExcelUtility
                     End If
                 Next
                 workbook.EndUpdate()
+                isUpdating = False
                 If rowsCount > 0 Then
                     ' Marks loaded rows as Unchanged, so they no longer show up as Added rows.
                     DT_DeducteeDetails.AcceptChanges()
@@ -203,6 +206,8 @@ Partial Public Class Frm_ExcelUtility
             FinishWaiting()
             Call CreateLog(ex, Me.Name, "CreateDeductee24Q_Data")
             MsgBox(ex.Message.ToString)
+        Finally
+            If isUpdating Then workbook.EndUpdate()
         End Try
     End Sub
 
