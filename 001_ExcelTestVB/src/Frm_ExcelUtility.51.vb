@@ -129,14 +129,14 @@ Partial Public Class Frm_ExcelUtility
                 ' formula, whose references shift per row. For years before 2026 the results are
                 ' pasted into K and M as plain values, then AE is cleared. Example: H=1000, I=100,
                 ' J=44 gives K=M=1144.
-                sheet.Range("AE3:AE" + iTotalRow.ToString).Formula = "=SUM(H3,I3,J3)"
+                sheet.Range("AE3:AE" + (iTotalRow + 1).ToString).Formula = "=SUM(H3,I3,J3)"
                 If Val(AccYear) < 2026 Then
-                    sheet.Range("K3:K" + iTotalRow.ToString).CopyFrom(sheet.Range("AE3:AE" + iTotalRow.ToString), PasteSpecial.Values)
+                    sheet.Range("K3:K" + (iTotalRow + 1).ToString).CopyFrom(sheet.Range("AE3:AE" + (iTotalRow + 1).ToString), PasteSpecial.Values)
 
-                    sheet.Range("M3:M" + iTotalRow.ToString).CopyFrom(sheet.Range("AE3:AE" + iTotalRow.ToString), PasteSpecial.Values)
+                    sheet.Range("M3:M" + (iTotalRow + 1).ToString).CopyFrom(sheet.Range("AE3:AE" + (iTotalRow + 1).ToString), PasteSpecial.Values)
                 End If
 
-                sheet.Range("AE3:AE" + iTotalRow.ToString).Clear()
+                sheet.Range("AE3:AE" + (iTotalRow + 1).ToString).Clear()
             End If
 
 
