@@ -156,16 +156,14 @@ Partial Public Class Frm_ExcelUtility
                     SalaryInf(SalaryRows).Taxdeducted_superannuationfund = SheetSalary.Cells(i, 57).DisplayText.ToString()
                     SalaryInf(SalaryRows).GrossTotalIncome_superannuationfund = SheetSalary.Cells(i, 58).DisplayText.ToString()
 
-                    ' Delete and ADD are matched in any casing. "PM" is set only for the exact
-                    ' text "Pan Modify"; other casings pass the filter above but leave
-                    ' TypeOfChange as it was.
+                    ' Delete, ADD and Pan Modify are all matched in any casing.
                     If SheetSalary.Cells(i, 59).DisplayText.ToString.ToUpper = "Delete".ToUpper Then
 
                         SalaryInf(SalaryRows).TypeOfChange = "D"
                     ElseIf SheetSalary.Cells(i, 59).DisplayText.ToString.ToUpper = "ADD" Then
 
                         SalaryInf(SalaryRows).TypeOfChange = "A"
-                    ElseIf SheetSalary.Cells(i, 59).DisplayText.ToString = "Pan Modify" Then
+                    ElseIf SheetSalary.Cells(i, 59).DisplayText.ToString.ToUpper = "PAN Modify".ToUpper Then
 
                         SalaryInf(SalaryRows).TypeOfChange = "PM"
                     End If
@@ -178,6 +176,8 @@ Partial Public Class Frm_ExcelUtility
             Next
             FinishWaiting()
         Catch ex As Exception
+            MsgBox(ex.Message.ToString)
+            CreateLog(ex, Me.Name, "GetSalaryDataNew")
             FinishWaiting()
         End Try
     End Sub
@@ -251,7 +251,7 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf SheetSalary.Cells(i, 27).DisplayText.ToString.ToUpper = "ADD" Then
 
                         SalaryInf(SalaryRows).TypeOfChange = "A"
-                    ElseIf SheetSalary.Cells(i, 27).DisplayText.ToString = "Pan Modify" Then
+                    ElseIf SheetSalary.Cells(i, 27).DisplayText.ToString.ToUpper = "PAN Modify".ToUpper Then
 
                         SalaryInf(SalaryRows).TypeOfChange = "PM"
                     End If
