@@ -232,6 +232,7 @@ Partial Public Class Frm_ExcelUtility
             FinishWaiting()
 
         Catch ex As Exception
+            CreateLog("GetSalaryDataNew2018 error: " & ex.Message, "Excel 24Q", "GetSalaryDataNew2018")
             FinishWaiting()
         End Try
     End Sub
