@@ -58,9 +58,8 @@ Partial Public Class Frm_ExcelUtility
                     ' get different names.
                     s.FileName = "Template Deductee Revise24QNew " & Format(Now(), "dd MMM yyyy hh mm ss")
                     s.Filter = "Excel Files |*.xlsm"
-                    ' The dialog's return value is not read. The save below depends only on
-                    ' FileName being non-blank after the dialog closes.
-                    s.ShowDialog()
+                    ' A cancelled dialog clears FileName, so nothing is saved below.
+                    If s.ShowDialog() <> Windows.Forms.DialogResult.OK Then s.FileName = ""
                     ' For 24Q the fourth sheet (Sheets is 1-based) is renamed, activated and
                     ' unhidden before sheet 1 is hidden. Excel will not hide the last visible
                     ' sheet, so this order keeps at least one sheet visible.
@@ -76,8 +75,8 @@ Partial Public Class Frm_ExcelUtility
                         wb.Application.DisplayAlerts = False
                         wb.SaveAs(s.FileName)
                         wb.Application.DisplayAlerts = True
+                        MsgBox("Exported Successfully")
                     End If
-                    MsgBox("Exported Successfully")
                     ' Collecting and waiting for finalizers clears unreferenced COM wrappers
                     ' first. FinalReleaseComObject then drops the workbook and application
                     ' wrappers to zero references.
@@ -96,7 +95,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim d As New Windows.Forms.SaveFileDialog
                 d.FileName = "Template Deductee Revise24QNew " & Format(Now(), "dd MMM yyyy hh mm ss")
                 d.Filter = "Excel Files |*.xlsm"
-                d.ShowDialog()
+                If d.ShowDialog() <> Windows.Forms.DialogResult.OK Then d.FileName = ""
                 ws = wb.Sheets(4)
                 ws.Name = "Deductee Details 24Q"
                 ws.Activate()
@@ -106,8 +105,8 @@ Partial Public Class Frm_ExcelUtility
                     wb.Application.DisplayAlerts = False
                     wb.SaveAs(d.FileName)
                     wb.Application.DisplayAlerts = True
+                    MsgBox("Exported Successfully")
                 End If
-                MsgBox("Exported Successfully")
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 FinalReleaseComObject(wb)
@@ -125,17 +124,16 @@ Partial Public Class Frm_ExcelUtility
                     Dim a As New Windows.Forms.SaveFileDialog
                     a.FileName = "Template New Deductee Revise26QNew " & Format(Now(), "dd MMM yyyy hh mm ss")
                     a.Filter = "Excel Files |*.xlsm"
-                    a.ShowDialog()
+                    If a.ShowDialog() <> Windows.Forms.DialogResult.OK Then a.FileName = ""
                     CreateLog("Step 3", "Frm_ExcelUtility", "btnExportTemplate_Click")
                     If Trim(a.FileName) <> "" Then
-                        ' The copy runs only when FileName is non-blank; the success message below
-                        ' is shown either way.
+                        ' The copy and the success message run only when FileName is non-blank.
                         FileCopy(Application.StartupPath & "\ReviseAddedDeducteeTemplate_2026.xlsm", a.FileName)
+                        MsgBox("Exported Successfully")
                     End If
 
                     CreateLog("Step 7", "Frm_ExcelUtility", "btnExportTemplate_Click")
 
-                    MsgBox("Exported Successfully")
                     GC.Collect()
                     GC.WaitForPendingFinalizers()
 
@@ -160,15 +158,15 @@ Partial Public Class Frm_ExcelUtility
                 Dim dialog As New Windows.Forms.SaveFileDialog
                 dialog.FileName = "Template Deductee Revise26QNew " & Format(Now(), "dd MMM yyyy hh mm ss")
                 dialog.Filter = "Excel Files |*.xlsm"
-                dialog.ShowDialog()
+                If dialog.ShowDialog() <> Windows.Forms.DialogResult.OK Then dialog.FileName = ""
                 CreateLog("Step 3", "Frm_ExcelUtility", "btnExportTemplate_Click")
                 If Trim(dialog.FileName) <> "" Then
                     FileCopy(Application.StartupPath & "\ReviseAddedDeducteeTemplate.xlsm", dialog.FileName)
+                    MsgBox("Exported Successfully")
                 End If
 
                 CreateLog("Step 7", "Frm_ExcelUtility", "btnExportTemplate_Click")
 
-                MsgBox("Exported Successfully")
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 Exit Sub
@@ -184,7 +182,7 @@ Partial Public Class Frm_ExcelUtility
                     Dim s As New Windows.Forms.SaveFileDialog
                     s.FileName = "Template New Deductee Revise27QNew " & Format(Now(), "dd MMM yyyy hh mm ss")
                     s.Filter = "Excel Files |*.xlsm"
-                    s.ShowDialog()
+                    If s.ShowDialog() <> Windows.Forms.DialogResult.OK Then s.FileName = ""
                     ws = wb.Sheets(3)
                     ws.Name = "New Deductee Details 27Q"
                     ws.Activate()
@@ -194,8 +192,8 @@ Partial Public Class Frm_ExcelUtility
                         wb.Application.DisplayAlerts = False
                         wb.SaveAs(s.FileName)
                         wb.Application.DisplayAlerts = True
+                        MsgBox("Exported Successfully")
                     End If
-                    MsgBox("Exported Successfully")
                     GC.Collect()
                     GC.WaitForPendingFinalizers()
                     FinalReleaseComObject(wb)
@@ -218,7 +216,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim f As New Windows.Forms.SaveFileDialog
                 f.FileName = "Template Deductee Revise27QNew " & Format(Now(), "dd MMM yyyy hh mm ss")
                 f.Filter = "Excel Files |*.xlsm"
-                f.ShowDialog()
+                If f.ShowDialog() <> Windows.Forms.DialogResult.OK Then f.FileName = ""
                 ws = wb.Sheets(3)
                 ws.Name = "Deductee Details 27Q"
                 ws.Activate()
@@ -228,8 +226,8 @@ Partial Public Class Frm_ExcelUtility
                     wb.Application.DisplayAlerts = False
                     wb.SaveAs(f.FileName)
                     wb.Application.DisplayAlerts = True
+                    MsgBox("Exported Successfully")
                 End If
-                MsgBox("Exported Successfully")
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 FinalReleaseComObject(wb)
@@ -243,7 +241,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim f As New Windows.Forms.SaveFileDialog
                 f.FileName = "Template Collectee Revise27EQNew " & Format(Now(), "dd MMM yyyy hh mm ss")
                 f.Filter = "Excel Files |*.xlsm"
-                f.ShowDialog()
+                If f.ShowDialog() <> Windows.Forms.DialogResult.OK Then f.FileName = ""
                 ws = wb.Sheets(2)
                 ws.Name = "Collectee Details"
                 ws.Activate()
@@ -253,8 +251,8 @@ Partial Public Class Frm_ExcelUtility
                     ' SaveAs runs here without turning DisplayAlerts off, unlike the deductee
                     ' paths.
                     wb.SaveAs(f.FileName)
+                    MsgBox("Exported Successfully")
                 End If
-                MsgBox("Exported Successfully")
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 FinalReleaseComObject(wb)
@@ -269,7 +267,7 @@ Partial Public Class Frm_ExcelUtility
             Dim f As New Windows.Forms.SaveFileDialog
             f.FileName = "Template Salary Revise24QNew " & Format(Now(), "dd MMM yyyy hh mm ss")
             f.Filter = "Excel Files |*.xlsm"
-            f.ShowDialog()
+            If f.ShowDialog() <> Windows.Forms.DialogResult.OK Then f.FileName = ""
             ' The first four characters of the deductor sheet's cell text are read as a year, and
             ' that year picks one of three layouts. For example, text beginning "2019" gives 2019,
             ' which is at least 2018 and selects the newest layout. Text shorter than four
@@ -303,8 +301,8 @@ Partial Public Class Frm_ExcelUtility
             End If
             If Trim(f.FileName) <> "" Then
                 wb.SaveAs(f.FileName)
+                MsgBox("Exported Successfully")
             End If
-            MsgBox("Exported Successfully")
             GC.Collect()
             GC.WaitForPendingFinalizers()
             ' This is the only path that also releases the worksheet wrapper. ws was assigned in
