@@ -38,7 +38,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If IsValidTAN(sheetDeductor.Cells(i, j).DisplayText.ToString()) = False Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid TAN.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid TAN.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
 
                         End If
 
@@ -59,7 +59,7 @@ Partial Public Class Frm_ExcelUtility
                         ElseIf Not IsValidPAN(sheetDeductor.Cells(i, j).DisplayText.ToString()) Then
 
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid PAN.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid PAN.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                         sheetDeductor.Cells(i, j).SetValue(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()).ToUpper)
 
@@ -69,7 +69,7 @@ Partial Public Class Frm_ExcelUtility
                         ' 76 characters is rejected.
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) <= 0 Or Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) > 75 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Name of Deductor", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Name of Deductor", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 3
@@ -80,7 +80,7 @@ Partial Public Class Frm_ExcelUtility
                             If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" Then
 
                                 sheetDeductor.Cells(i, j).FillColor = Color.Red
-                                AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Branch/ Division", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Branch/ Division", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                             End If
                         End If
                     Case 4
@@ -89,37 +89,37 @@ Partial Public Class Frm_ExcelUtility
                         ' lines in rows 5 to 8 may be empty but are also limited to 25 characters.
                         If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" Or Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Flat / Door/ Block No.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Flat / Door/ Block No.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 5
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Name of Premises / Building", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Name of Premises / Building", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 6
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Road / Street / Lane", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Road / Street / Lane", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 7
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Area / Locality", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Area / Locality", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 8
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) > 25 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Town / District / City", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Town / District / City", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 9 'State 
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If (Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "") Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid STATE", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid STATE", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         Else
                             ' Only a non-empty state reaches CheckStateName. It gets the cell
                             ' position rather than the text.
@@ -129,20 +129,20 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid PIN", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid PIN", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 14
 
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Change of Address of Deductor ", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Change of Address of Deductor ", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 15
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) <= 0 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Status of Deductor.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Status of Deductor.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
 
                         ' Status "O" is stored as "K" after the emptiness check, so the rewritten
@@ -156,14 +156,14 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) <= 0 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Name of the Person Responsible for Deduction.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Name of the Person Responsible for Deduction.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                         sheetDeductor.Cells(i, 2).SetValue(Trim(sheetDeductor.Cells(i, 2).DisplayText.ToString).ToUpper)
                     Case 17
 
                         If Len(Trim(sheetDeductor.Cells(i, j).DisplayText.ToString())) <= 0 Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Designation of the Person Responsible.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Designation of the Person Responsible.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
 
                         ' Row 17 holds the designation in column B and the responsible person's
@@ -171,7 +171,7 @@ Partial Public Class Frm_ExcelUtility
                         ' valid.
                         If Not IsValidPAN(sheetDeductor.Cells(i, 2).DisplayText.ToString()) Then
                             sheetDeductor.Cells(i, 2).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, 2).DisplayText.ToString(), "Invalid PAN of Responsible Person.", sheet.Cells(i, 2).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, 2).DisplayText.ToString(), "Invalid PAN of Responsible Person.", sheetDeductor.Cells(i, 2).GetReferenceA1.ToString, "0")
 
                         Else
                             sheetDeductor.Cells(i, 2).FillColor = Color.White
@@ -180,7 +180,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells(i, j).FillColor = Color.White
                         If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Address of Responsible Person.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Address of Responsible Person.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 19
@@ -225,14 +225,14 @@ Partial Public Class Frm_ExcelUtility
                     Case 23  'State
                         If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid State.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid State.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         Else
                             CheckStateName(i, j)
                         End If
                     Case 24
                         If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" Then
                             sheetDeductor.Cells(i, j).FillColor = Color.Red
-                            AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid PIN.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid PIN.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                         End If
                     Case 26
                         sheetDeductor.Cells(i, j).FillColor = Color.White
@@ -243,13 +243,13 @@ Partial Public Class Frm_ExcelUtility
                             ' Filling either one satisfies it.
                             If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" And Trim(sheetDeductor.Cells(12, j).DisplayText.ToString()) = "" Then
                                 sheetDeductor.Cells(i, j).FillColor = Color.Red
-                                AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid Telephone No.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid Telephone No.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                             End If
                             ' A number in row 12 requires an STD code in row 11. The error is
                             ' logged as row 12, the one-based number of index 11.
                             If Trim(sheetDeductor.Cells(12, j).DisplayText.ToString()) <> "" AndAlso Trim(sheetDeductor.Cells(11, j).DisplayText.ToString()) = "" Then
                                 sheetDeductor.Cells(11, j).FillColor = Color.Red
-                                AddErrorInList("Deductor Detail", 12, sheet.Cells(11, j).DisplayText.ToString(), "Invalid STD No.", sheet.Cells(11, j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", 12, sheetDeductor.Cells(11, j).DisplayText.ToString(), "Invalid STD No.", sheetDeductor.Cells(11, j).GetReferenceA1.ToString, "0")
                             End If
                         End If
                     Case 27
@@ -258,13 +258,13 @@ Partial Public Class Frm_ExcelUtility
                             ' E-mail is missing only when both row 27 and row 13 are empty.
                             If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" And Trim(sheetDeductor.Cells(13, j).DisplayText.ToString()) = "" Then
                                 sheetDeductor.Cells(i, j).FillColor = Color.Red
-                                AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid EMAIL", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid EMAIL", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                             End If
                             ' Row 13 is validated whenever AccYear is after 2009, whatever this
                             ' check found for row 27.
                             If Not IsValidEmail(sheetDeductor.Cells(13, j).DisplayText.ToString()) Then
                                 sheetDeductor.Cells(13, j).FillColor = Color.Red
-                                AddErrorInList("Deductor Detail", 14, sheet.Cells(13, j).DisplayText.ToString(), "Invalid EMAIL", sheet.Cells(13, j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Deductor Detail", 14, sheetDeductor.Cells(13, j).DisplayText.ToString(), "Invalid EMAIL", sheetDeductor.Cells(13, j).GetReferenceA1.ToString, "0")
                             End If
                         End If
 
@@ -317,7 +317,7 @@ Partial Public Class Frm_ExcelUtility
                             If CheckBookEntryForAIN(13) = True Then
                                 If Trim(sheetDeductor.Cells(i, j).DisplayText.ToString()) = "" Then
                                     sheetDeductor.Cells(i, j).FillColor = Color.Red
-                                    AddErrorInList("Deductor Detail", i + 1, sheet.Cells(i, j).DisplayText.ToString(), "Invalid AIN Number.", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
+                                    AddErrorInList("Deductor Detail", i + 1, sheetDeductor.Cells(i, j).DisplayText.ToString(), "Invalid AIN Number.", sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
                                 End If
                             End If
                         End If
@@ -328,7 +328,7 @@ Partial Public Class Frm_ExcelUtility
             ' written.
             CreateLog("verify_Deductor Checking.. End", "Excel 26Q", "verify_Deductor")
         Catch ex As Exception
-
+            AddErrorInList("Deductor Detail", i + 1, "", ex.Message, sheetDeductor.Cells(i, j).GetReferenceA1.ToString, "0")
         End Try
 
     End Sub

@@ -29,7 +29,7 @@ Partial Public Class Frm_ExcelUtility
                     Case 0
                         If IsValidTAN(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = False Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid TAN.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid TAN.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
                         ' The TAN is kept upper-cased in Global_TAN and written back even when it
                         ' failed validation.
@@ -46,7 +46,7 @@ Partial Public Class Frm_ExcelUtility
                             If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) <> "" Then
                                 If IsValidPAN(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = False Then
                                     sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                                    AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid PAN.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                                    AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid PAN.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                                 End If
                             End If
                         End If
@@ -59,7 +59,7 @@ Partial Public Class Frm_ExcelUtility
                         ' The name must be 1 to 75 characters after trimming.
                         If Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) <= 0 Or Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) > 75 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Name of Deductor", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Name of Deductor", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 3 'Branch / Devision
@@ -68,7 +68,7 @@ Partial Public Class Frm_ExcelUtility
                         If AccYear < 2026 Then
                             If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                                 sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                                AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Branch/ Division", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Branch/ Division", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                             End If
                         End If
 
@@ -77,31 +77,31 @@ Partial Public Class Frm_ExcelUtility
                         ' to 7 may be blank but share the same 25-character limit.
                         If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Or Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) > 25 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Flat / Door/ Block No.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Flat / Door/ Block No.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 5 'Name of Premises/ Building/ Village
                         If Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) > 25 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Name of Premises / Building", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Name of Premises / Building", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
                     Case 6 'Road / Street / Lane
                         If Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) > 25 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Road / Street / Lane", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Road / Street / Lane", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 7
                         If Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) > 25 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Area / Locality", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Area / Locality", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
 
                     Case 9 'STATE
                         If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid STATE", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid STATE", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         Else
                             ' CheckStateName receives only the position and validates the
                             ' non-blank state there.
@@ -111,7 +111,7 @@ Partial Public Class Frm_ExcelUtility
                     Case 10 'PIN
                         If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid PIN", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid PIN", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
 
@@ -120,14 +120,14 @@ Partial Public Class Frm_ExcelUtility
 
                         If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Change of Address of Deductor ", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Change of Address of Deductor ", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 15 ' Status of Deductor
                         sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.White
                         If Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) <= 0 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Status of Deductor.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Status of Deductor.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                         ' A status of O, in either case, is stored as K. The blank check above
@@ -143,12 +143,12 @@ Partial Public Class Frm_ExcelUtility
 
                         If Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) <= 0 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Name of the Person Responsible for Deduction.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Name of the Person Responsible for Deduction.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
                     Case 17 ' Designation of the Person Responsible
                         If Len(Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString)) <= 0 Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Designation of the Person Responsible.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Designation of the Person Responsible.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                         'PRD PAN
@@ -158,7 +158,7 @@ Partial Public Class Frm_ExcelUtility
                         ' exemption before the check.
                         If IsValidPAN(sheetDeductor.Cells.Item(_i, 2).DisplayText.ToString) = False Then
                             sheetDeductor.Cells.Item(_i, 2).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, 2).DisplayText.ToString, "Invalid PAN of Responsible Person.", sheet.Cells.Item(_i, 2).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, 2).DisplayText.ToString, "Invalid PAN of Responsible Person.", sheetDeductor.Cells.Item(_i, 2).GetReferenceA1.ToString, "0")
                         End If
                         ' The cell is written back trimmed and upper-cased even when it failed the
                         ' check.
@@ -168,7 +168,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.White
                         If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Address of Responsible Person.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Address of Responsible Person.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 19 'GSTN
@@ -216,7 +216,7 @@ Partial Public Class Frm_ExcelUtility
                     Case 23
                         If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid State.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid State.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         Else
                             CheckStateName(_i, _j)
                         End If
@@ -233,7 +233,7 @@ Partial Public Class Frm_ExcelUtility
                     Case 24
                         If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                             sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                            AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid PIN.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                            AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid PIN.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                         End If
 
                     Case 26
@@ -244,14 +244,14 @@ Partial Public Class Frm_ExcelUtility
                             ' error is raised only when row 26 and row 12 are both blank.
                             If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" And Trim(sheetDeductor.Cells.Item(12, _j).DisplayText.ToString) = "" Then
                                 sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                                AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Telephone No.", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid Telephone No.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                             End If
                             ' A filled row 12 needs row 11 filled too. The error is reported as
                             ' row 12, the 1-based number of row index 11.
                             If Trim(sheetDeductor.Cells.Item(12, _j).DisplayText.ToString) <> "" Then
                                 If Trim(sheetDeductor.Cells.Item(11, _j).DisplayText.ToString) = "" Then
                                     sheetDeductor.Cells.Item(11, _j).FillColor = System.Drawing.Color.Red
-                                    AddErrorInList("Collector Details", 12, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid STD No.", sheet.Cells.Item(11, _j).GetReferenceA1.ToString, "0")
+                                    AddErrorInList("Collector Details", 12, sheetDeductor.Cells.Item(11, _j).DisplayText.ToString, "Invalid STD No.", sheetDeductor.Cells.Item(11, _j).GetReferenceA1.ToString, "0")
                                 End If
                             End If
                         End If
@@ -263,13 +263,13 @@ Partial Public Class Frm_ExcelUtility
                             ' An error is raised only when both email rows 27 and 13 are blank.
                             If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" And Trim(sheetDeductor.Cells.Item(13, _j).DisplayText.ToString) = "" Then
                                 sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                                AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid EMAIL", sheet.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid EMAIL", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                             End If
                             ' Row 13 goes through IsValidEmail whenever the year is after 2009,
                             ' even when row 27 already holds an address. It is reported as row 14.
                             If IsValidEmail(sheetDeductor.Cells.Item(13, _j).DisplayText.ToString) = False Then
                                 sheetDeductor.Cells.Item(13, _j).FillColor = System.Drawing.Color.Red
-                                AddErrorInList("Collector Details", 14, sheet.Cells.Item(13, _j).DisplayText.ToString, "Invalid EMAIL", sheet.Cells.Item(13, _j).GetReferenceA1.ToString, "0")
+                                AddErrorInList("Collector Details", 14, sheetDeductor.Cells.Item(13, _j).DisplayText.ToString, "Invalid EMAIL", sheetDeductor.Cells.Item(13, _j).GetReferenceA1.ToString, "0")
                             End If
                         End If
                         ' From 2026 on, a blank column C on this row gets the default country code
@@ -329,7 +329,7 @@ Partial Public Class Frm_ExcelUtility
                             If CheckBookEntryForAIN(13) Then
                                 If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                                     sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                                    AddErrorInList("Collector Details", _i + 1, sheet.Cells.Item(_i, _j).DisplayText.ToString, "Invalid AIN Number.", sheet.Cells.Item(12, _j).GetReferenceA1.ToString, "0")
+                                    AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid AIN Number.", sheetDeductor.Cells.Item(12, _j).GetReferenceA1.ToString, "0")
                                 End If
                             End If
                         End If
@@ -337,6 +337,7 @@ Partial Public Class Frm_ExcelUtility
             Next
             CreateLog("verify_Deductor Checking.. End", "Excel 26Q", "verify_Deductor")
         Catch ex As Exception
+            AddErrorInList("Collector Details", _i + 1, "", ex.Message, sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
         End Try
     End Sub
 
