@@ -107,6 +107,9 @@ Partial Public Class Frm_ExcelUtility
                         ElseIf RD_DeducteeDet_24Q("TypeofChange").ToString().ToUpper() = "ADD" Then
                             DD.D6 = "A"
                             strMsg = strMsg & DD.D6 & AddDelimiter()
+                        Else
+                            DD.D6 = ""
+                            strMsg = strMsg & DD.D6 & AddDelimiter()
                         End If
 
                         If RD_DeducteeDet_24Q("TypeofChange") = "ADD" Then
@@ -334,6 +337,9 @@ Partial Public Class Frm_ExcelUtility
                             strMsg = strMsg & DD.D6 & AddDelimiter()
                         ElseIf RD_DeducteeDet_24Q("TypeofChange").ToString().ToUpper() = "ADD" Then
                             DD.D6 = "A"
+                            strMsg = strMsg & DD.D6 & AddDelimiter()
+                        Else
+                            DD.D6 = ""
                             strMsg = strMsg & DD.D6 & AddDelimiter()
                         End If
 
@@ -686,7 +692,7 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Pending lines are written before the nil-deduction lines are built, so the file
                 ' keeps the challan's own lines ahead of the nil lines.
-                If FlLineCount < 50000 Then
+                If FlLineCount <= 50000 Then
                     FlLineCount = 0
                     mdlregistrationcheck.sw_txt.Write(sbTmp)
                     sbTmp.Clear()
@@ -696,7 +702,7 @@ Partial Public Class Frm_ExcelUtility
 
             End If
 
-            If FlLineCount < 50000 Then
+            If FlLineCount <= 50000 Then
                 FlLineCount = 0
                 If sbTmp.Length > 0 Then
                     mdlregistrationcheck.sw_txt.Write(sbTmp)
@@ -704,16 +710,14 @@ Partial Public Class Frm_ExcelUtility
                 End If
             End If
 
-            ' sbTmp is empty whenever one of the flushes above ran, so this usually returns an
-            ' empty string. It returns the pending lines only when FlLineCount ended at exactly
-            ' 50000, because both flushes require less than that.
+            ' sbTmp is empty after the flushes above, so this returns an empty string.
             CreateDeducteeDetail24Q = sbTmp.ToString()
 
         Catch ex As Exception
             mdlMain.FinishWaiting()
             ' Errors are shown to the user and not rethrown. The function then returns Nothing,
             ' and lines already written to sw_txt are kept.
-            MsgBox("Error in Deductee Details - Line No:" & iLineCount & ", Deductee name: " & DeducteeC3(FlLineCount).NameOfDeductee & " , PAN No : " & DeducteeC3(FlLineCount).PermanentAccountNumber & "  , Error Type : " & ex.Message)
+            MsgBox("Error in Deductee Details - Line No:" & iLineCount & "  , Error Type : " & ex.Message)
         End Try
     End Function
 

@@ -260,6 +260,8 @@ Partial Public Class Frm_ExcelUtility
                             DD.D6 = "D" : str = str & DD.D6 & AddDelimiter()
                         ElseIf row.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A" : str = str & DD.D6 & AddDelimiter()
+                        Else
+                            DD.D6 = "" : str = str & DD.D6 & AddDelimiter()
                         End If
 
                         DD.D7 = "" : str = str & DD.D7 & AddDelimiter()

@@ -18,8 +18,8 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Writes the deductee-detail (DD) lines for one challan to sw_txt in batches and returns any
-    ''' text still held in the buffer. After the final flush that text is empty, except when the
-    ''' batch count ends at exactly 50000. If an error is caught, the return value is Nothing.
+    ''' text still held in the buffer. After the final flush that text is empty. If an error is
+    ''' caught, the return value is Nothing.
     ''' </summary>
     Private Function CreateDeducteeDetail27Q(ByVal ChallanNo As Double, ByVal RecordNumber As Double, ByVal AccYear As String, ByVal TotalNoChallan As Double) As String
         Dim sb As New StringBuilder
@@ -102,6 +102,9 @@ Partial Public Class Frm_ExcelUtility
                             str = str & DD.D6 & AddDelimiter()
                         ElseIf drow.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A"
+                            str = str & DD.D6 & AddDelimiter()
+                        Else
+                            DD.D6 = ""
                             str = str & DD.D6 & AddDelimiter()
                         End If
                         ' For added rows the previous-PAN field is blank. Otherwise it takes the
@@ -444,6 +447,9 @@ Partial Public Class Frm_ExcelUtility
                             str = str & DD.D6 & AddDelimiter()
                         ElseIf drow.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A"
+                            str = str & DD.D6 & AddDelimiter()
+                        Else
+                            DD.D6 = ""
                             str = str & DD.D6 & AddDelimiter()
                         End If
 
@@ -872,16 +878,14 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Pending lines are written before the nil rows are appended, so the nil lines
                 ' follow this challan's lines in the file.
-                If dlcnt < 50000 Then
+                If dlcnt <= 50000 Then
                     dlcnt = 0
                     sw_txt.Write(sb)
                     sb.Clear()
                 End If
                 sb.Append(CreateNilDeducteeDetail27Q(ChallanNo, RecordNumber, AccYear, deducteeRecordno))
             End If
-            ' When dlcnt is exactly 50000 this final write is skipped, and the remaining lines go
-            ' back to the caller through the return value instead.
-            If dlcnt < 50000 Then
+            If dlcnt <= 50000 Then
                 dlcnt = 0
                 If sb.Length > 0 Then
                     sw_txt.Write(sb)

@@ -85,6 +85,9 @@ Partial Public Class Frm_ExcelUtility
                         ElseIf Deductee.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A"
                             Text = Text + DD.D6 + AddDelimiter
+                        Else
+                            DD.D6 = ""
+                            Text = Text + DD.D6 + AddDelimiter
                         End If
                         ' The previous PAN is blank for additions and taken from LastPanOfEmployee
                         ' for modifications. For deletions the current PAN is used only when
@@ -341,6 +344,9 @@ Partial Public Class Frm_ExcelUtility
                             Text = Text + DD.D6 + AddDelimiter
                         ElseIf Deductee.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A"
+                            Text = Text + DD.D6 + AddDelimiter
+                        Else
+                            DD.D6 = ""
                             Text = Text + DD.D6 + AddDelimiter
                         End If
                         '6.	S. No. 7 (10 length) : ‘0000000000’ – (Create a dummy record).
@@ -693,7 +699,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 ' Lines already buffered are written before the nil-collection lines are appended,
                 ' so the file keeps the regular lines ahead of them.
-                If TextLength < 50000 Then
+                If TextLength <= 50000 Then
                     TextLength = 0
                     sw_txt.Write(StringBuilder)
                     StringBuilder.Clear()
@@ -704,11 +710,9 @@ Partial Public Class Frm_ExcelUtility
                 StringBuilder.Append(CreateNilDeducteeDetail27EQ(ChallanNo, RecordNumber, AccYear, DeducteeSerialNo))
             End If
 
-            ' After the loop TextLength is below 50000 unless the last increment reached exactly
-            ' 50000. In that case nothing is written here, and the lines stay in StringBuilder and
-            ' come back through Txt. Otherwise the buffer has been written and cleared, so Txt is
-            ' empty.
-            If TextLength < 50000 Then
+            ' After the loop TextLength is at most 50000, so the buffer is written and cleared
+            ' here and Txt is empty.
+            If TextLength <= 50000 Then
                 TextLength = 0
                 If StringBuilder.Length > 0 Then
                     sw_txt.Write(StringBuilder)

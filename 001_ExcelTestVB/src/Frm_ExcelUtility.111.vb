@@ -860,7 +860,7 @@ Partial Public Class Frm_ExcelUtility
         Next
 
         ' Writes whatever the last partial batch left in the buffer.
-        If sk < 10000 Then
+        If sk <= 10000 Then
             sk = 0
             sw_txt.Write(SB27Q)
             SB27Q.Clear()

@@ -329,9 +329,7 @@ Partial Public Class Frm_ExcelUtility
 
                     End If
 
-                    ' The column name is literally "Deductee(I).CertificateNo". The table must
-                    ' have a column with exactly that name or the lookup throws.
-                    DD.D34 = "" & DRow("Deductee(I).CertificateNo")
+                    DD.D34 = "" & DRow("CertificateNo")
                 End If
             Else
                 DD.D33 = ""
@@ -404,9 +402,9 @@ Partial Public Class Frm_ExcelUtility
 
         Next
 
-        ' After the loop the counter is 0 only when no rows matched. Otherwise a count below 10000
-        ' writes the remaining buffer and clears it.
-        If ia1 < 10000 Then
+        ' After the loop the counter is 0 only when no rows matched. Otherwise a count of at most
+        ' 10000 writes the remaining buffer and clears it.
+        If ia1 <= 10000 Then
             ia1 = 0
             sw_txt.Write(DeducteeDetailString)
             DeducteeDetailString.Clear()
