@@ -76,6 +76,7 @@ Partial Public Class Frm_ExcelUtility
                         ' stops at B44 and resumes at B47.
                         sheetDeductor.Range.Item("B45:B45").Protection.Locked = True
                         sheetDeductor.Range.Item("B45:B45").FillColor = Color.Gray
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                         workbook.EndUpdate()
                     Else
                         ' Any other text in C2 resets the header. Of the cells touched here, only
@@ -556,6 +557,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Range.Item("B29:B32").FillColor = Color.Gray
                         sheetDeductor.Range.Item("B45:B45").Protection.Locked = True
                         sheetDeductor.Range.Item("B45:B45").FillColor = Color.Gray
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                         workbook.EndUpdate()
                     Else
                         ' The reset branch unlocks, rewrites the same flags as for 24Q, and then
@@ -909,6 +911,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Range.Item("B29:B32").FillColor = Color.Gray
                         sheetDeductor.Range.Item("B45:B45").Protection.Locked = True
                         sheetDeductor.Range.Item("B45:B45").FillColor = Color.Gray
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                         workbook.EndUpdate()
                     Else
                         workbook.BeginUpdate()
@@ -1264,6 +1267,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Range.Item("B29:B32").FillColor = Color.Gray
                         sheetDeductor.Range.Item("B45:B45").Protection.Locked = True
                         sheetDeductor.Range.Item("B45:B45").FillColor = Color.Gray
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default)
                         workbook.EndUpdate()
                     Else
                         workbook.BeginUpdate()
