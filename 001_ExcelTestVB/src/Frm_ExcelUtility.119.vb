@@ -408,7 +408,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 If (Deductor.DeductorType = "A" Or Deductor.DeductorType = "S") Then
-                    CD.C11 = ""
+                    CD.C12 = ""
                 Else
                     CD.C12 = ""
                 End If
