@@ -141,7 +141,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim lastrow As Integer = sheetChallan.GetDataRange.BottomRowIndex
                 Dim lastrow1 As Integer = 0
                 Dim ord As Integer = 0
-                lastrow1 = lastrow
+                lastrow1 = lastrow + 1
 
                 ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                 If ord < 4 Then
@@ -170,7 +170,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim lastrow As Integer = sheet.GetDataRange.BottomRowIndex
                 Dim lastrow1 As Integer = 0
                 Dim ord As Integer = 0
-                lastrow1 = lastrow
+                lastrow1 = lastrow + 1
 
                 ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                 If ord < 3 Then
@@ -209,7 +209,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim lastrow As Integer = sheetChallan.GetDataRange.BottomRowIndex
                 Dim lastrow1 As Integer = 0
                 Dim ord As Integer = 0
-                lastrow1 = lastrow
+                lastrow1 = lastrow + 1
 
                 ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                 If ord < 4 Then
@@ -237,7 +237,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim lastrow As Integer = sheet.GetDataRange.BottomRowIndex
                 Dim lastrow1 As Integer = 0
                 Dim ord As Integer = 0
-                lastrow1 = lastrow
+                lastrow1 = lastrow + 1
 
                 ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                 If ord < 3 Then
@@ -272,7 +272,7 @@ Partial Public Class Frm_ExcelUtility
                 Dim lastrow As Integer = sheetChallan.GetDataRange.BottomRowIndex
                 Dim lastrow1 As Integer = 0
                 Dim ord As Integer = 0
-                lastrow1 = lastrow
+                lastrow1 = lastrow + 1
 
                 ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                 If ord < 4 Then
@@ -303,7 +303,7 @@ Partial Public Class Frm_ExcelUtility
                     Dim lastrow As Integer = sheet.GetDataRange.BottomRowIndex
                     Dim lastrow1 As Integer = 0
                     Dim ord As Integer = 0
-                    lastrow1 = lastrow
+                    lastrow1 = lastrow + 1
 
                     ord = SpreadsheetControl1.ActiveCell.RowIndex + 1
                     If ord < 3 Then
