@@ -78,6 +78,8 @@ Partial Public Class Frm_ExcelUtility
                     workbook.EndUpdate()
                     MsgBox("Successfully Modifed")
 
+                Else
+                    workbook.EndUpdate()
                 End If
             ElseIf FormName = "27EQ" Then
                 sheet.AutoFilter.Disable()
@@ -122,8 +124,8 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Cells(RowIndex, 28).SetValue("Modify")
                         End If
                     Next
-                    workbook.EndUpdate()
                 End If
+                workbook.EndUpdate()
                 MsgBox("Successfully Modifed")
 
             End If
