@@ -333,7 +333,7 @@ Partial Public Class Frm_ExcelUtility
 						NewSectionColno = 2
 						strSheetname = "New Collectee Details"
 					Else
-						sheet = workbook.Worksheets(strSheetname)
+						sheet = workbook.Worksheets("Collectee Details")
 						NewSectionColno = 0
 						strSheetname = "Collectee Details"
 					End If

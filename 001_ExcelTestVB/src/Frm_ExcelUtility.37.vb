@@ -21,6 +21,7 @@ Partial Public Class Frm_ExcelUtility
 
         Dim bufferstr As New System.Text.StringBuilder
         Dim i As Integer
+        Dim isUpdating As Boolean = False
         i = 0
         Try
             iDeducteeInfo = 0
@@ -48,6 +49,7 @@ Partial Public Class Frm_ExcelUtility
             StartWaiting("Please Wait ..............")
 
             workbook.BeginUpdate()
+            isUpdating = True
             Dim iSerialNumber As Integer = 0
             Dim mevent As New ManualResetEvent(False)
             Dim [handles](0) As System.IntPtr
@@ -251,7 +253,9 @@ Partial Public Class Frm_ExcelUtility
             End If
 
             workbook.EndUpdate()
+            isUpdating = False
         Catch ex As Exception
+            If isUpdating Then workbook.EndUpdate()
             FinishWaiting()
             CreateLog(ex, Me.Name, "FillDeductee27Q_Data")
             MsgBox(ex.Message.ToString)
