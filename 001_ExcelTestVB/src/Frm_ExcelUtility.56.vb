@@ -28,7 +28,7 @@ Partial Public Class Frm_ExcelUtility
     Public Sub CheckAmountSalary_194P(r As Double, c As Double)
         CurrentVal = DBNullToStr(SheetSalary194P.Cells(CInt(r), CInt(c)).DisplayText)
         If Len(CurrentVal) > 0 Then
-            CurrentVal = Val(CurrentVal)
+            If IsNumeric(CurrentVal) Then CurrentVal = Val(CurrentVal)
             If Not IsNumeric(CurrentVal) Then
 
                 SheetSalary194P.Cells(CInt(r), CInt(c)).FillColor = Color.Red
