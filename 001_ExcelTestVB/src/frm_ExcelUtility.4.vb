@@ -419,14 +419,13 @@ Partial Public Class Frm_ExcelUtility
             CreateLog("After savedailog.ShowDialog..2 ", "Excel -" & FormName, "File_Generation")
             ' Copy failures are only logged, and generation continues without these files.
             Try
-                ' This first copy does not overwrite. If the certificate already exists in the
-                ' output folder, it throws, the error is logged, and the watermark copy below is
-                ' skipped for this run.
+                ' A certificate missing from the install is skipped, and the watermark copy below
+                ' still runs.
                 If fso.FileExists(File1) Then
                     fso.CopyFile(File1, folpath & "\" & filename2)
                 Else
                     File1 = Replace(fileopenstring, "Settings", filename2)
-                    fso.CopyFile(File1, folpath & "\" & filename2, True)
+                    If fso.FileExists(File1) Then fso.CopyFile(File1, folpath & "\" & filename2, True)
 
                 End If
                 If fso.FileExists(File2) Then
