@@ -163,9 +163,7 @@ Partial Public Class Frm_ExcelUtility
                 strRecord = strRecord & DD.D13 & AddDelimiter()
             Else
 
-                ' The name is read from Deductee(ia1), so this index follows the batch counter
-                ' below. Changing the batching changes which entry's name is read.
-                DD.D13 = ReplaceSplChr(Deductee(ia1).NameOfDeductee)
+                DD.D13 = ReplaceSplChr("" & DRow("NameOfDeductee"))
                 strRecord = strRecord & DD.D13 & AddDelimiter()
             End If
 
