@@ -262,6 +262,20 @@ Public Class EditTests
     End Sub
 
     <Fact>
+    Public Sub Delete_All_Within_Challan_On_27EQ_Zeroes_Only_That_Challans_Collectees()
+        Using h As New FormHarness("Sample27EQ_Q2_2024-25.xlsm", "27EQ"), answer As New InputBoxAnswer("1")
+            ShowSheet(h, "Collectee Details")
+            h.Form.DeleteAllWithinChallanMenu.PerformClick()
+            FormHarness.Pump(100)
+            Dim ws = h.Sheet("Collectee Details")
+            ' Rows 3 and 4 belong to challan 1; rows 5 and 6 (challan 2) hold a 1 in other columns.
+            Assert.Equal({"Modify", "Modify", "", ""}, {2, 3, 4, 5}.Select(Function(r) ws.Cells(r, 28).DisplayText).ToArray())
+            Assert.Equal({"0.00", "15000.00", "12000.00"}, {ws.Cells(2, 11).DisplayText, ws.Cells(4, 11).DisplayText, ws.Cells(5, 11).DisplayText})
+            Assert.Equal({"Successfully Modifed"}, h.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Right_Click_Menu_Follows_The_Sheet()
         Using h As New FormHarness("Sample24Q_Q4_2024-25.xlsm", "24Q")
             ShowSheet(h, "Challan Details")
@@ -313,6 +327,22 @@ Public Class EditTests
             Assert.True(IsYellow(ws.Cells(3, 4)))
             Assert.True(ws.Cells(3, 18).Protection.Locked)
             Assert.True(ws.Cells(4, 4).Protection.Locked)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Mark_Amount_Zero_On_An_Unprotected_New_Deductee_Sheet_Clears_The_Amounts_Only()
+        Using h As New FormHarness("Sample26Q_Q2_2026-27.xlsm", "26Q")
+            ShowSheet(h, "New Deductee Details")
+            Dim ws = h.Sheet("New Deductee Details")
+            ws.Unprotect(Pwd)
+            Dim paid = ws.Cells(2, 8).DisplayText
+            SelectCell(h, "A3")
+            h.Form.MarkDeducteeAmtasZeroMenuItem1.PerformClick()
+            Assert.Equal("Modify", ws.Cells(2, 29).DisplayText)
+            ' Amount paid (H), tax (R) and the amounts up to M are cleared; the payment date (I) stays.
+            Assert.Equal({"0.00", "0.00", "0.00", paid}, {ws.Cells(2, 7).DisplayText, ws.Cells(2, 17).DisplayText, ws.Cells(2, 12).DisplayText, ws.Cells(2, 8).DisplayText})
+            Assert.True(ws.IsProtected)
         End Using
     End Sub
 

@@ -213,6 +213,22 @@ Public Class GenerateTests
     End Sub
 
     <Fact>
+    Public Sub Added_24Q_Nil_Deduction_Row_Without_Challan_Keeps_Its_Line_And_Certificate()
+        Using h As New FormHarness("Sample24Q_Q4_2024-25.xlsm", "24Q")
+            Dim d = h.Sheet("Deductee Details")
+            SetRow(d, 6, {"5", "2", "", "CKLPR4455M", "RAVI KUMAR", "28/02/2025", 60000, 0, 0, 0, 0, "", 0, "28/02/2025", "", "B"})
+            d.Cells(6, 21).SetValue("Add") : d.Cells(6, 27).SetValue("CERT123456")
+            d.Cells(2, 21).SetValue("Modify")
+
+            Dim r = Generate(h, "FillDeducteeDetails24Q_DT", "FillChallanDetails24Q_DT", "FillSalaryNewfromfy2018_DT", "FillSalarySection194P_DT")
+
+            ' The nil row follows the modified deductee of challan 1, the highest changed challan.
+            Assert.Equal("FH BH:C3 CD DD DD", Kinds(r))
+            Assert.Equal({"A", "CKLPR4455M", "RAVI KUMAR", "B", "CERT123456"}, {r(4)(5), r(4)(9), r(4)(12), r(4)(29), r(4)(33)})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Generate_Text_File_Menu_Starts_Verify_Which_Stops_At_The_Licence()
         Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
             h.Form.GenerateTextFileToolStripMenuItem.PerformClick()

@@ -161,6 +161,19 @@ Public Class ScreensTests
     End Sub
 
     <Fact>
+    Public Sub Search_By_Name_On_The_New_Deductee_Sheet_Filters_The_Name_Column()
+        Using h As New FormHarness("Sample26Q_Q2_2026-27.xlsm", "26Q")
+            h.ActivateSheet("New Deductee Details")
+            Dim ws = h.Sheet("New Deductee Details")
+            h.Form.rdoNameofParty.Checked = True
+            h.Form.cboDeductee.Text = ws.Cells(3, 6).DisplayText
+            h.Form.BtnSearch.PerformClick()
+            Assert.Equal({3}, ShownRows(ws, 2, 5))
+            Assert.Empty(h.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Search_With_Empty_PAN_Box_Asks_For_PAN()
         Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
             h.ActivateSheet("Deductee Details")

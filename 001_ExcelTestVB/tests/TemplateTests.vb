@@ -25,7 +25,10 @@ Public Class TemplateTests
             For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso Paths.Count > 0 Then
                     Dim dialog = f.GetType().GetField("owner", flags).GetValue(f)
-                    CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog), ComboBox).Text = Paths.Dequeue()
+                    Dim answer = Paths.Dequeue()
+                    ' Nothing answers Cancel.
+                    If answer Is Nothing Then f.DialogResult = DialogResult.Cancel : Continue For
+                    CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog), ComboBox).Text = answer
                     CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dialog), Button).PerformClick()
                 End If
             Next
@@ -113,6 +116,19 @@ Public Class TemplateTests
             End Using
             Assert.Equal({"Error in template " & wrong & ". Please correct it and import again."}, h.Messages.ToArray())
             Assert.Equal("", h.Sheet("Deductee Details").Cells(6, 4).DisplayText)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Export_Template_Cancelled_In_The_Save_Dialog_Saves_Nothing()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q"), b As New BesideProgram("ReviseAddedDeducteeTemplate.xlsm")
+            h.ActivateSheet("Deductee Details")
+            Dim before = Directory.GetFiles(Environment.CurrentDirectory, "Template Deductee*").Length
+            Using New FileDialogs(CStr(Nothing))
+                h.Form.btnExportTemplate.PerformClick()
+            End Using
+            Assert.Empty(h.Messages)
+            Assert.Equal(before, Directory.GetFiles(Environment.CurrentDirectory, "Template Deductee*").Length)
         End Using
     End Sub
 
