@@ -18,8 +18,8 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Writes the deductee-detail (DD) lines for one challan to sw_txt in batches and returns any
-    ''' text still held in the buffer. After the final flush that text is empty, except when the
-    ''' batch count ends at exactly 50000. If an error is caught, the return value is Nothing.
+    ''' text still held in the buffer. After the final flush that text is empty. If an error is
+    ''' caught, the return value is Nothing.
     ''' </summary>
     Private Function CreateDeducteeDetail27Q(ByVal ChallanNo As Double, ByVal RecordNumber As Double, ByVal AccYear As String, ByVal TotalNoChallan As Double) As String
         Dim sb As New StringBuilder
@@ -103,6 +103,9 @@ Partial Public Class Frm_ExcelUtility
                         ElseIf drow.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A"
                             str = str & DD.D6 & AddDelimiter()
+                        Else
+                            DD.D6 = ""
+                            str = str & DD.D6 & AddDelimiter()
                         End If
                         ' For added rows the previous-PAN field is blank. Otherwise it takes the
                         ' PAN when PANAvailableinC5 accepts it, else LastPanOfEmployee.
@@ -143,7 +146,7 @@ Partial Public Class Frm_ExcelUtility
                         DD.D15 = ReplaceSplChr(Trim(drow.Item("CodeNewITAct")))
                         str = str & DD.D15 & AddDelimiter()
 
-                        If DD.D15 = "1040" Or DD.D15 = "1041" Or DD.D15 = "1042" And DD.D15 = "1043" Or DD.D15 = "1044" Or DD.D15 = "1045" Or DD.D15 = "1046" Or DD.D15 = "1048" Or DD.D15 = "1049" Or DD.D15 = "1050" Or DD.D15 = "1051" Or DD.D15 = "1052" Or DD.D15 = "1053" Or DD.D15 = "1053" Or DD.D15 = "1054" Or DD.D15 = "1055" Or DD.D15 = "1056" Or DD.D15 = "1057" Then
+                        If DD.D15 = "1040" Or DD.D15 = "1041" Or DD.D15 = "1042" Or DD.D15 = "1043" Or DD.D15 = "1044" Or DD.D15 = "1045" Or DD.D15 = "1046" Or DD.D15 = "1048" Or DD.D15 = "1049" Or DD.D15 = "1050" Or DD.D15 = "1051" Or DD.D15 = "1052" Or DD.D15 = "1053" Or DD.D15 = "1053" Or DD.D15 = "1054" Or DD.D15 = "1055" Or DD.D15 = "1056" Or DD.D15 = "1057" Then
                             RemittanceCode = getRemittanceCode(Trim(drow.Item("Remittancecode")))
                         Else
                             RemittanceCode = ""
@@ -343,6 +346,7 @@ Partial Public Class Frm_ExcelUtility
                             DD.D46 = ""
                             DD.D47 = ""
                             DD.D48 = ""
+                            DD.D49 = ""
                             DD.D50 = ""
                             DD.D51 = ""
                             DD.D52 = ""
@@ -443,6 +447,9 @@ Partial Public Class Frm_ExcelUtility
                             str = str & DD.D6 & AddDelimiter()
                         ElseIf drow.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A"
+                            str = str & DD.D6 & AddDelimiter()
+                        Else
+                            DD.D6 = ""
                             str = str & DD.D6 & AddDelimiter()
                         End If
 
@@ -871,16 +878,14 @@ Partial Public Class Frm_ExcelUtility
 
                 ' Pending lines are written before the nil rows are appended, so the nil lines
                 ' follow this challan's lines in the file.
-                If dlcnt < 50000 Then
+                If dlcnt <= 50000 Then
                     dlcnt = 0
                     sw_txt.Write(sb)
                     sb.Clear()
                 End If
                 sb.Append(CreateNilDeducteeDetail27Q(ChallanNo, RecordNumber, AccYear, deducteeRecordno))
             End If
-            ' When dlcnt is exactly 50000 this final write is skipped, and the remaining lines go
-            ' back to the caller through the return value instead.
-            If dlcnt < 50000 Then
+            If dlcnt <= 50000 Then
                 dlcnt = 0
                 If sb.Length > 0 Then
                     sw_txt.Write(sb)

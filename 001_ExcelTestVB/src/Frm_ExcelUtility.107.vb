@@ -85,6 +85,9 @@ Partial Public Class Frm_ExcelUtility
                         ElseIf Deductee.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A"
                             Text = Text + DD.D6 + AddDelimiter
+                        Else
+                            DD.D6 = ""
+                            Text = Text + DD.D6 + AddDelimiter
                         End If
                         ' The previous PAN is blank for additions and taken from LastPanOfEmployee
                         ' for modifications. For deletions the current PAN is used only when
@@ -341,6 +344,9 @@ Partial Public Class Frm_ExcelUtility
                             Text = Text + DD.D6 + AddDelimiter
                         ElseIf Deductee.Item("TypeofChange") = "ADD" Then
                             DD.D6 = "A"
+                            Text = Text + DD.D6 + AddDelimiter
+                        Else
+                            DD.D6 = ""
                             Text = Text + DD.D6 + AddDelimiter
                         End If
                         '6.	S. No. 7 (10 length) : ‘0000000000’ – (Create a dummy record).
@@ -605,13 +611,14 @@ Partial Public Class Frm_ExcelUtility
                         End If
 
                         ' The challan number and payment date are filled whenever
-                        ' whetherTDSDeducted is YES or Y, whatever the reason code. CDate raises
-                        ' an error when DateofPaymentforFG is empty or not a date.
+                        ' whetherTDSDeducted is YES or Y, whatever the reason code. An empty
+                        ' DateofPaymentforFG gives an empty date, and CDate raises an error when
+                        ' it is not a date.
                         If (Trim("" & Deductee.Item("whetherTDSDeducted"))).ToUpper = "YES" Or (Trim("" & Deductee.Item("whetherTDSDeducted"))).ToUpper = "Y" Then
                             DD.D36 = PreAddZero(Trim("" & Deductee.Item("ChallanNumberforFG")), 5)
                             ' The "ddMMyyyy" format yields eight digits, day then month then year,
                             ' with no separators.
-                            Dim D371 As String = CDate("" & Deductee.Item("DateofPaymentforFG")).ToString("ddMMyyyy")
+                            Dim D371 As String = If(Trim("" & Deductee.Item("DateofPaymentforFG")) = "", "", CDate("" & Deductee.Item("DateofPaymentforFG")).ToString("ddMMyyyy"))
                             DD.D37 = Replace(CStr(Replace(CStr(Replace(D371, "/", "")), "\", "")), "-", "")
                         Else
                             DD.D36 = ""
@@ -692,7 +699,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 ' Lines already buffered are written before the nil-collection lines are appended,
                 ' so the file keeps the regular lines ahead of them.
-                If TextLength < 50000 Then
+                If TextLength <= 50000 Then
                     TextLength = 0
                     sw_txt.Write(StringBuilder)
                     StringBuilder.Clear()
@@ -703,11 +710,9 @@ Partial Public Class Frm_ExcelUtility
                 StringBuilder.Append(CreateNilDeducteeDetail27EQ(ChallanNo, RecordNumber, AccYear, DeducteeSerialNo))
             End If
 
-            ' After the loop TextLength is below 50000 unless the last increment reached exactly
-            ' 50000. In that case nothing is written here, and the lines stay in StringBuilder and
-            ' come back through Txt. Otherwise the buffer has been written and cleared, so Txt is
-            ' empty.
-            If TextLength < 50000 Then
+            ' After the loop TextLength is at most 50000, so the buffer is written and cleared
+            ' here and Txt is empty.
+            If TextLength <= 50000 Then
                 TextLength = 0
                 If StringBuilder.Length > 0 Then
                     sw_txt.Write(StringBuilder)
@@ -719,7 +724,7 @@ Partial Public Class Frm_ExcelUtility
             ' The error is shown to the user and not rethrown. The caller gets Txt as it stood,
             ' which is Nothing if the failure came before the buffer was read.
             FinishWaiting()
-            MsgBox("Error in Collectee Details - Line No:" & iLineCount & ", Collectee name: " & DeducteeC3(TextLength).NameOfDeductee & " , PAN No : " & Deductee.Item("PermanentAccountNumber") & "  , Error Type : " & ex.Message, MsgBoxStyle.OkOnly)
+            MsgBox("Error in Collectee Details - Line No:" & iLineCount & ", Collectee name: " & If(Deductee Is Nothing, "", "" & Deductee.Item("NameOfDeductee")) & " , PAN No : " & If(Deductee Is Nothing, "", "" & Deductee.Item("PermanentAccountNumber")) & "  , Error Type : " & ex.Message, MsgBoxStyle.OkOnly)
         End Try
 
         Return Txt

@@ -347,6 +347,7 @@ Partial Public Class Frm_ExcelUtility
                         DD.D46 = ("")
                         DD.D47 = ("")
                         DD.D48 = ("")
+                        DD.D49 = ("")
                         DD.D50 = ("")
                         DD.D51 = ("")
                         DD.D52 = ("")
@@ -859,7 +860,7 @@ Partial Public Class Frm_ExcelUtility
         Next
 
         ' Writes whatever the last partial batch left in the buffer.
-        If sk < 10000 Then
+        If sk <= 10000 Then
             sk = 0
             sw_txt.Write(SB27Q)
             SB27Q.Clear()

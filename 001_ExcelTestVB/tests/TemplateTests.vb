@@ -25,7 +25,10 @@ Public Class TemplateTests
             For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If f.GetType().Name = "DialogForm" AndAlso f.Visible AndAlso Paths.Count > 0 Then
                     Dim dialog = f.GetType().GetField("owner", flags).GetValue(f)
-                    CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog), ComboBox).Text = Paths.Dequeue()
+                    Dim answer = Paths.Dequeue()
+                    ' Nothing answers Cancel.
+                    If answer Is Nothing Then f.DialogResult = DialogResult.Cancel : Continue For
+                    CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog), ComboBox).Text = answer
                     CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dialog), Button).PerformClick()
                 End If
             Next
@@ -117,6 +120,19 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
+    Public Sub Export_Template_Cancelled_In_The_Save_Dialog_Saves_Nothing()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q"), b As New BesideProgram("ReviseAddedDeducteeTemplate.xlsm")
+            h.ActivateSheet("Deductee Details")
+            Dim before = Directory.GetFiles(Environment.CurrentDirectory, "Template Deductee*").Length
+            Using New FileDialogs(CStr(Nothing))
+                h.Form.btnExportTemplate.PerformClick()
+            End Using
+            Assert.Empty(h.Messages)
+            Assert.Equal(before, Directory.GetFiles(Environment.CurrentDirectory, "Template Deductee*").Length)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Export_Then_Import_Of_Salary_Template_Saves_The_Added_Employees()
         Using h As New FormHarness("Sample24Q_Q4_2024-25.xlsm", "24Q"), b As New BesideProgram("ReviseAddedSalaryTemplate.xlsm")
             Dim template = Path.Combine(h.Folder, "Salary 24Q.xlsm")
@@ -131,7 +147,8 @@ Public Class TemplateTests
 
             ' The import saves the workbook, shows its message and then ends the program. The test
             ' host must go on, so the message box is left by an exception (the handler's Catch takes
-            ' it) instead of OK, and the file saved before it is read.
+            ' it and shows it; the closer, started again, closes that box) instead of OK, and the file
+            ' saved before it is read.
             Dim closer = CType(GetType(FormHarness).GetField("_Closer", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(h), Timer)
             closer.Stop()
             Dim shown As String = Nothing
@@ -142,6 +159,7 @@ Public Class TemplateTests
                                              stopper.Stop()
                                              shown = CStr(box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box))
                                              box.Hide()
+                                             closer.Start()
                                              Throw New OperationCanceledException("left before End")
                                          End Sub
                 stopper.Start()
