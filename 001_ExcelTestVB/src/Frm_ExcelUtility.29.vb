@@ -214,14 +214,9 @@ Partial Public Class Frm_ExcelUtility
                         column.ApplyCustomFilter(searchvalue, FilterComparisonOperator.Contains, DevExpress.Spreadsheet.FilterValue.FilterByBlank, FilterComparisonOperator.Contains, False)
                     End If
                 ElseIf Columnvalue = "CHALLANNO" Then
-                    Dim column As AutoFilterColumn
-                    If Val(AccYear) >= 2026 Then
-                        CellAddress = "U2"
-                        column = sheet.AutoFilter.Columns(20)
-                    Else
-                        CellAddress = "S2"
-                        column = sheet.AutoFilter.Columns(18)
-                    End If
+                    CellAddress = "S2"
+                    Dim column = sheet.AutoFilter.Columns(18)
+                    If Val(AccYear) >= 2026 Then CellAddress = "U2" : column = sheet.AutoFilter.Columns(20)
                     column.ApplyCustomFilter(searchvalue, FilterComparisonOperator.Contains, DevExpress.Spreadsheet.FilterValue.FilterByBlank, FilterComparisonOperator.Contains, False)
                 End If
 

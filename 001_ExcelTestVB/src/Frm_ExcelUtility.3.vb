@@ -261,43 +261,7 @@ Partial Public Class Frm_ExcelUtility
                 ' Each pass first chooses the addresses for row i, then applies one of the four
                 ' branches, then right-aligns the cleared ranges.
                 For i = ch To ck
-                    ' The year test runs for every row, but AccYear does not change inside the
-                    ' loop, so all rows in one call use the same layout.
-                    If Val(AccYear) >= 2026 Then
-                        ' In the new 26Q layout, H is cleared under both IT_Deducatbleis and
-                        ' IT_Depositedis, along with K:M and R. A:M, AF:AG and V:W are unlocked. M
-                        ' is also AmtPaidCredRange, so it is written twice.
-                        If FormName = "26Q" Then
-                            IT_Deducatbleis = "H" & i & ":" & "H" & i
-                            othrange = "K" & i & ":" & "M" & i
-                            tdsrange = "R" & i & ":" & "R" & i
-                            AmtPaidCredRange = "M" & i & ":" & "M" & i
-                            IT_Depositedis = "H" & i & ":" & "H" & i
-                            range1 = "A" & i & ":" & "M" & i
-                            range2 = "AF" & i & ":" & "AG" & i
-                            DateRange = "V" & i & ":" & "W" & i
-                        ElseIf FormName = "27Q" Then
-                            IT_Deducatbleis = "H" & i & ":" & "H" & i
-                            othrange = "K" & i & ":" & "K" & i
-                            tdsrange = "R" & i & ":" & "R" & i
-                            AmtPaidCredRange = "P" & i & ":" & "P" & i
-                            IT_Depositedis = "H" & i & ":" & "H" & i
-                            range1 = "A" & i & ":" & "K" & i
-                            range2 = "M" & i & ":" & "P" & i
-                            DateRange = "V" & i & ":" & "W" & i
-                        End If
-                    Else
-                        ' The old layout is shared by 26Q and 27Q. F is cleared under both names,
-                        ' along with I, K:N and P, while A:P, AD:AF and T:U are unlocked.
-                        IT_Deducatbleis = "F" & i & ":" & "F" & i
-                        othrange = "K" & i & ":" & "N" & i
-                        tdsrange = "I" & i & ":" & "I" & i
-                        AmtPaidCredRange = "P" & i & ":" & "P" & i
-                        IT_Depositedis = "F" & i & ":" & "F" & i
-                        range1 = "A" & i & ":" & "P" & i
-                        range2 = "AD" & i & ":" & "AF" & i
-                        DateRange = "T" & i & ":" & "U" & i
-                    End If
+                    GetZeroRanges(i, IT_Deducatbleis, othrange, tdsrange, AmtPaidCredRange, IT_Depositedis, range1, range2, DateRange)
                     ' Here the PAN and name tests read indexes 2 and 4 plus NewSectionColno, and
                     ' the challan test reads index 18 plus NewSectionColno: S on old sheets, U
                     ' on new ones.
@@ -374,39 +338,10 @@ Partial Public Class Frm_ExcelUtility
                 ' Restores protection with the same password and permissions as the 24Q branch.
                 sheet.Protect("456webtel123", WorksheetProtectionPermissions.DefaultDesktop)
             Else
-                ' This path builds the same addresses as the protected path for the same year.
+                ' This path clears the same addresses as the protected path for the same year.
                 ' The lookup and status columns are shifted by NewSectionColno.
                 For i = ch To ck
-                    If Val(AccYear) >= 2026 Then
-                        If FormName = "26Q" Then
-                            IT_Deducatbleis = "H" & i & ":" & "H" & i
-                            othrange = "K" & i & ":" & "M" & i
-                            tdsrange = "R" & i & ":" & "R" & i
-                            AmtPaidCredRange = "M" & i & ":" & "M" & i
-                            IT_Depositedis = "H" & i & ":" & "H" & i
-                            range1 = "A" & i & ":" & "M" & i
-                            range2 = "AF" & i & ":" & "AG" & i
-                            DateRange = "V" & i & ":" & "W" & i
-                        ElseIf FormName = "27Q" Then
-                            IT_Deducatbleis = "H" & i & ":" & "H" & i
-                            othrange = "K" & i & ":" & "K" & i
-                            tdsrange = "R" & i & ":" & "R" & i
-                            AmtPaidCredRange = "P" & i & ":" & "P" & i
-                            IT_Depositedis = "H" & i & ":" & "H" & i
-                            range1 = "A" & i & ":" & "K" & i
-                            range2 = "M" & i & ":" & "P" & i
-                            DateRange = "V" & i & ":" & "W" & i
-                        End If
-                    Else
-                        IT_Deducatbleis = "F" & i & ":" & "F" & i
-                        othrange = "K" & i & ":" & "N" & i
-                        tdsrange = "I" & i & ":" & "I" & i
-                        AmtPaidCredRange = "P" & i & ":" & "P" & i
-                        IT_Depositedis = "F" & i & ":" & "F" & i
-                        range1 = "A" & i & ":" & "P" & i
-                        range2 = "AD" & i & ":" & "AF" & i
-                        DateRange = "T" & i & ":" & "U" & i
-                    End If
+                    GetZeroRanges(i, IT_Deducatbleis, othrange, tdsrange, AmtPaidCredRange, IT_Depositedis, range1, range2, DateRange)
                     ' The PAN, name and challan tests read column indexes 2, 4 and 18, each plus
                     ' NewSectionColno, and the status column is 27 plus the same offset.
                     If (DeducteePan.Trim() <> "") And sheet.Cells(i - 1, 2 + NewSectionColno).DisplayText.Trim() = DeducteePan And rdoPAN.Checked = True Then
@@ -693,6 +628,49 @@ Partial Public Class Frm_ExcelUtility
             workbook.EndUpdate()
 
 
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The cells Mark Amount as Zero clears (IT_Deducatbleis, othrange, tdsrange, AmtPaidCredRange,
+    ''' IT_Depositedis) and opens (range1, range2, DateRange) on row i of a 26Q or 27Q deductee sheet.
+    ''' </summary>
+    Private Sub GetZeroRanges(ByVal i As Integer, ByRef IT_Deducatbleis As String, ByRef othrange As String, ByRef tdsrange As String, ByRef AmtPaidCredRange As String, ByRef IT_Depositedis As String, ByRef range1 As String, ByRef range2 As String, ByRef DateRange As String)
+        ' AccYear does not change between rows, so all rows in one call use the same layout.
+        If Val(AccYear) >= 2026 Then
+            ' In the new 26Q layout, H is cleared under both IT_Deducatbleis and
+            ' IT_Depositedis, along with K:M and R. A:M, AF:AG and V:W are unlocked. M
+            ' is also AmtPaidCredRange, so it is written twice.
+            If FormName = "26Q" Then
+                IT_Deducatbleis = "H" & i & ":" & "H" & i
+                othrange = "K" & i & ":" & "M" & i
+                tdsrange = "R" & i & ":" & "R" & i
+                AmtPaidCredRange = "M" & i & ":" & "M" & i
+                IT_Depositedis = "H" & i & ":" & "H" & i
+                range1 = "A" & i & ":" & "M" & i
+                range2 = "AF" & i & ":" & "AG" & i
+                DateRange = "V" & i & ":" & "W" & i
+            ElseIf FormName = "27Q" Then
+                IT_Deducatbleis = "H" & i & ":" & "H" & i
+                othrange = "K" & i & ":" & "K" & i
+                tdsrange = "R" & i & ":" & "R" & i
+                AmtPaidCredRange = "P" & i & ":" & "P" & i
+                IT_Depositedis = "H" & i & ":" & "H" & i
+                range1 = "A" & i & ":" & "K" & i
+                range2 = "M" & i & ":" & "P" & i
+                DateRange = "V" & i & ":" & "W" & i
+            End If
+        Else
+            ' The old layout is shared by 26Q and 27Q. F is cleared under both names,
+            ' along with I, K:N and P, while A:P, AD:AF and T:U are unlocked.
+            IT_Deducatbleis = "F" & i & ":" & "F" & i
+            othrange = "K" & i & ":" & "N" & i
+            tdsrange = "I" & i & ":" & "I" & i
+            AmtPaidCredRange = "P" & i & ":" & "P" & i
+            IT_Depositedis = "F" & i & ":" & "F" & i
+            range1 = "A" & i & ":" & "P" & i
+            range2 = "AD" & i & ":" & "AF" & i
+            DateRange = "T" & i & ":" & "U" & i
         End If
     End Sub
 End Class
