@@ -42,9 +42,9 @@ Partial Public Class Frm_ExcelUtility
             AccYear = sheetDeductor.Cells(30, 1).DisplayText.ToString().Substring(0, 4)
             workbook = SpreadsheetControl1.Document
             SheetSalary = workbook.Worksheets("SalaryDetailsNew")
-            ' Row indexes are zero-based. The loop covers rows 2 to BottomRowIndex - 1 and never
-            ' reaches the last used row.
-            Dim RowCount As Integer = SheetSalary.GetDataRange.BottomRowIndex - 1
+            ' Row indexes are zero-based. The loop covers rows 2 to BottomRowIndex, the last used
+            ' row.
+            Dim RowCount As Integer = SheetSalary.GetDataRange.BottomRowIndex
             CreateLog("ValidateSalary Checking.. start", "Excel 26Q", "ValidateSalary")
             StartWaiting()
             ' Row index 2 is Excel row 3, so the first two sheet rows are never validated.
@@ -58,7 +58,7 @@ Partial Public Class Frm_ExcelUtility
                 ' iDeducteeInfo is incremented only after a row finishes, so the message shows
                 ' completed rows, not the current row index.
                 StartWaiting("Total Salary Details Row Is:" & RowCount & " Current Row Is:" & iDeducteeInfo)
-                ' Column 91 is read here because the column loop stops at 79.
+                ' Column 91 is read here because the column loop stops at 90.
                 Dim salaryType As String = SheetSalary.Cells(rowNo, 91).DisplayText.ToString
                 ' Once any row's column 91 reads Delete or Add in any letter case, the flag stays
                 ' True. This method never sets it back to False.
@@ -67,12 +67,12 @@ Partial Public Class Frm_ExcelUtility
                         isSalaryC4 = True
                     End If
                 End If
-                ' Columns 0 to 79 are visited in ascending order, and that order carries meaning.
+                ' Columns 0 to 90 are visited in ascending order, and that order carries meaning.
                 ' Later cases read D, A and C, which earlier columns of the same row set. Totals
                 ' also read cells that lower columns have already checked or rewritten. The Case
                 ' blocks are not written in column order (12 appears before 10, 23 before 22), but
                 ' only the numeric order of colNo decides what runs first.
-                For colNo = 0 To 79
+                For colNo = 0 To 90
                     Select Case colNo
                         Case 0
                             ' The cell is reset to white first so that a value corrected since an
@@ -104,14 +104,14 @@ Partial Public Class Frm_ExcelUtility
                         Case 3
                             SheetSalary.Cells(rowNo, colNo).SetValue(xplaceName(UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText)))
                         Case 4
-                            ' A blank category fails both checks and produces two error entries.
+                            ' A blank category fails this check only and produces one error entry.
                             If UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText) = "" Then
                                 SheetSalary.Cells(rowNo, colNo).FillColor = Color.Red
                                 AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid Employee Category", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                             End If
                             ' The allowed category codes are W, S, O and G, matched exactly, so a
                             ' lowercase letter fails.
-                            If Not (UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText) = "W" Or
+                            If UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText) <> "" And Not (UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText) = "W" Or
                                 UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText) = "S" Or
                                 UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText) = "O" Or
                                 UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText) = "G") Then
@@ -333,7 +333,7 @@ Partial Public Class Frm_ExcelUtility
                             ' reader runs. The landlord checks in columns 64 to 72 therefore
                             ' follow the column 63 flag, not this one.
                             D = SheetSalary.Cells(rowNo, colNo).DisplayText
-                            ' Before 2016, columns 62 to 79 get no Y/N, count, PAN or name checks,
+                            ' Before 2016, columns 62 to 90 get no Y/N, count, PAN or name checks,
                             ' although D, A and C are still read for columns 62 to 65.
                             If AccYear > 2015 Then
                                 If UCase(D) = "Y" Or UCase(D) = "N" Then
@@ -495,7 +495,7 @@ Partial Public Class Frm_ExcelUtility
                                                 AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid PAN", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                                             End If
                                         End If
-                                    ElseIf Val(A) < 2 And Not C = "" Then
+                                    ElseIf Val(A) < 3 And Not C = "" Then
                                         SheetSalary.Cells(rowNo, colNo).FillColor = Color.Red
                                         AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid  PAN of Landlord 3", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                                     End If
@@ -534,7 +534,7 @@ Partial Public Class Frm_ExcelUtility
                                                 AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid PAN", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                                             End If
                                         End If
-                                    ElseIf Val(A) < 2 And Not C = "" Then
+                                    ElseIf Val(A) < 4 And Not C = "" Then
                                         SheetSalary.Cells(rowNo, colNo).FillColor = Color.Red
                                         AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid  PAN of Landlord 4", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                                     End If
@@ -557,7 +557,7 @@ Partial Public Class Frm_ExcelUtility
                         Case 73
                             If AccYear > 2015 Then
                                 ' D switches to the lender flag in column 73 and drives columns 74
-                                ' to 79. It is compared without UCase, so only an uppercase Y or N
+                                ' to 82. It is compared without UCase, so only an uppercase Y or N
                                 ' passes, while columns 62 and 63 accept either case.
                                 D = ""
                                 D = UtilityFunction.DBNullToStr(SheetSalary.Cells(rowNo, colNo).DisplayText)
@@ -690,7 +690,7 @@ Partial Public Class Frm_ExcelUtility
                                             SheetSalary.Cells(rowNo, colNo).FillColor = Color.Red
                                             AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid  PAN of lender 3", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                                         End If
-                                    ElseIf Val(A) < 2 And Not C = "" Then
+                                    ElseIf Val(A) < 3 And Not C = "" Then
                                         SheetSalary.Cells(rowNo, colNo).FillColor = Color.Red
                                         AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid  PAN of lender 3", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                                     End If
@@ -730,7 +730,7 @@ Partial Public Class Frm_ExcelUtility
                                             SheetSalary.Cells(rowNo, colNo).FillColor = Color.Red
                                             AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid  PAN of lender 4", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                                         End If
-                                    ElseIf Val(A) < 2 And Not C = "" Then
+                                    ElseIf Val(A) < 4 And Not C = "" Then
                                         SheetSalary.Cells(rowNo, colNo).FillColor = Color.Red
                                         AddErrorInList("SalaryDetailsNew", rowNo + 1, SheetSalary.Cells(rowNo, colNo).DisplayText.ToString, "Invalid  PAN of lender 4", SheetSalary.Cells(rowNo, colNo).GetReferenceA1.ToString, "0")
                                     End If
