@@ -976,7 +976,7 @@ Partial Public Class Frm_ExcelUtility
                                                 End If
                                             End If
 
-                                        ElseIf Val(k) < 2 And pann <> "" Then
+                                        ElseIf Val(k) < 3 And pann <> "" Then
                                             SheetSalary.Cells(i, flagFillRed).FillColor = Color.Red
                                             Call AddErrorInList("SalaryDetailsNew", i + 1, SheetSalary.Cells(i, flagFillRed).DisplayText.ToString, "Invalid  PAN of Landlord 3", SheetSalary.Cells(i, flagFillRed).GetReferenceA1.ToString, "0")
                                         End If
@@ -1025,7 +1025,7 @@ Partial Public Class Frm_ExcelUtility
                                                 End If
                                             End If
 
-                                        ElseIf Val(k) < 2 And pann <> "" Then
+                                        ElseIf Val(k) < 4 And pann <> "" Then
                                             SheetSalary.Cells(i, flagFillRed).FillColor = Color.Red
                                             Call AddErrorInList("SalaryDetailsNew", i + 1, SheetSalary.Cells(i, flagFillRed).DisplayText.ToString, "Invalid  PAN of Landlord 4", SheetSalary.Cells(i, flagFillRed).GetReferenceA1.ToString, "0")
                                         End If
@@ -1204,7 +1204,7 @@ Partial Public Class Frm_ExcelUtility
                                                 Call AddErrorInList("SalaryDetailsNew", i + 1, SheetSalary.Cells(i, flagFillRed).DisplayText.ToString, "Invalid  PAN of lender 3", SheetSalary.Cells(i, flagFillRed).GetReferenceA1.ToString, "0")
                                             End If
 
-                                        ElseIf Val(k) < 2 And pann <> "" Then
+                                        ElseIf Val(k) < 3 And pann <> "" Then
                                             SheetSalary.Cells(i, flagFillRed).FillColor = Color.Red
                                             Call AddErrorInList("SalaryDetailsNew", i + 1, SheetSalary.Cells(i, flagFillRed).DisplayText.ToString, "Invalid  PAN of lender 3", SheetSalary.Cells(i, flagFillRed).GetReferenceA1.ToString, "0")
                                         End If
@@ -1246,7 +1246,7 @@ Partial Public Class Frm_ExcelUtility
                                                 Call AddErrorInList("SalaryDetailsNew", i + 1, SheetSalary.Cells(i, flagFillRed).DisplayText.ToString, "Invalid  PAN of lender 4", SheetSalary.Cells(i, flagFillRed).GetReferenceA1.ToString, "0")
                                             End If
 
-                                        ElseIf Val(k) < 2 And pann <> "" Then
+                                        ElseIf Val(k) < 4 And pann <> "" Then
 
                                             SheetSalary.Cells(i, flagFillRed).FillColor = Color.Red
                                             Call AddErrorInList("SalaryDetailsNew", i + 1, SheetSalary.Cells(i, flagFillRed).DisplayText.ToString, "Invalid  PAN of lender 4", SheetSalary.Cells(i, flagFillRed).GetReferenceA1.ToString, "0")
