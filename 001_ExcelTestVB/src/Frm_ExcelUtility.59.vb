@@ -25,7 +25,7 @@ Partial Public Class Frm_ExcelUtility
         ' year tests below treat these characters as a number; a text starting "2016" turns on
         ' every AccYear > 2015 rule and the 150000 limit.
         AccYear = sheetDeductor.Cells.Item(30, 1).DisplayText.ToString.Substring(0, 4)
-        Dim workbook As IWorkbook, sGetEmployment As String
+        Dim workbook As IWorkbook, sGetEmployment As String, bUpdateBegun As Boolean = False
 
         workbook = SpreadsheetControl1.Document
         ' The sheet name must match exactly, and this lookup happens before the Try.
@@ -40,6 +40,7 @@ Partial Public Class Frm_ExcelUtility
             StartWaiting("")
             ' The many fill and value writes below are batched until the matching EndUpdate.
             workbook.BeginUpdate()
+            bUpdateBegun = True
             ' Index 2 is the third sheet row, so the first two sheet rows are never read as
             ' employee data. i and j are Double but only take whole values here.
             For i = 2 To dblLastRow + 2
@@ -102,15 +103,15 @@ Partial Public Class Frm_ExcelUtility
                                 ' so any formula in column 2 is replaced by that value.
                                 SheetSalary.Cells.Item(i, j).SetValue(xplaceName(DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText)))
                             Case 3
-                                ' A blank category fails both this test and the next, so it
-                                ' produces two identical error entries.
+                                ' A blank category fails this test only; the next test skips a
+                                ' blank, so it produces one error entry.
                                 If DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "" Then
                                     SheetSalary.Cells.Item(i, j).FillColor = Color.Red
                                     AddErrorInList("Salary Details New", i + 1, SheetSalary.Cells.Item(i, j).DisplayText.ToString(), "Invalid Employee Category", SheetSalary.Cells.Item(i, j).GetReferenceA1().ToString(), "0")
                                 End If
                                 ' This is an exact, case-sensitive match: only W, S, O or G pass,
                                 ' while "w" or " W" is flagged.
-                                If Not (DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "W" Or DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "S" Or DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "O" Or DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "G") Then
+                                If DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) <> "" And Not (DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "W" Or DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "S" Or DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "O" Or DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText) = "G") Then
                                     SheetSalary.Cells.Item(i, j).FillColor = Color.Red
                                     AddErrorInList("Salary Details New", i + 1, SheetSalary.Cells.Item(i, j).DisplayText.ToString(), "Invalid Employee Category", SheetSalary.Cells.Item(i, j).GetReferenceA1().ToString(), "0")
                                 End If
@@ -184,9 +185,8 @@ Partial Public Class Frm_ExcelUtility
 
                             Case 16
                                 CheckAmountSalary(i, j)
-                                ' This test uses >=, so exactly 25000 is already flagged, unlike
-                                ' the 80C limits above, where the limit itself passes.
-                                If Val(DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText)) >= 25000 Then
+                                ' As with the 80C limits above, an amount equal to 25000 passes.
+                                If Val(DBNullToStr(SheetSalary.Cells.Item(i, j).DisplayText)) > 25000 Then
                                     SheetSalary.Cells.Item(i, j).FillColor = Color.Red
                                     AddErrorInList("Salary Details New", i + 1, SheetSalary.Cells.Item(i, j).DisplayText.ToString(), "Invalid Deduction 80CCG", SheetSalary.Cells.Item(i, j).GetReferenceA1().ToString(), "0")
                                 End If
@@ -911,12 +911,14 @@ Partial Public Class Frm_ExcelUtility
                 ' progress text.
                 iDeducteeInfo = iDeducteeInfo + 1
             Next
+            bUpdateBegun = False
             workbook.EndUpdate()
             FinishWaiting()
             CreateLog("Validate Salary Checking.. End", "Excel 24Q", "Salary Details New")
         Catch ex As Exception
             ' An exception stops the run at the current cell. Fills and rewritten totals from
             ' earlier rows and columns stay in the sheet, and only the exception message is shown.
+            If bUpdateBegun Then workbook.EndUpdate()
             FinishWaiting()
             MsgBox(ex.Message.ToString())
         End Try
