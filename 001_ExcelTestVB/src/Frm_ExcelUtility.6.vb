@@ -353,7 +353,7 @@ Partial Public Class Frm_ExcelUtility
                                     ' equals that year-end and AccYear is below the threshold in
                                     ' the inner test; every other path writes "N". CDate parses
                                     ' both texts using the current culture's date order.
-                                    If UtilityFunction.DBNullToStr(strManualField(l_cnt)) = "" And quarterMonth <> "" Then
+                                    If UtilityFunction.DBNullToStr(strManualField(l_cnt)) = "" And quarterMonth <> "" And UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 14 + NewSectionColno).DisplayText) <> "" Then
                                         If CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 14 + NewSectionColno).DisplayText)) = CDate(quarterMonth) Then
                                             If AccYear < 2010 Then
                                                 sheet.Cells(i_cnt, l_cnt).SetValue("Y")
@@ -439,7 +439,7 @@ Partial Public Class Frm_ExcelUtility
                                                 ' entered at 3 with reason "U" gives 3 < 5 and turns
                                                 ' red.
                                                 If (currentrate < 5) Then currentrate = 5
-                                                If (CDate(UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText())) >= CDate("01/07/2021") And strBankCode.ToUpper() = "U" And Val(strManualField(l_cnt).Trim()) < currentrate) Then
+                                                If (UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText()) <> "" AndAlso CDate(UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText())) >= CDate("01/07/2021") And strBankCode.ToUpper() = "U" And Val(strManualField(l_cnt).Trim()) < currentrate) Then
                                                     sheet.Cells(i_cnt, l_cnt).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i_cnt + 1, strManualField(l_cnt).ToString(), "Invalid Higher deduction rate", sheet.Cells(i_cnt, l_cnt).GetReferenceA1().ToString, "0")
                                                 End If
@@ -1296,10 +1296,10 @@ Partial Public Class Frm_ExcelUtility
         Catch ex As Exception
             ' Any exception ends the whole run: the waiting indicator is closed, the exception is
             ' logged, and the message shows the 1-based row and column reached with the texts of
-            ' columns 4 and 2 of that row.
+            ' the name and PAN columns of that row.
             FinishWaiting()
             CreateLog(ex, Me.Name, "ValidateDeductee26Q")
-            MsgBox("Error in Deductee Details - Row No:" & i_cnt + 1 & ",Column no : " & l_cnt + 1 & ", Deductee name: " & Trim(sheet.Cells(i_cnt, 4).DisplayText) & " , PAN No : " & Trim(sheet.Cells(i_cnt, 2).DisplayText) & "  , Error Type : " & ex.Message)
+            MsgBox("Error in Deductee Details - Row No:" & i_cnt + 1 & ",Column no : " & l_cnt + 1 & ", Deductee name: " & Trim(sheet.Cells(i_cnt, 4 + NewSectionColno).DisplayText) & " , PAN No : " & Trim(sheet.Cells(i_cnt, 2 + NewSectionColno).DisplayText) & "  , Error Type : " & ex.Message)
             MsgBox(ex.Message.ToString)
         End Try
 
