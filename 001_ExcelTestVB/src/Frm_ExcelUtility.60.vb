@@ -343,7 +343,7 @@ Partial Public Class Frm_ExcelUtility
                                             ' 19+NewSectionColno is "U". For example, a looked-up
                                             ' rate of 3 is raised to 5, so an entered rate of 4 is
                                             ' flagged.
-                                            If CDate(DBNullToStr(sheet.Cells(j, 6 + NewSectionColno).DisplayText)) >= CDate("01/07/2021") And DeducteeCodeCurrentRow.ToUpper() = "U" And Val(DeducteeValueList(i).Trim) < strTdsRate Then
+                                            If DBNullToStr(sheet.Cells(j, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(DBNullToStr(sheet.Cells(j, 6 + NewSectionColno).DisplayText)) >= CDate("01/07/2021") And DeducteeCodeCurrentRow.ToUpper() = "U" And Val(DeducteeValueList(i).Trim) < strTdsRate Then
                                                 sheet.Cells(j, i).FillColor = Color.Red
                                                 AddErrorInList(strSheetname, j + 1, DeducteeValueList(i).ToString, "Invalid Higher deduction rate", sheet.Cells(j, i).GetReferenceA1.ToString, "0")
                                             End If
@@ -415,10 +415,10 @@ Partial Public Class Frm_ExcelUtility
                                 ' checkDedAmtValidation so those checks see the new value.
                                 sheet.Cells(j, i).SetValue(DBNullTodecimal(sheet.Cells(j, 10 + NewSectionColno).DisplayText) + DBNullTodecimal(sheet.Cells(j, 11 + NewSectionColno).DisplayText) + DBNullTodecimal(sheet.Cells(j, 12 + NewSectionColno).DisplayText))
 
-                                ' This adds the text captured before the recompute, not the value
-                                ' just written. Val stops at the first character it cannot read,
+                                ' This adds the value just written, not the text captured before
+                                ' the recompute. Val stops at the first character it cannot read,
                                 ' so "1,040" adds 1.
-                                dlTotalAmountofPayment = dlTotalAmountofPayment + Val(DeducteeValueList(i).ToString)
+                                dlTotalAmountofPayment = dlTotalAmountofPayment + Val(sheet.Cells(j, i).DisplayText.ToString)
                                 CheckAmount(j, i)
                                 checkDedAmtValidation(j, i)
                                 If InStr(DeducteeValueList(i).ToString(), ".") > 0 Then
@@ -428,7 +428,7 @@ Partial Public Class Frm_ExcelUtility
                                         AddErrorInList(strSheetname, j + 1, DeducteeValueList(i).ToString, "Invalid Total Amount of tax deducted", sheet.Cells(j, i).GetReferenceA1.ToString, "0")
                                     End If
                                 End If
-                                DR("TotalTaxDeducted") = DBNullTodecimal(DeducteeValueList(i))
+                                DR("TotalTaxDeducted") = DBNullTodecimal(sheet.Cells(j, i).DisplayText)
                             Case 14 + NewSectionColno
                                 If sheet.Cells(j, i).FillColor.ToKnownColor().ToString().ToUpper() = "RED" Then
                                     sheet.Cells(j, i).FillColor = Color.White
@@ -470,7 +470,7 @@ Partial Public Class Frm_ExcelUtility
                                         AddErrorInList(strSheetname, j + 1, DeducteeValueList(i).ToString, "Invalid Total tax deposited", sheet.Cells(j, i).GetReferenceA1.ToString, "0")
                                     End If
                                 End If
-                                DR("TotalTaxDeposited") = DBNullTodecimal(DeducteeValueList(i))
+                                DR("TotalTaxDeposited") = DBNullTodecimal(sheet.Cells(j, i).DisplayText)
                             Case 16 + NewSectionColno       'If BankCode Column  cell color already red
                                 If sheet.Cells(j, i).FillColor.ToKnownColor().ToString().ToUpper() = "RED" Then
                                     sheet.Cells(j, i).FillColor = Color.White
@@ -816,7 +816,7 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                         End If
                                         If Val(AccYear) >= 2017 Then
-                                            If strsection = "194J" Or strsection = "194JA" Or strsection = "194JB" And Not flgReasonChkAllYear Then
+                                            If (strsection = "194J" Or strsection = "194JA" Or strsection = "194JB") And Not flgReasonChkAllYear Then
                                                 If strPanNo = "PANNOTAVBL" Or strPanNo = "PANINVALID" Or strPanNo = "PANAPPLIED" Then
                                                     If DBNullTodouble(sheet.Cells(j, 8 + NewSectionColno).DisplayText) < 20 Then
                                                         sheet.Cells(j, i).FillColor = Color.Red
@@ -1148,7 +1148,7 @@ Partial Public Class Frm_ExcelUtility
             CreateLog(ex, Name, "ValidateDeductee26Q")
             ' Row and column are shown 1-based, so index 2 is reported as row 3. Any exception in
             ' any cell check stops the whole pass here, and the rows after it are left unchecked.
-            MsgBox("Error in Deductee Details - Row No:" & j + 1 & ",Column no : " & i + 1 & ", Deductee name: " & Trim(sheet.Cells(j, 4).DisplayText) & " , PAN No : " & Trim(sheet.Cells(j, 2).DisplayText) & "  , Error Type : " & ex.Message)
+            MsgBox("Error in Deductee Details - Row No:" & j + 1 & ",Column no : " & i + 1 & ", Deductee name: " & Trim(sheet.Cells(j, 4 + NewSectionColno).DisplayText) & " , PAN No : " & Trim(sheet.Cells(j, 2 + NewSectionColno).DisplayText) & "  , Error Type : " & ex.Message)
             MsgBox(ex.Message.ToString)
         End Try
     End Sub
