@@ -161,7 +161,7 @@ Partial Public Class Frm_ExcelUtility
                                         Dim strValue As String
                                         If strCode = "PANNOTAVBL" Or strCode = "PANAPPLIED" Or strCode = "PANINVALID" Then
                                             strValue = "10" 'For Reson for lower dedution
-                                            If UtilityFunction.DBNullToStr(sheet.Cells(r0, c0).DisplayText).Trim() = "" Then
+                                            If UtilityFunction.DBNullToStr(sheet.Cells(r0, c0 + NewSectionColno).DisplayText).Trim() = "" Then
                                                 sheet.Cells(r0, c0 + NewSectionColno).Value = strValue
                                             End If
                                         Else
@@ -286,7 +286,7 @@ Partial Public Class Frm_ExcelUtility
                                                 End If
                                             End If
                                         End If
-                                        If AccYear >= 2021.0 Then
+                                        If AccYear >= 2021.0 And varPartyStatus <> "PANNOTAVBL" And varPartyStatus <> "PANINVALID" And varPartyStatus <> "PANAPPLIED" Then
                                             Dim StrNewHigher As Double
                                             StrNewHigher = GetHigherTCSRate27EQ(sheet.Cells(r0, 0).DisplayText.Trim())
                                             If StrNewHigher < 5 Then
@@ -568,7 +568,7 @@ Partial Public Class Frm_ExcelUtility
                                 23 + NewSectionColno, 24 + NewSectionColno,
                                 25 + NewSectionColno, 26 + NewSectionColno,
                                 27 + NewSectionColno, 29 + NewSectionColno,
-                                31 + NewSectionColno, 32 + NewSectionColno, 33 + NewSectionColno, 34 + NewSectionColno, 38 + NewSectionColno, 40 + NewSectionColno, 41 + NewSectionColno, 42 + NewSectionColno, 43 + NewSectionColno, 44 + NewSectionColno, 45 + NewSectionColno, 46 + NewSectionColno
+                                31 + NewSectionColno, 32 + NewSectionColno, 33 + NewSectionColno, 34 + NewSectionColno, 35 + NewSectionColno, 36 + NewSectionColno, 38 + NewSectionColno, 40 + NewSectionColno, 41 + NewSectionColno, 42 + NewSectionColno, 43 + NewSectionColno, 44 + NewSectionColno, 45 + NewSectionColno, 46 + NewSectionColno
                                     If c0 = 21 + NewSectionColno Then
                                     ElseIf c0 = 33 + NewSectionColno Then '==============B2
 
@@ -614,7 +614,8 @@ Partial Public Class Frm_ExcelUtility
                                                 AddErrorInList(strSheetname, r0 + 1, sheet.Cells(r0, c0).DisplayText.ToString(), "Invalid Whether deductee opting out of taxation regime u/s 115BAC (1A)", sheet.Cells(r0, c0).GetReferenceA1().ToString, "0")
                                             End If
                                         End If
-                                    ElseIf c0 = 33 + NewSectionColno Then '==============B1
+                                    End If
+                                    If c0 = 33 + NewSectionColno Then '==============B1
                                         CheckSection = sheet.Cells(r0, 28 + NewSectionColno).DisplayText.ToString()
                                         Dim fillbg As String = "A" & (r0 + 1) & ":S" & (r0 + 1)
                                         Dim fillbg1 As String = "AD" & (r0 + 1) & ":AS" & (r0 + 1)
@@ -642,7 +643,7 @@ Partial Public Class Frm_ExcelUtility
                                             sheet.Range(fillbg3).FillColor = Color.Yellow
                                         End If
                                     ElseIf c0 = 34 + NewSectionColno Then
-                                        If CDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
+                                        If IsValidDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
                                             Dim strDeductionReson = Microsoft.VisualBasic.Strings.UCase(UtilityFunction.DBNullToStr(sheet.Cells(r0, 20 + NewSectionColno).DisplayText))
                                             If strDeductionReson = "F" Or strDeductionReson = "G" Then
                                                 If sheet.Cells(r0, c0).DisplayText.Trim().ToUpper() <> "YES" And sheet.Cells(r0, c0).DisplayText.Trim().ToUpper() <> "NO" Then
@@ -665,7 +666,7 @@ Partial Public Class Frm_ExcelUtility
                                             End If
                                         End If
 
-                                        If CDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
+                                        If IsValidDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
                                             If sheet.Cells(r0, 34 + NewSectionColno).DisplayText.Trim().ToUpper() = "YES" And sheet.Cells(r0, c0).DisplayText = "" Then
                                                 sheet.Cells(r0, c0).FillColor = Color.Red
                                                 AddErrorInList(strSheetname, r0 + 1,
@@ -689,7 +690,7 @@ Partial Public Class Frm_ExcelUtility
                                         End If
                                     ElseIf c0 = 36 + NewSectionColno Then
                                         '==============Date of payment Q
-                                        If CDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
+                                        If IsValidDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(r0, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
                                             If sheet.Cells(r0, 34 + NewSectionColno).DisplayText.Trim().ToUpper() = "YES" And sheet.Cells(r0, c0).DisplayText = "" Then
                                                 sheet.Cells(r0, c0).FillColor = Color.Red
                                                 AddErrorInList(strSheetname, r0 + 1,
