@@ -116,8 +116,8 @@ Partial Public Class Frm_ExcelUtility
 
             If rateVal = 0 Then
                 If tdsAmt <> 0 Then
-                    sheet.Cells(r, 14 + NewSectionColno).FillColor = Color.Red
-                    AddErrorInList(strSheetname, r + 1, sheet.Cells(r, 14 + NewSectionColno).DisplayText.ToString, "Invalid TDS", sheet.Cells(r, 11 + NewSectionColno).GetReferenceA1.ToString, "0")
+                    sheet.Cells(r, 13 + NewSectionColno).FillColor = Color.Red
+                    AddErrorInList(strSheetname, r + 1, sheet.Cells(r, 13 + NewSectionColno).DisplayText.ToString, "Invalid TDS", sheet.Cells(r, 13 + NewSectionColno).GetReferenceA1.ToString, "0")
                 End If
                 ' For 27Q, column 18 is zeroed only when columns 14 and 17 are both blank.
                 If sheet.Cells(r, 14 + NewSectionColno).DisplayText.ToString = "" And sheet.Cells(r, 17 + NewSectionColno).DisplayText.ToString = "" Then
@@ -126,8 +126,8 @@ Partial Public Class Frm_ExcelUtility
             End If
             If tdsAmt = 0 Then
                 If rateVal <> 0 Then
-                    sheet.Cells(r, 9 + NewSectionColno).FillColor = Color.Red
-                    AddErrorInList(strSheetname, r + 1, sheet.Cells(r, 9 + NewSectionColno).DisplayText.ToString, "Invalid RATE", sheet.Cells(r, 11 + NewSectionColno).GetReferenceA1.ToString, "0")
+                    sheet.Cells(r, 8 + NewSectionColno).FillColor = Color.Red
+                    AddErrorInList(strSheetname, r + 1, sheet.Cells(r, 8 + NewSectionColno).DisplayText.ToString, "Invalid RATE", sheet.Cells(r, 8 + NewSectionColno).GetReferenceA1.ToString, "0")
                 End If
                 If sheet.Cells(r, 14 + NewSectionColno).DisplayText.ToString = "" And sheet.Cells(r, 17 + NewSectionColno).DisplayText.ToString = "" Then
                     sheet.Cells(r, 18 + NewSectionColno).SetValue("0")
