@@ -120,6 +120,14 @@ Partial Public Class Frm_ExcelUtility
                 Exit Sub
             ElseIf (DateDiff("d", Date1S, CurrentVal) >= 0) And (DateDiff("d", Date2S, CurrentVal) <= 0) Then
                 Exit Sub
+            Else
+                sheet.Cells(r, c).FillColor = Color.Red
+                If c = 6 And FormName <> "27EQ" Then
+                    AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which amount paid / credited", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                    Exit Sub
+                End If
+                AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Date on which tax deducted", sheet.Cells(r, c).GetReferenceA1().ToString(), "0")
+                Exit Sub
             End If
         End If
 
@@ -227,9 +235,8 @@ Partial Public Class Frm_ExcelUtility
         ' list.
         Try
             If s2 = "PANNOTAVBL" Or s2 = "PANINVALID" Or s2 = "PANAPPLIED" Then
-                ' A cell holding only spaces is not empty here and trims to length 0, so it passes
-                ' both checks.
-                If s = "" Then
+                ' A cell holding only spaces trims to an empty value and is treated as missing.
+                If Trim(s) = "" Then
                     sheet2.Cells(r, c).FillColor = Color.Red
                     AddErrorInList("Deductee Details", r + 1, sheet2.Cells(r, c).Value.ToString, "Invalid PAN Ref", sheet2.Cells(r, c).GetReferenceA1().ToString(), "0")
                 ElseIf Len(UCase(Trim(s))) > 10 Then
