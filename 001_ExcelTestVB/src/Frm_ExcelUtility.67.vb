@@ -11,7 +11,7 @@ Partial Public Class Frm_ExcelUtility
 
         Try
             ' For a placeholder status in column 2, an empty reference is flagged, and so is one
-            ' of exactly 10 characters.
+            ' of more than 10 characters.
             If NotadeducteeVal = "PANNOTAVBL" Or NotadeducteeVal = "PANINVALID" Or NotadeducteeVal = "PANAPPLIED" Then
                 If PanVal = "" Then
                     sheet.Cells(r, c).FillColor = Color.Red
@@ -20,7 +20,7 @@ Partial Public Class Frm_ExcelUtility
                     AddErrorInList("Deductee Details", r + 1, sheet.Cells(r, c).Value.ToString, "Invalid PAN Ref", sheet.Cells(r, c).GetReferenceA1.ToString, 0)
 
 
-                ElseIf Len(UCase(Trim(PanVal))) = 10 Then
+                ElseIf Len(UCase(Trim(PanVal))) > 10 Then
                     sheet.Cells(r, c).FillColor = Color.Red
                     AddErrorInList("Deductee Details", r + 1, sheet.Cells(r, c).Value.ToString, "Invalid PAN Ref", sheet.Cells(r, c).GetReferenceA1.ToString, 0)
 
@@ -71,9 +71,9 @@ Partial Public Class Frm_ExcelUtility
         ' marked higher rate. No error is recorded.
         If Len(CurrentVal) = 0 Then
             SheetSalary.Cells(r, c).SetValue("PANNOTAVBL")
-            ' The flag column depends on the year: column 61 from 2018 on, column 29 before.
+            ' The flag column depends on the year: column 62 from 2018 on, column 29 before.
             If AccYear >= 2018 Then
-                SheetSalary.Cells(r, 61).SetValue("Y")
+                SheetSalary.Cells(r, 62).SetValue("Y")
             Else
                 SheetSalary.Cells(r, 29).SetValue("Y")
             End If
@@ -81,7 +81,7 @@ Partial Public Class Frm_ExcelUtility
         ElseIf Len(CurrentVal) <> 10 Then
             AddErrorInList("SalaryDetailsNew", r + 1, SheetSalary.Cells(r, c).DisplayText.ToString, "Invalid PAN", SheetSalary.Cells(r, c).GetReferenceA1.ToString, 0)
             If AccYear >= 2018 Then
-                SheetSalary.Cells(r, 48).SetValue("Y")
+                SheetSalary.Cells(r, 62).SetValue("Y")
             Else
                 SheetSalary.Cells(r, 29).SetValue("Y")
             End If
@@ -89,7 +89,7 @@ Partial Public Class Frm_ExcelUtility
         ElseIf CurrentVal = "PANNOTAVBL" Or CurrentVal = "PANINVALID" Or CurrentVal = "PANAPPLIED" Then
 
             If AccYear >= 2018 Then
-                SheetSalary.Cells(r, 61).SetValue("Y")
+                SheetSalary.Cells(r, 62).SetValue("Y")
             Else
                 SheetSalary.Cells(r, 29).SetValue("Y")
             End If
@@ -97,7 +97,7 @@ Partial Public Class Frm_ExcelUtility
         Else
             ' Before 2018 a valid PAN leaves column 29 as it was, so an earlier "Y" stays.
             If AccYear >= 2018 Then
-                SheetSalary.Cells(r, 61).SetValue("N")
+                SheetSalary.Cells(r, 62).SetValue("N")
             End If
         End If
 
