@@ -43,11 +43,16 @@ Partial Public Class Frm_ExcelUtility
         Else
 
 
+            ' A dated code needs the payment date; a blank or unreadable one is listed by the
+            ' date column's own check in ValidateDeductee27Q, so the date rules are skipped.
+            Dim DatedSection As String() = {"194LBA", "194LBA(A)", "194LBA(B)", "194LBA(C)", "194T", "LC3", "196D(1A)", "194N", "194NF", "194N-F", "194LBB", "194LBC", "192A"}
+            If DatedSection.Contains(D) AndAlso Not IsDate(Trim(DBNullToStr(sheet.Cells(r, 6 + NewSectionColno).DisplayText))) Then Exit Sub
+
             If D = "194LBA" Then
 
-                ' CDate parses both the cell text and the literal under the current culture. An
-                ' empty or non-date cell makes it throw, so rows using a dated code need a date
-                ' there.
+                ' CDate parses both the cell text and the literal under the current culture. A
+                ' dated code whose date is empty or not a date has left above, so the cell holds
+                ' a date here.
                 If CDate(UCase(DBNullToStr(sheet.Cells(r, 6 + NewSectionColno).DisplayText))) < "01/10/2014" Then
                     sheet.Cells(r, c).FillColor = Color.Red
                     AddErrorInList(strSheetname, r + 1, sheet.Cells(r, c).DisplayText.ToString(), "Invalid Section.", sheet.Cells(r, c).GetReferenceA1.ToString, "0")
