@@ -27,8 +27,8 @@ Partial Public Class Frm_ExcelUtility
                 ' Both the cell text and the cutoff literal go through CDate, so they are read
                 ' under the current culture's date order. Read day-first, a 194NF row dated
                 ' 30/06/2020 fails and one dated 01/07/2020 passes. Empty or unreadable date text
-                ' makes CDate throw rather than return False.
-                If CDate(Trim(Tmpsheet.Cells(r, 6).DisplayText.ToString)) < CDate("01/07/2020") Then
+                ' skips the rule; the date column's own check refuses it.
+                If IsDate(Trim(Tmpsheet.Cells(r, 6).DisplayText.ToString)) AndAlso CDate(Trim(Tmpsheet.Cells(r, 6).DisplayText.ToString)) < CDate("01/07/2020") Then
                     Tmpsheet.Cells(r, c).FillColor = Color.Red
                     VerifytmpSectionDeductee = False
                 End If
