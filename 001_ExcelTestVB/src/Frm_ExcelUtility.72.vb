@@ -155,9 +155,9 @@ Partial Public Class Frm_ExcelUtility
                     For column As Double = 3 To usedRange.BottomRowIndex
                         If .Cells(column, 0).DisplayText = "" Then Exit For
                         ReDim Preserve Challan(NumberOfChallan)
-                        ' The marker test still reads column 29. In 27EQ that cell is also stored
-                        ' as LastChallanOrTransfer, while Identifier is read from column 30.
-                        If (.Cells(column, 29).DisplayText.Trim.ToUpper = UCase("Modify") Or .Cells(column, 29).DisplayText.Trim.ToUpper = UCase("Delete") Or .Cells(column, 29).DisplayText.Trim.ToUpper = UCase("Add")) Then
+                        ' The marker test reads column 30, the same column Identifier is read
+                        ' from. In 27EQ column 29 is stored as LastChallanOrTransfer.
+                        If (.Cells(column, 30).DisplayText.Trim.ToUpper = UCase("Modify") Or .Cells(column, 30).DisplayText.Trim.ToUpper = UCase("Delete") Or .Cells(column, 30).DisplayText.Trim.ToUpper = UCase("Add")) Then
                             Challan(NumberOfChallan).SerialNo = Val(.Cells(column, 0).DisplayText)
                             ' Column 25 is section in 27EQ. For 26Q/27Q the same column holds
                             ' LasttotalTaxDeposited.
@@ -189,7 +189,7 @@ Partial Public Class Frm_ExcelUtility
                             Challan(NumberOfChallan).LastBSRCode = .Cells(column, 27).DisplayText
                             Challan(NumberOfChallan).LastDateOnWhichTaxDeposited = .Cells(column, 28).DisplayText
                             Challan(NumberOfChallan).LastChallanOrTransfer = .Cells(column, 29).DisplayText
-                            ' Identifier comes from a different column than the one tested for the
+                            ' Identifier comes from the same column that is tested for the
                             ' marker. It is stored as that cell's trimmed, upper-cased text.
                             Challan(NumberOfChallan).Identifier = .Cells(column, 30).DisplayText.Trim.ToUpper
                             Challan(NumberOfChallan).MaxDedSlNo = Val(.Cells(column, 49).DisplayText & "")
