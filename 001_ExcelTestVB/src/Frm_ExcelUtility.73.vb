@@ -115,7 +115,7 @@ Partial Public Class Frm_ExcelUtility
                 ' after "9", where a string compare would put it first. A blank serial becomes 0
                 ' and sorts to the front.
                 For iloop As Integer = 0 To UBound(Deductee) - 1
-                    For JLoop As Integer = iloop + 1 To UBound(Deductee) - 1
+                    For JLoop As Integer = iloop + 1 To NumberOfDeductee - 1
                         If Val(Deductee(iloop).SerialNo) > Val(Deductee(JLoop).SerialNo) Then
                             TmpDeductee(0).SerialNo = Deductee(iloop).SerialNo
                             TmpDeductee(0).section = Deductee(iloop).section
