@@ -63,6 +63,7 @@ Partial Public Class Frm_ExcelUtility
             workbook.BeginUpdate()
             Dim r As Double
             Dim IsExist As Boolean
+            Try
             With sheet
                 ' Row indexes are zero-based, so scanning starts at the third sheet row. It stops
                 ' at the first row whose section in column 0 is blank.
@@ -71,9 +72,9 @@ Partial Public Class Frm_ExcelUtility
                         Exit For
                     End If
                     StartWaiting("Total Deductee  Current Row Is:" & i)
-                    ' Runs for every scanned row, not only matched ones, so the array always ends
-                    ' with one unfilled slot at index NumberOfDeductee. A row that does not match
-                    ' leaves its slot to be reused by the next matching row.
+                    ' Runs for every scanned row, not only matched ones. A row that does not match
+                    ' leaves its slot to be reused by the next matching row; when the last scanned
+                    ' row matches, no spare slot is left.
                     ReDim Preserve Deductee(NumberOfDeductee)
                     If .Cells(i, j).DisplayText.Trim.ToUpper = UCase("Modify") Or .Cells(i, j).DisplayText.Trim.ToUpper = UCase("Delete") Or .Cells(i, j).DisplayText.Trim.ToUpper = UCase("Pan Modify") Then
                         ' Val gives 0 for a blank or non-numeric cell, and the SrNo fallback below
@@ -179,12 +180,11 @@ Partial Public Class Frm_ExcelUtility
                 Next
 
                 ReDim Preserve TmpDeductee(0)
-                ' Ascending exchange sort on numeric SerialNo. UBound equals NumberOfDeductee
-                ' because of the spare trailing slot, so UBound - 1 is the last filled entry. For
-                ' example, three matched rows give Deductee(0 To 3) and the sort covers 0 to 2.
-                ' Serials 5, 0, 3 end up as 0, 3, 5.
+                ' Ascending exchange sort on numeric SerialNo. The sort covers the NumberOfDeductee
+                ' filled entries, 0 to NumberOfDeductee - 1; a spare trailing slot, if any, is left
+                ' out. Serials 5, 0, 3 end up as 0, 3, 5.
                 For k As Integer = 0 To UBound(Deductee, 1) - 1
-                    For m As Integer = k + 1 To UBound(Deductee, 1) - 1
+                    For m As Integer = k + 1 To NumberOfDeductee - 1
                         If Val(Deductee(k).SerialNo) > Val(Deductee(m).SerialNo) Then
                             ' Only the fields copied in these three blocks move with a swap. Any
                             ' field left out stays at its array position, so a new field must be
@@ -222,6 +222,7 @@ Partial Public Class Frm_ExcelUtility
                             TmpDeductee(0).LastCess = Deductee(k).LastCess
                             TmpDeductee(0).CertificateNo = Deductee(k).CertificateNo
                             TmpDeductee(0).AmountCash_Withdrawal = Deductee(k).AmountCash_Withdrawal
+                            TmpDeductee(0).TmpDeletedChallanNo = Deductee(k).TmpDeletedChallanNo
                             ' The 27Q-only fields are filled only when FormName is 27Q, so for
                             ' other forms there is nothing here to move.
                             If FormName = "27Q" Then
@@ -273,6 +274,7 @@ Partial Public Class Frm_ExcelUtility
                             Deductee(k).LastCess = Deductee(m).LastCess
                             Deductee(k).CertificateNo = Deductee(m).CertificateNo
                             Deductee(k).AmountCash_Withdrawal = Deductee(m).AmountCash_Withdrawal
+                            Deductee(k).TmpDeletedChallanNo = Deductee(m).TmpDeletedChallanNo
                             If FormName = "27Q" Then
                                 Deductee(k).TDSCODE = Deductee(m).TDSCODE
                                 Deductee(k).Remittancecode = Deductee(m).Remittancecode
@@ -322,6 +324,7 @@ Partial Public Class Frm_ExcelUtility
                             Deductee(m).LastCess = TmpDeductee(0).LastCess
                             Deductee(m).CertificateNo = TmpDeductee(0).CertificateNo
                             Deductee(m).AmountCash_Withdrawal = TmpDeductee(0).AmountCash_Withdrawal
+                            Deductee(m).TmpDeletedChallanNo = TmpDeductee(0).TmpDeletedChallanNo
                             If FormName = "27Q" Then
                                 Deductee(m).TDSCODE = TmpDeductee(0).TDSCODE
                                 Deductee(m).Remittancecode = TmpDeductee(0).Remittancecode
@@ -350,8 +353,7 @@ Partial Public Class Frm_ExcelUtility
                     If CStr(.Cells(i, 0).DisplayText) = "" Then
                         Exit For
                     End If
-                    ' Reuses the spare slot left by the first pass, and the one-spare-slot rule
-                    ' still holds afterwards.
+                    ' Reuses the spare slot left by the first pass, if any.
                     ReDim Preserve Deductee(NumberOfDeductee)
                     If .Cells(i, j).DisplayText.Trim.ToUpper = UCase("Add") Then 'ADD CONDITION
                         StartWaiting("Total Deductee Add  Current Row Is:" & i)
@@ -392,7 +394,7 @@ Partial Public Class Frm_ExcelUtility
                         Deductee(NumberOfDeductee).LastCess = Val(.Cells(i, 39).DisplayText & "")
                         Deductee(NumberOfDeductee).CertificateNo = .Cells(i, 20).DisplayText
                         If FormName = "27Q" Then
-                            Deductee(NumberOfDeductee).AmountCash_Withdrawal = .Cells(i, 37).DisplayText
+                            Deductee(NumberOfDeductee).AmountCash_Withdrawal = .Cells(i, 46).DisplayText
                             Deductee(NumberOfDeductee).TDSCODE = .Cells(i, 42).DisplayText
                             If Deductee(NumberOfDeductee).TDSCODE = "" Then
                                 Deductee(NumberOfDeductee).TDSCODE = .Cells(i, 54).DisplayText
@@ -429,7 +431,9 @@ Partial Public Class Frm_ExcelUtility
                     CoWaitForMultipleHandles(0, 0, waitHandles_f1.Length, waitHandles_f1, CDeductee)
                 Next
             End With
-            workbook.EndUpdate()
+            Finally
+                workbook.EndUpdate()
+            End Try
             If NumberOfDeductee > 0 Then
 
                 ' Each deductee's challan is loaded only if its serial is not already in Challan.
