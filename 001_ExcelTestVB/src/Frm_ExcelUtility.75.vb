@@ -142,7 +142,7 @@ Partial Public Class Frm_ExcelUtility
                 ' when its row moves.
                 For j = 0 To UBound(Deductee) - 1
 
-                    For k = j + 1 To UBound(Deductee) - 1
+                    For k = j + 1 To NumberOfDeductee - 1
                         ' Serial numbers are compared as numbers through Val, so "10" sorts after
                         ' "9". Equal serials are never swapped.
                         If Val(Deductee(j).SerialNo) > Val(Deductee(k).SerialNo) Then
