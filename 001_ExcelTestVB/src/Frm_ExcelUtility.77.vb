@@ -30,9 +30,9 @@ Partial Public Class Frm_ExcelUtility
                     ' always exists when it is filled; the counter only advances on a match, so a
                     ' search with no match leaves a blank trailing slot that the next load reuses.
                     ReDim Preserve Challan(NumberOfChallan)
-                    ' The cell text is converted to a number for this comparison. Non-numeric text
-                    ' throws, and the empty Catch then ends the load with nothing added.
-                    If .Cells(row, 0).DisplayText = ChallanNo Then
+                    ' The cell text is read with Val for this comparison, so non-numeric text
+                    ' counts as 0 and the scan moves on to the next row.
+                    If Val(.Cells(row, 0).DisplayText) = ChallanNo Then
                         Challan(NumberOfChallan).SerialNo = Val(.Cells(row, 0).DisplayText)
                         Challan(NumberOfChallan).section = .Cells(row, 1).DisplayText
                         Challan(NumberOfChallan).TDSInChallan = .Cells(row, 2).DisplayText
@@ -111,10 +111,10 @@ Partial Public Class Frm_ExcelUtility
         NumberOfChallan = 0
         Dim row As Double
         With sheetChallan
-            For row = 3 To r.BottomRowIndex
+            For row = 3 To r.BottomRowIndex + 1
                 ' The end of the data is the first blank serial, an "End of Data" marker in column
-                ' 1, or the last used row, whichever comes first.
-                If Trim(.Cells(row, 0).DisplayText) = "" Or (Trim(.Cells(row, 1).DisplayText) = "End of Data") Or row = r.BottomRowIndex Then
+                ' 1, or the row after the last used row, whichever comes first.
+                If Trim(.Cells(row, 0).DisplayText) = "" Or (Trim(.Cells(row, 1).DisplayText) = "End of Data") Or row = r.BottomRowIndex + 1 Then
 
                     ' If the row just above the end is "Matched" in column 31, that row's challan
                     ' is used; otherwise the one two rows up. For example, with the end at row 10,
