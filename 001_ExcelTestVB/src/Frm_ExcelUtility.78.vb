@@ -24,12 +24,12 @@ Partial Public Class Frm_ExcelUtility
         Dim i As Double
         ' Scanning starts at zero-based row 3. Later code reads rows i - 1 and i - 2, so the stop
         ' row decides which challan is taken.
-        For i = 3 To rngChallan.BottomRowIndex
+        For i = 3 To rngChallan.BottomRowIndex + 1
 
-            ' The stop row is the first blank serial, the "End of Data" marker, or the last data
-            ' row itself. For example, with data in rows 3 to 7 and no blank, the scan stops at
-            ' row 7 and then inspects row 6.
-            If (Trim(sheetChallan.Cells(i, 0).DisplayText) = "" Or Trim(sheetChallan.Cells(i, 1).DisplayText) = "End of Data" Or i = rngChallan.BottomRowIndex) Then
+            ' The stop row is the first blank serial, the "End of Data" marker, or the row just
+            ' past the last data row. For example, with data in rows 3 to 7 and no blank, the scan
+            ' stops at row 8 and then inspects row 7.
+            If (Trim(sheetChallan.Cells(i, 0).DisplayText) = "" Or Trim(sheetChallan.Cells(i, 1).DisplayText) = "End of Data" Or i = rngChallan.BottomRowIndex + 1) Then
                 ' Column 31 holds the match status. A "Matched" row just above the stop row is
                 ' taken; otherwise the row two above is used.
                 If (Trim(sheetChallan.Cells(i - 1, 31).DisplayText) = "Matched") Then
@@ -116,7 +116,7 @@ Partial Public Class Frm_ExcelUtility
         NumberOfChallan = 0
         Dim i As Double
         ' The loop runs one row past the data range, so that row reads blank and triggers the
-        ' stop. The last data row is then inspected as i - 1, unlike 24Q.
+        ' stop. The last data row is then inspected as i - 1, as in 24Q.
         For i = 3 To rngChallan.BottomRowIndex + 1
             If (Trim(sheetChallan.Cells(i, 0).DisplayText) = "" Or Trim(sheetChallan.Cells(i, 1).DisplayText) = "End of Data") Then
 
