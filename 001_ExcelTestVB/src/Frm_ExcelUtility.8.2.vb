@@ -33,9 +33,10 @@ Partial Public Class Frm_ExcelUtility
             Dim strSalaryDetail As String
 
             With SpreadsheetControl1.Document
-                ' BeginUpdate holds back redraw and recalculation until the EndUpdate call after
-                ' the last row is written.
+                ' BeginUpdate holds back redraw and recalculation until the EndUpdate call in
+                ' the Finally block below.
                 .BeginUpdate()
+                Try
 
                 ' Year bands are 2018 and later, 2013 to 2017, and before 2013. The sheet names
                 ' must match the workbook exactly, including the spaces in "Salary Details New",
@@ -422,12 +423,15 @@ Partial Public Class Frm_ExcelUtility
                         Next ipointer
                     End With
                 End If
+                Finally
                 ' EndUpdate pairs with the BeginUpdate at the top, and changes may not be redrawn
                 ' or recalculated until it runs.
                 .EndUpdate()
+                End Try
             End With
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         End Try
     End Sub
 #End Region
