@@ -29,7 +29,7 @@ Partial Public Class Frm_ExcelUtility
             For idx = 0 To UBound(Challan)
                 ' The Identifier test ignores case, so "MODIFY" or "delete" also match. Only
                 ' challans that pass NotExistinC3 for their serial number are taken.
-                If (Challan(idx).Identifier.Trim().ToUpper() = "Modify".ToUpper() Or Challan(idx).Identifier.ToUpper() = "Delete".ToUpper()) AndAlso NotExistinC3(Challan(idx).SerialNo) Then
+                If (Challan(idx).Identifier.Trim().ToUpper() = "Modify".ToUpper() Or Challan(idx).Identifier.Trim().ToUpper() = "Delete".ToUpper()) AndAlso NotExistinC3(Challan(idx).SerialNo) Then
                     ' ReDim Preserve grows the array by one and keeps the entries already copied.
                     ' Because k starts at 0, the first match resizes ChallanC2 to one entry,
                     ' dropping anything it held from an earlier call.
@@ -57,6 +57,8 @@ Partial Public Class Frm_ExcelUtility
                     ChallanC2(k).EducationCessAsPerDeducteeDetails = Challan(idx).EducationCessAsPerDeducteeDetails
                     ChallanC2(k).InterestAmount = Challan(idx).InterestAmount
                     ChallanC2(k).OtherAmount = Challan(idx).OtherAmount
+                    ChallanC2(k).InterestAmtThisQtr = Challan(idx).InterestAmtThisQtr
+                    ChallanC2(k).OtherAmtThisQtr = Challan(idx).OtherAmtThisQtr
                     ChallanC2(k).TotalTaxDeductedasPerDeductee = Challan(idx).TotalTaxDeductedasPerDeductee
                     ChallanC2(k).TotalTaxDepositedAsPerDeductee = Challan(idx).TotalTaxDepositedAsPerDeductee
                     ChallanC2(k).LasttotalTaxDeposited = Challan(idx).LasttotalTaxDeposited
