@@ -36,7 +36,7 @@ Partial Public Class Frm_ExcelUtility
         ' their previous contents.
         If Not IsArrayDedEmpty() Then
             Try
-                For i = 0 To UBound(Deductee) - 1
+                For i = 0 To NumberOfDeductee - 1
                     ' This matches "PAN MODIFY" in any letter case, because both sides are
                     ' upper-cased.
                     If Deductee(i).Identifier.ToUpper = UCase("Pan Modify") Then
@@ -253,7 +253,7 @@ Partial Public Class Frm_ExcelUtility
                 If Val(Challan(i).SerialNo) = SerialNo Then
                     On Error GoTo L0
                     ' New elements added by ReDim Preserve start with default field values. Fields
-                    ' not copied below, such as Latefee and Minorhead, keep those defaults.
+                    ' not copied below keep those defaults.
                     j = UBound(ChallanC5) + 1
 ' Reached either by falling through or, when ChallanC5 has no elements yet, through the error
 ' UBound raises. In that case j is still 0, so the first challan is stored at index 0.
@@ -266,6 +266,7 @@ L0:
                     ChallanC5(j).EducationCess = Challan(i).EducationCess
                     ChallanC5(j).InterestInChallan = Challan(i).InterestInChallan
                     ChallanC5(j).OtherAmountInChallan = Challan(i).OtherAmountInChallan
+                    ChallanC5(j).Latefee = Challan(i).Latefee
                     ChallanC5(j).TotalTAxDepositedInChallan = Challan(i).TotalTAxDepositedInChallan
                     ChallanC5(j).Cheque_DDNo = Challan(i).Cheque_DDNo
                     ChallanC5(j).BSRCode = Challan(i).BSRCode
@@ -274,12 +275,15 @@ L0:
                     ChallanC5(j).BankChallanNo = Challan(i).BankChallanNo
                     ChallanC5(j).TransferVoucherNo = Challan(i).TransferVoucherNo
                     ChallanC5(j).Remarks = Challan(i).Remarks
+                    ChallanC5(j).Minorhead = Challan(i).Minorhead
                     ChallanC5(j).NoOfDeductee = Challan(i).NoOfDeductee
                     ChallanC5(j).TDSAsPerDeductee = Challan(i).TDSAsPerDeductee
                     ChallanC5(j).SurchargeAsPerDeductee = Challan(i).SurchargeAsPerDeductee
                     ChallanC5(j).EducationCessAsPerDeducteeDetails = Challan(i).EducationCessAsPerDeducteeDetails
                     ChallanC5(j).InterestAmount = Challan(i).InterestAmount
                     ChallanC5(j).OtherAmount = Challan(i).OtherAmount
+                    ChallanC5(j).InterestAmtThisQtr = Challan(i).InterestAmtThisQtr
+                    ChallanC5(j).OtherAmtThisQtr = Challan(i).OtherAmtThisQtr
                     ChallanC5(j).TotalTaxDeductedasPerDeductee = Challan(i).TotalTaxDeductedasPerDeductee
                     ChallanC5(j).TotalTaxDepositedAsPerDeductee = Challan(i).TotalTaxDepositedAsPerDeductee
                     ChallanC5(j).LasttotalTaxDeposited = Challan(i).LasttotalTaxDeposited
