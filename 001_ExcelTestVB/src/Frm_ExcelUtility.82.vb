@@ -36,7 +36,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub getC9data()
         Dim i As Double, j As Double
         DeductorForC3 = Deductor
-        ' The Challan array counts as empty unless its upper bound exceeds 0.
+        ' The Challan array counts as empty when it holds no elements.
         If IsArrayChallanEmpty() = False Then
 
             For i = 0 To UBound(Challan)
@@ -206,7 +206,7 @@ Partial Public Class Frm_ExcelUtility
     Private Function IsArrayDedEmpty() As Boolean
 
         On Error Resume Next
-        Dim Size As Long
+        Dim Size As Long = -1
         Size = UBound(Deductee)
         If Size >= 0 Then
             IsArrayDedEmpty = False
@@ -244,9 +244,9 @@ Partial Public Class Frm_ExcelUtility
     End Function
     Private Function IsArrayChallanEmpty() As Boolean
         On Error Resume Next
-        Dim Size As Long
+        Dim Size As Long = -1
         Size = UBound(Challan)
-        If Size > 0 Then
+        If Size >= 0 Then
             IsArrayChallanEmpty = False
         Else
             IsArrayChallanEmpty = True
