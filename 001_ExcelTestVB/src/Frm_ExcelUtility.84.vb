@@ -91,6 +91,8 @@ Partial Public Class Frm_ExcelUtility
                             ' passed to AddZero with width 10.
                             If Val(Trim("" & dtrow("PANRef"))) > 0 Then
                                 SD8 = AddZero(UCase(Trim("" & dtrow("PANRef"))) & "", 10) & AddDelimiter()
+                            Else
+                                SD8 = vbNullString & AddDelimiter()
                             End If
                         Else
                             SD8 = vbNullString & AddDelimiter()
@@ -120,6 +122,7 @@ Partial Public Class Frm_ExcelUtility
 
                     'SD11	Start Date of Employee Career
 
+                    If dtrow("TypeofChange").ToString.ToUpper = "A" Then
                     Dim EmpDtFromobj As DateTime = Trim("" & dtrow("EmpFrom"))
                     lvar_frmDate = EmpDtFromobj.ToString("ddMMyyyy")
 
@@ -130,6 +133,7 @@ Partial Public Class Frm_ExcelUtility
                     lvar_frmDate = EmpDtToobj.ToString("ddMMyyyy")
 
                     SD12 = xplace(xplace(xplace(lvar_frmDate, "/", ""), "\", ""), "-", "") & AddDelimiter()
+                    End If
 
                     'SD11	Start Date of Employee Career
                     If dtrow("TypeofChange").ToString.ToUpper = "A" Then
@@ -842,9 +846,14 @@ Partial Public Class Frm_ExcelUtility
                         SD87 = vbNullString & AddDelimiter()
 
 
-                        ' The same tab and carriage-return removal applies here, and every field
-                        ' through SD87 is appended, as in the later-year layout.
-                        Sd_String.Append(xplace(xplace(SD1 & SD2 & SD3 & SD4 & SD5 & SD6 & SD7 & SD8 & SD9 & SD10 & SD11 & SD12 & SD13 & SD14 & SD15 & SD16 & SD17 & SD18 & SD19 & SD20 & SD21 & SD22 & SD23 & SD24 & SD25 & SD26 & SD27 & SD28 & SD29 & SD30 & SD31 & SD32 & SD33 & SD34 & SD35 & SD36 & SD37 & SD38 & SD39 & SD40 & SD41 & SD42 & SD43 & SD44 & SD45 & SD46 & SD47 & SD48 & SD49 & SD50 & SD51 & SD52 & SD53 & SD54 & SD55 & SD56 & SD57 & SD58 & SD59 & SD60 & SD61 & SD62 & SD63 & SD64 & SD65 & SD66 & SD67 & SD68 & SD69 & SD70 & SD71 & SD72 & SD73 & SD74 & SD75 & SD76 & SD77 & SD78 & SD79 & SD80 & SD81 & SD82 & SD83 & SD84 & SD85 & SD86 & SD87, vbTab, ""), vbCr, "") & Environment.NewLine)
+                        ' The same tab and carriage-return removal applies here. From 2010 every
+                        ' field through SD87 is appended, as in the later-year layout; earlier
+                        ' years stop at SD79.
+                        If AccYear >= 2010 Then
+                            Sd_String.Append(xplace(xplace(SD1 & SD2 & SD3 & SD4 & SD5 & SD6 & SD7 & SD8 & SD9 & SD10 & SD11 & SD12 & SD13 & SD14 & SD15 & SD16 & SD17 & SD18 & SD19 & SD20 & SD21 & SD22 & SD23 & SD24 & SD25 & SD26 & SD27 & SD28 & SD29 & SD30 & SD31 & SD32 & SD33 & SD34 & SD35 & SD36 & SD37 & SD38 & SD39 & SD40 & SD41 & SD42 & SD43 & SD44 & SD45 & SD46 & SD47 & SD48 & SD49 & SD50 & SD51 & SD52 & SD53 & SD54 & SD55 & SD56 & SD57 & SD58 & SD59 & SD60 & SD61 & SD62 & SD63 & SD64 & SD65 & SD66 & SD67 & SD68 & SD69 & SD70 & SD71 & SD72 & SD73 & SD74 & SD75 & SD76 & SD77 & SD78 & SD79 & SD80 & SD81 & SD82 & SD83 & SD84 & SD85 & SD86 & SD87, vbTab, ""), vbCr, "") & Environment.NewLine)
+                        Else
+                            Sd_String.Append(xplace(xplace(SD1 & SD2 & SD3 & SD4 & SD5 & SD6 & SD7 & SD8 & SD9 & SD10 & SD11 & SD12 & SD13 & SD14 & SD15 & SD16 & SD17 & SD18 & SD19 & SD20 & SD21 & SD22 & SD23 & SD24 & SD25 & SD26 & SD27 & SD28 & SD29 & SD30 & SD31 & SD32 & SD33 & SD34 & SD35 & SD36 & SD37 & SD38 & SD39 & SD40 & SD41 & SD42 & SD43 & SD44 & SD45 & SD46 & SD47 & SD48 & SD49 & SD50 & SD51 & SD52 & SD53 & SD54 & SD55 & SD56 & SD57 & SD58 & SD59 & SD60 & SD61 & SD62 & SD63 & SD64 & SD65 & SD66 & SD67 & SD68 & SD69 & SD70 & SD71 & SD72 & SD73 & SD74 & SD75 & SD76 & SD77 & SD78 & SD79, vbTab, ""), vbCr, "") & Environment.NewLine)
+                        End If
 
                         If dtrow("TypeofChange").ToString.ToUpper = "A" Then
                             ' As in the later-year branch, the count after each breakdown call
