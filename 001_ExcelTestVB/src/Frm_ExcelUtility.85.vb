@@ -109,9 +109,11 @@ Partial Public Class Frm_ExcelUtility
                         SD8 = "" & UtilityFunction.AddDelimiter
                     ElseIf SalaryInf(iRowCount).TypeOfChange = "A" Then
 
-                        If UCase(Trim(SalaryInf(iRowCount).EmpPAN)) = "PANNOTAVBL" And UCase(Trim(SalaryInf(iRowCount).EmpPAN)) = "PANAPPLIED" And UCase(Trim(SalaryInf(iRowCount).EmpPAN)) = "PANINVALID" Then
+                        If UCase(Trim(SalaryInf(iRowCount).EmpPAN)) = "PANNOTAVBL" Or UCase(Trim(SalaryInf(iRowCount).EmpPAN)) = "PANAPPLIED" Or UCase(Trim(SalaryInf(iRowCount).EmpPAN)) = "PANINVALID" Then
                             If Val(Trim(SalaryInf(iRowCount).PANRef)) > 0 Then
                                 SD8 = AddZero(UCase(Trim(SalaryInf(iRowCount).PANRef)) & "", 10) & UtilityFunction.AddDelimiter
+                            Else
+                                SD8 = "" & UtilityFunction.AddDelimiter
                             End If
                         Else
                             SD8 = "" & UtilityFunction.AddDelimiter
@@ -131,18 +133,20 @@ Partial Public Class Frm_ExcelUtility
                         SD10 = "" & UtilityFunction.AddDelimiter
                     End If
 
-                    ' This parse runs for "D" rows as well, before their dates are blanked further
-                    ' down. An empty or unparseable EmpFrom or EmpTo on a deleted row raises an
+                    ' This parse is skipped for "D" rows, whose dates are blanked further
+                    ' down. An empty or unparseable EmpFrom or EmpTo on an added row raises an
                     ' error and ends the whole run. CDate follows the current culture's date
                     ' order.
-                    STRR = CDate(Trim(SalaryInf(iRowCount).EmpFrom))
-                    ' "ddMMyyyy" has no separators, so 1 April 2015 becomes "01042015".
-                    ssdate = STRR.ToString("ddMMyyyy")
-                    SD11 = xplace(xplace(xplace(ssdate, "/", ""), "\", ""), "-", "") & UtilityFunction.AddDelimiter
+                    If SalaryInf(iRowCount).TypeOfChange <> "D" Then
+                        STRR = CDate(Trim(SalaryInf(iRowCount).EmpFrom))
+                        ' "ddMMyyyy" has no separators, so 1 April 2015 becomes "01042015".
+                        ssdate = STRR.ToString("ddMMyyyy")
+                        SD11 = xplace(xplace(xplace(ssdate, "/", ""), "\", ""), "-", "") & UtilityFunction.AddDelimiter
 
-                    STRR = CDate(Trim(SalaryInf(iRowCount).EmpTo))
-                    ssdate = STRR.ToString("ddMMyyyy")
-                    SD12 = xplace(xplace(xplace(ssdate, "/", ""), "\", ""), "-", "") & UtilityFunction.AddDelimiter
+                        STRR = CDate(Trim(SalaryInf(iRowCount).EmpTo))
+                        ssdate = STRR.ToString("ddMMyyyy")
+                        SD12 = xplace(xplace(xplace(ssdate, "/", ""), "\", ""), "-", "") & UtilityFunction.AddDelimiter
+                    End If
 
                     If SalaryInf(iRowCount).TypeOfChange = "A" Then
                         STRR = CDate(Trim(SalaryInf(iRowCount).EmpFrom))
