@@ -141,7 +141,7 @@ Partial Public Class Frm_ExcelUtility
                     If "" & DR("Whether_Opting_Taxtion").Trim.ToUpper = "YES" And AccYear >= 2020 Then
                         Deduction80C = "0.00" & AddDelimiter() : Qual80C = "0.00" & AddDelimiter() : Deductible80C = "0.00" & AddDelimiter()
                     Else
-                        Deduction80C = FormatNumber(Val("" & DR("Deduction80DD")), 2, True, False, False) & AddDelimiter() : Qual80C = FormatNumber(Val("" & DR("Qual80DD")), 2, True, False, False) & AddDelimiter() : Deductible80C = FormatNumber(Val("" & DR("Deduction80DD")), 2, True, False, False) & AddDelimiter()
+                        Deduction80C = FormatNumber(Val("" & DR("Deduction80DD")), 2, True, False, False) & AddDelimiter() : Qual80C = FormatNumber(Val("" & DR("Qual80DD")), 2, True, False, False) & AddDelimiter() : Deductible80C = FormatNumber(Val("" & DR("Deductible80DD")), 2, True, False, False) & AddDelimiter()
                     End If
                     sb.Append(strDeductor & strDeductee & strsec & strRelcd & strSrno & strRelationship & Deduction80C & Qual80C & Deductible80C & strMisc & Environment.NewLine) : dSrno = dSrno + 1
                 End If
