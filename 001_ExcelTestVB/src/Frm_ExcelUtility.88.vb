@@ -103,16 +103,18 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     DOJ = ""
-                    ' Both dates are parsed with CDate for every added or deleted row, before the
+                    ' Both dates are parsed with CDate for added rows only, before the
                     ' A/D split, so a blank or unparseable EmpFrom or EmpTo raises an exception
-                    ' even on a deletion row. The outer Catch then aborts the whole return.
+                    ' on an added row. The outer Catch then aborts the whole return.
                     ' Parsing follows the current culture; a 5 March 2021 date becomes "05032021".
+                    If SalaryInf(i).TypeOfChange = "A" Then
                     DOJ = CDate(Trim(SalaryInf(i).EmpFrom)).ToString("ddMMyyyy").ToString
                     SD11 = xplace(xplace(xplace(DOJ, "/", ""), "\", ""), "-", "") & AddDelimiter()
 
                     DOJ = ""
                     DOJ = CDate(Trim(SalaryInf(i).EmpTo)).ToString("ddMMyyyy")
                     SD12 = xplace(xplace(xplace(DOJ, "/", ""), "\", ""), "-", "") & AddDelimiter()
+                    End If
 
                     '-----------------------------
 
@@ -132,9 +134,9 @@ Partial Public Class Frm_ExcelUtility
                     '-----------------------------
 
                     If SalaryInf(i).TypeOfChange = "A" Then
-                        ' TotalSalary is passed as text without Val, so a blank or non-numeric
-                        ' value raises an exception rather than formatting as 0.00.
-                        SD13 = FormatNumber(SalaryInf(i).TotalSalary & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
+                        ' TotalSalary goes through Val first, so a blank or non-numeric
+                        ' value is formatted as 0.00.
+                        SD13 = FormatNumber(Val(SalaryInf(i).TotalSalary) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
                     ElseIf SalaryInf(i).TypeOfChange = "D" Then
                         SD13 = "" & AddDelimiter()
                     End If
@@ -538,7 +540,7 @@ Partial Public Class Frm_ExcelUtility
                         ' trailing delimiter.
                         SD67 = ""
 
-                        strTemp1.Append(xplace(xplace(SD1 + SD2 + SD3 + SD4 + SD5 + SD6 + SD7 + SD8 + SD9 + SD10 + SD11 + SD12 + SD13 + SD14 + SD15 + SD16 + SD17 + SD18 + SD19 + SD20 + SD21 + SD22 + SD23 + SD24 + SD25 + SD26 + SD27 + SD28 + SD29 + SD30 + SD31 + SD32 + SD33 + SD34 + SD35 + SD36 + SD37 + SD38 + SD39 + SD40 + SD41 + SD42 + SD43 + SD44 + SD45 + SD46 + SD47 + SD48 + SD49 + SD50 + SD51 + SD52 + SD53 + SD54 + SD55 + SD56 + SD57 + SD58 + SD59 + SD60 + SD61 + SD62 + SD63 + SD64 + SD65 + SD66 + SD67, vbTab, ""), vbCr, ""))
+                        strTemp1.Append(xplace(xplace(SD1 + SD2 + SD3 + SD4 + SD5 + SD6 + SD7 + SD8 + SD9 + SD10 + SD11 + SD12 + SD13 + SD14 + SD15 + SD16 + SD17 + SD18 + SD19 + SD20 + SD21 + SD22 + SD23 + SD24 + SD25 + SD26 + SD27 + SD28 + SD29 + SD30 + SD31 + SD32 + SD33 + SD34 + SD35 + SD36 + SD37 + SD38 + SD39 + SD40 + SD41 + SD42 + SD43 + SD44 + SD45 + SD46 + SD47 + SD48 + SD49 + SD50 + SD51 + SD52 + SD53 + SD54 + SD55 + SD56 + SD57 + SD58 + SD59 + SD60 + SD61 + SD62 + SD63 + SD64 + SD65 + SD66 + SD67, vbTab, ""), vbCr, "") & Environment.NewLine)
 
                         strTemp1.Append(set16Details(iLineCount, BH3, SD4, MdlMain.savewhere, i))
                         iLineCount = salaryiLineCount
