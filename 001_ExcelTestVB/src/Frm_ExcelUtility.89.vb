@@ -64,7 +64,7 @@ Partial Public Class Frm_ExcelUtility
 
         ' Two decimals, no grouping separators: 123456.5 becomes "123456.50". Val turns empty text
         ' into 0 ("0.00") and stops at the first non-numeric character, so "1,200" becomes 1.
-        SD13 = FormatNumber(SalaryInf(iCount).TotalSalary & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+        SD13 = FormatNumber(Val(SalaryInf(iCount).TotalSalary) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
 
         'Salary Amount Deductions
         SD14 = AddDelimiter() & ""
