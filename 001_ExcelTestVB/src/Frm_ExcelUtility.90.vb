@@ -344,7 +344,7 @@ Partial Public Class Frm_ExcelUtility
                 SC6 = FormatNumber(Val("" & DR("Ded80CCE")), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                 sc7 = "" & AddDelimiter()
                 SE6 = "" & AddDelimiter()
-                Insertintoarray(SD3 & d6 & bk & c6 & SD5 & SC40 & SC6 & sc7 & SE6 & SB7 & System.Environment.NewLine)
+                Strdwrite.Append(SD3 & d6 & bk & c6 & SD5 & SC40 & SC6 & sc7 & SE6 & SB7 & System.Environment.NewLine)
                 i = i + 1
             End If
 
