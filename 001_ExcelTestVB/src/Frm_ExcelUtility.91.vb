@@ -313,7 +313,7 @@ Partial Public Class Frm_ExcelUtility
                 SD9 = FormatNumber(Val(SalaryInf(Currentindex).Ded80CCE), 2, True, False, False) & AddDelimiter()
                 SD10 = "" & AddDelimiter()
                 SD11 = "" & AddDelimiter()
-                Insertintoarray(SD1 & SD4_1 & SD5 & SD6 & SD7 & SD8 & SD9 & SD10 & SD11 & SD12 & Environment.NewLine)
+                sb.Append(SD1 & SD4_1 & SD5 & SD6 & SD7 & SD8 & SD9 & SD10 & SD11 & SD12 & Environment.NewLine)
                 iLineSrNo = iLineSrNo + 1
             End If
 
