@@ -209,6 +209,7 @@ Partial Public Class Frm_ExcelUtility
 
                     myline = myline & CD.C14 & AddDelimiter()
                     CD.C15 = ""
+                    CD.C16 = ""
                     ' C15 and C16 are the previous and current BSR codes. For book entry they
                     ' are filled only from 2010 on, and only when a previous BSR code exists.
                     If ChallanC3(d).WhetherTdsDepositedbyBookEntry = "Y" Then
