@@ -16,7 +16,7 @@ Partial Public Class Frm_ExcelUtility
     ''' the at-least-one-change check. Once they pass, it fills the data arrays and asks for a save
     ''' path. It then copies support files beside the output, optionally fetches the challan status
     ''' file, builds the text through GetTextdata, closes sw_txt and hands over to revalidation. Any
-    ''' exception is logged by the outer Catch and shown to no one.
+    ''' exception is logged by the outer Catch and its message is shown to the user.
     ''' </summary>
     Private Sub Generatefile(sender As Object, e As EventArgs)
         Try
@@ -148,7 +148,7 @@ Partial Public Class Frm_ExcelUtility
             If boolPermit20262027 = True Then
 
                 ' CDbl throws when AccYear is not numeric, for example when the year cell is
-                ' blank. The outer Catch then logs the error without showing a message.
+                ' blank. The outer Catch then logs the error and shows its message.
                 If CDbl(AccYear) > 2026 Then
                     MsgBox("You are not authorised to generate your file for F.Y. 2027-2028")
                     Exit Sub
@@ -543,6 +543,7 @@ Partial Public Class Frm_ExcelUtility
             ' is logged.
             FinishWaiting()
             CreateLog(e1, Me.Name, "Generatefile")
+            MsgBox("File could not be generated: " & e1.Message)
         End Try
     End Sub
 #End Region
