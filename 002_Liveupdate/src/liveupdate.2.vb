@@ -65,7 +65,7 @@ Partial Public Class liveupdate
                 temppath = Application.StartupPath & "\Temp\Web-e-TDS.xml"
             End If
             WriteLog("Start DownloadUpdatexml temppath = " & temppath)
-            File.Copy(url, temppath)
+            File.Copy(url, temppath, True)
         Else
 
             If IsNew4_5FW Then
@@ -120,6 +120,10 @@ Partial Public Class liveupdate
 
             Do
             Loop Until xmlDownload.State = Core.DownloaderState.Error Or xmlDownload.State = Core.DownloaderState.Done_Success
+            If xmlDownload.State = Core.DownloaderState.Error Then
+                DownloadCompleted = False
+                Return DownloadCompleted
+            End If
 
 
             DownloadCompleted = True
@@ -243,6 +247,8 @@ DirectUpdate:
             End If
         End If
         WriteLog("Compare boolentity =" & boolentity)
+        varMainVersion = 0
+        varClientVersion = 0
         oldversion = oldXml.GetElementsByTagName("DALC")
         newversion = newxml.GetElementsByTagName("DALC")
         If Not oldversion Is Nothing Then
@@ -269,6 +275,8 @@ DirectUpdate:
         End If
 
         WriteLog("Compare booldalc =" & booldalc)
+        varMainVersion = 0
+        varClientVersion = 0
         oldversion = oldXml.GetElementsByTagName("BLL")
         newversion = newxml.GetElementsByTagName("BLL")
         If Not oldversion Is Nothing Then
@@ -294,6 +302,8 @@ DirectUpdate:
             End If
         End If
         WriteLog("Compare boolbll =" & boolbll)
+        varMainVersion = 0
+        varClientVersion = 0
         oldversion = oldXml.GetElementsByTagName("Controllar")
         newversion = newxml.GetElementsByTagName("Controllar")
         If Not oldversion Is Nothing Then
@@ -318,6 +328,8 @@ DirectUpdate:
             End If
         End If
         WriteLog("Compare boolctlpayroll =" & boolctlpayroll)
+        varMainVersion = 0
+        varClientVersion = 0
         oldversion = oldXml.GetElementsByTagName("TDS")
         newversion = newxml.GetElementsByTagName("TDS")
         If Not oldversion Is Nothing Then
@@ -342,6 +354,8 @@ DirectUpdate:
             End If
         End If
         WriteLog("Compare boolwebetds =" & boolwebetds)
+        varMainVersion = 0
+        varClientVersion = 0
         oldversion = oldXml.GetElementsByTagName("TDSLiveupdate")
         newversion = newxml.GetElementsByTagName("TDSLiveupdate")
         If Not oldversion Is Nothing Then
@@ -367,6 +381,8 @@ DirectUpdate:
 
         End If
         WriteLog("Compare boolwebetdsLiveUpdate =" & boolwebetdsLiveUpdate)
+        varMainVersion = 0
+        varClientVersion = 0
         oldversion = oldXml.GetElementsByTagName("webetdsServer")
         newversion = newxml.GetElementsByTagName("webetdsServer")
         If Not oldversion Is Nothing Then
@@ -393,6 +409,8 @@ DirectUpdate:
         End If
         WriteLog("Compare boolPayrollServer =" & boolPayrollServer)
         Try
+            varMainVersion = 0
+            varClientVersion = 0
             oldversion = oldXml.GetElementsByTagName("Other")
             newversion = newxml.GetElementsByTagName("Other")
             If Not oldversion Is Nothing Then
@@ -423,6 +441,8 @@ DirectUpdate:
         End If
         WriteLog("Compare Other =" & Other)
         Try
+            varMainVersion = 0
+            varClientVersion = 0
             oldversion = oldXml.GetElementsByTagName("Reports")
             newversion = newxml.GetElementsByTagName("Reports")
             If Not oldversion Is Nothing Then
