@@ -441,8 +441,9 @@ Partial Public Class liveupdate
         Else
             Try
                 ' No config XML exists yet. The delivered files are copied into the version folder
-                ' and then installed into Config without deleting anything there first. Errors in
-                ' this branch are ignored without logging.
+                ' and then installed into Config without deleting anything there first. Errors
+                ' while installing into Config are logged.
+                Directory.CreateDirectory(Application.StartupPath + "\Config")
                 If File.Exists(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Web-e-TDS45.xml") Then
                     File.Delete(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Web-e-TDS45.xml")
                 End If
@@ -479,7 +480,7 @@ Partial Public Class liveupdate
                     End If
                 End If
             Catch ex As Exception
-
+                WriteLog("Copy XML File Exception = " & ex.Message.ToString)
             End Try
         End If
 
