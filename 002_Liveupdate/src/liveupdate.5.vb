@@ -431,6 +431,7 @@ Partial Public Class liveupdate
     ''' this process.
     ''' </summary>
     Private Sub RunSoftwares()
+        Dim mainStarted As Boolean = False
         Try
             WriteLog("1")
             ' Both branches run the same steps. The presence of runtype.enc only changes which log
@@ -449,6 +450,7 @@ Partial Public Class liveupdate
                 If File.Exists(Application.StartupPath + "\Web-e-TDS.exe") Then
                     ' Shell returns without waiting for the program to exit.
                     Shell(Application.StartupPath + "\Web-e-TDS.exe", vbNormalFocus)
+                    mainStarted = True
                 End If
                 WriteLog("1.1111222")
                 My.Resources.ResourceManager.ReleaseAllResources()
@@ -493,6 +495,7 @@ Partial Public Class liveupdate
                 WriteLog("1.1.2")
                 If File.Exists(Application.StartupPath + "\Web-e-TDS.exe") Then
                     Shell(Application.StartupPath + "\Web-e-TDS.exe", vbNormalFocus)
+                    mainStarted = True
                 End If
                 WriteLog("1.1.3")
                 My.Resources.ResourceManager.ReleaseAllResources()
@@ -524,10 +527,10 @@ Partial Public Class liveupdate
 
             End If
         Catch ex As Exception
-            ' Fallback path. It relaunches through the 8.3 short path, and any failure there is
-            ' ignored before the process ends.
+            ' Fallback path. If the program was not started yet, it launches it through the 8.3
+            ' short path, and any failure there is ignored before the process ends.
             WriteLog("2. " + ex.Message)
-            If File.Exists(Application.StartupPath + "\Web-e-TDS.exe") Then
+            If Not mainStarted AndAlso File.Exists(Application.StartupPath + "\Web-e-TDS.exe") Then
                 Try
                     Shell((New Scripting.FileSystemObject).GetFile(Application.StartupPath + "\Web-e-TDS.exe").ShortPath)
                 Catch ex1 As Exception
