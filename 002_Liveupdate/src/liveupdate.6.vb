@@ -159,9 +159,8 @@ reTry:
                     File.Copy(_infofile.FullName, Application.StartupPath + "\Liveupdate\Webetds\" & _infofile.Name)
                     WriteLog("CopyFilesToTransfer  copy from = " + _infofile.FullName + " to =" + Application.StartupPath + "\Liveupdate\Webetds\" & _infofile.Name)
                 End If
-                ' The counter is reset after each copied file, so the limit of three counts only
-                ' failures since the last success.
-                i = 0
+                ' The counter is not reset after a copied file, so the limit of three counts every
+                ' failure in this call.
             Next
         Catch ex As Exception
             i = i + 1
@@ -179,6 +178,7 @@ reTry:
     ''' others.
     ''' </summary>
     Private Sub RollBack()
+        Dim restoreFailed As Boolean = False
         Try
 
 
@@ -187,8 +187,7 @@ reTry:
                 ' If the current file exists but there is no backup, the current file is kept as
                 ' it is.
                 If File.Exists(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Entity.dll") Then
-                    File.Delete(Application.StartupPath + "\Entity.dll")
-                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Entity.dll", Application.StartupPath + "\Entity.dll")
+                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Entity.dll", Application.StartupPath + "\Entity.dll", True)
                 End If
 
             Else
@@ -197,37 +196,36 @@ reTry:
                 File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Entity.dll", Application.StartupPath + "\Entity.dll")
             End If
         Catch ex As Exception
-
+            If Not TypeOf ex Is FileNotFoundException Then restoreFailed = True
+            WriteLog("RollBack Entity.dll Exception = " + ex.Message)
         End Try
 
         Try
             If File.Exists(Application.StartupPath + "\DALC.dll") Then
 
                 If File.Exists(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\DALC.dll") Then
-                    File.Delete(Application.StartupPath + "\DALC.dll")
-                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\DALC.dll", Application.StartupPath + "\DALC.dll")
+                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\DALC.dll", Application.StartupPath + "\DALC.dll", True)
                 End If
 
             Else
                 File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\DALC.dll", Application.StartupPath + "\DALC.dll")
             End If
         Catch ex As Exception
-
+            If Not TypeOf ex Is FileNotFoundException Then restoreFailed = True
         End Try
 
         Try
             If File.Exists(Application.StartupPath + "\BLL.dll") Then
 
                 If File.Exists(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\BLL.dll") Then
-                    File.Delete(Application.StartupPath + "\BLL.dll")
-                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\BLL.dll", Application.StartupPath + "\BLL.dll")
+                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\BLL.dll", Application.StartupPath + "\BLL.dll", True)
                 End If
 
             Else
                 File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\BLL.dll", Application.StartupPath + "\BLL.dll")
             End If
         Catch ex As Exception
-
+            If Not TypeOf ex Is FileNotFoundException Then restoreFailed = True
         End Try
 
 
@@ -235,15 +233,14 @@ reTry:
             If File.Exists(Application.StartupPath + "\Controllar.dll") Then
 
                 If File.Exists(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Controllar.dll") Then
-                    File.Delete(Application.StartupPath + "\Controllar.dll")
-                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Controllar.dll", Application.StartupPath + "\Controllar.dll")
+                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Controllar.dll", Application.StartupPath + "\Controllar.dll", True)
                 End If
 
             Else
                 File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Controllar.dll", Application.StartupPath + "\Controllar.dll")
             End If
         Catch ex As Exception
-
+            If Not TypeOf ex Is FileNotFoundException Then restoreFailed = True
         End Try
 
 
@@ -251,30 +248,28 @@ reTry:
             If File.Exists(Application.StartupPath + "\Web-e-TDS.exe") Then
 
                 If File.Exists(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Web-e-TDS.exe") Then
-                    File.Delete(Application.StartupPath + "\Web-e-TDS.exe")
-                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Web-e-TDS.exe", Application.StartupPath + "\Web-e-TDS.exe")
+                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Web-e-TDS.exe", Application.StartupPath + "\Web-e-TDS.exe", True)
                 End If
 
             Else
                 File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\Web-e-TDS.exe", Application.StartupPath + "\Web-e-TDS.exe")
             End If
         Catch ex As Exception
-
+            If Not TypeOf ex Is FileNotFoundException Then restoreFailed = True
         End Try
 
         Try
             If File.Exists(Application.StartupPath + "\TDSeServer.exe") Then
 
                 If File.Exists(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\TDSeServer.exe") Then
-                    File.Delete(Application.StartupPath + "\TDSeServer.exe")
-                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\TDSeServer.exe", Application.StartupPath + "\TDSeServer.exe")
+                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\TDSeServer.exe", Application.StartupPath + "\TDSeServer.exe", True)
                 End If
 
             Else
                 File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\TDSeServer.exe", Application.StartupPath + "\TDSeServer.exe")
             End If
         Catch ex As Exception
-
+            If Not TypeOf ex Is FileNotFoundException Then restoreFailed = True
         End Try
 
 
@@ -282,23 +277,22 @@ reTry:
             If File.Exists(Application.StartupPath + "\TDSLiveUpdate.exe") Then
 
                 If File.Exists(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\TDSLiveUpdate.exe") Then
-                    File.Delete(Application.StartupPath + "\TDSLiveUpdate.exe")
-                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\TDSLiveUpdate.exe", Application.StartupPath + "\TDSLiveUpdate.exe")
+                    File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\TDSLiveUpdate.exe", Application.StartupPath + "\TDSLiveUpdate.exe", True)
                 End If
 
             Else
                 File.Copy(Application.StartupPath + "\UpdateVer\Ver" & glb_ver & "\TDSLiveUpdate.exe", Application.StartupPath + "\TDSLiveUpdate.exe")
             End If
         Catch ex As Exception
-
+            If Not TypeOf ex Is FileNotFoundException Then restoreFailed = True
         End Try
 
 
         Try
-            ' The backup folder is deleted after restoring, so a second rollback to the same
-            ' version finds nothing to copy.
+            ' The backup folder is deleted unless a backed-up file could not be restored; then
+            ' it is kept for a later rollback.
             Dim srcdir1 As New DirectoryInfo(Application.StartupPath + "\UpdateVer\Ver" & glb_ver)
-            srcdir1.Delete(True)
+            If Not restoreFailed Then srcdir1.Delete(True)
         Catch ex As Exception
 
         End Try
@@ -308,12 +302,14 @@ reTry:
     Private Sub btn_cancel_Click(sender As Object, e As EventArgs) Handles btn_cancel.Click
         If MsgBox("Do you want to stop updation process ?", MsgBoxStyle.Information + MsgBoxStyle.YesNo, "Live Update") = MsgBoxResult.No Then Exit Sub
         Dim i As Integer = 0
+        Dim launched As Boolean = False
 Retry:
         Try
-            If File.Exists(Application.StartupPath + "\Web-e-TDS.exe") Then
+            If Not launched AndAlso File.Exists(Application.StartupPath + "\Web-e-TDS.exe") Then
                 ' The main application is started before this process ends, so the user is
                 ' returned to it after cancelling.
                 Shell(Application.StartupPath + "\Web-e-TDS.exe", vbNormalFocus)
+                launched = True
             End If
 
             My.Resources.ResourceManager.ReleaseAllResources()
@@ -337,11 +333,12 @@ Retry:
             For Each closeprocess In Process.GetProcesses()
                 If closeprocess.ProcessName.ToLower = "tdsliveupdate" OrElse closeprocess.ProcessName.ToLower = "tdsliv~1" OrElse closeprocess.ProcessName.ToLower = "tdsliv~2" OrElse closeprocess.ProcessName.ToLower = "tdsliv~3" OrElse closeprocess.ProcessName.ToLower = "tdsliveupdate~1" OrElse closeprocess.ProcessName.ToLower = "tdsliveupdate~2" Then
                     ' The count goes up for each matching process found, so up to three retries
-                    ' are made, and each retry runs Shell again.
+                    ' are made, and a retry does not run Shell again.
                     i = i + 1
                     If i <= 3 Then GoTo Retry
                 End If
             Next
+            End
         End Try
     End Sub
 
