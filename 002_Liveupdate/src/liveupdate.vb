@@ -76,14 +76,16 @@ Partial Public Class liveupdate
             Exit Sub
         End If
         Dim ict2 = 0
+        Dim launched As Boolean = False
 ' On failure the handler retries from here. ict2 is never reset, so it allows at most three
 ' retries in total, counted once per matching updater process.
 again:
         Try
 
 
-            If File.Exists(Application.StartupPath & "\Web-e-TDS.exe") Then
+            If Not launched AndAlso File.Exists(Application.StartupPath & "\Web-e-TDS.exe") Then
                 Shell(Application.StartupPath & "\Web-e-TDS.exe", AppWinStyle.NormalFocus)
+                launched = True
             End If
             My.Resources.ResourceManager.ReleaseAllResources()
             For Each p As Process In Process.GetProcesses
@@ -164,9 +166,15 @@ again:
             RunProcess.StartInfo.ErrorDialog = False
 
             RunProcess.Start()
-            ' The wait is capped at two seconds; output is read whether or not the process has
-            ' exited.
+            ' The wait is capped at two seconds; a process still running then is ended, and the
+            ' output it wrote is read.
             RunProcess.WaitForExit(2000)
+            If Not RunProcess.HasExited Then
+                Try
+                    RunProcess.Kill()
+                Catch ex As Exception
+                End Try
+            End If
 
             While Not RunProcess.StandardOutput.EndOfStream
                 result = RunProcess.StandardOutput.ReadLine().Trim()
