@@ -35,6 +35,7 @@ Partial Public Class Frm_ExcelUtility
         ' The Excel instance is started before any template is chosen, so it exists on every path,
         ' including the 26Q paths that only copy a file and never use it.
         x = New Excel.Application
+        Try
         CreateLog("Step B", "After Excel Workbook", "btnExportTemplate_Click")
         ' An exact match on one of these four active-sheet names sends the click to a deductee or
         ' collectee template. Any other active sheet, such as a salary sheet, falls through to the
@@ -83,7 +84,6 @@ Partial Public Class Frm_ExcelUtility
                     GC.Collect()
                     GC.WaitForPendingFinalizers()
                     FinalReleaseComObject(wb)
-                    FinalReleaseComObject(x)
                     Exit Sub
                 End If
                 ' Years before 2026 repeat the same steps on the template without the year suffix,
@@ -110,7 +110,6 @@ Partial Public Class Frm_ExcelUtility
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 FinalReleaseComObject(wb)
-                FinalReleaseComObject(x)
                 Exit Sub
             ElseIf FormName = "26Q" Then
                 CreateLog("Step 1", "Frm_ExcelUtility", "btnExportTemplate_Click")
@@ -136,17 +135,6 @@ Partial Public Class Frm_ExcelUtility
 
                     GC.Collect()
                     GC.WaitForPendingFinalizers()
-
-                    ' Every process named EXCEL is ended here. The guard at the top refused to
-                    ' start while Excel was running, so the processes found are ones started since
-                    ' the click, including the instance created above.
-                    Dim processes() As Process
-
-                    processes = Process.GetProcessesByName("EXCEL")
-
-                    For Each p As Process In processes
-                        p.Kill()
-                    Next
                     Exit Sub
                 End If
                 CreateLog("Step C", "Before Excel file check", "btnExportTemplate_Click")
@@ -197,16 +185,6 @@ Partial Public Class Frm_ExcelUtility
                     GC.Collect()
                     GC.WaitForPendingFinalizers()
                     FinalReleaseComObject(wb)
-                    FinalReleaseComObject(x)
-                    ' After the wrappers are released, all EXCEL processes are ended, which closes
-                    ' the instance even if other references to it remain.
-                    Dim processes() As Process
-
-                    processes = Process.GetProcessesByName("EXCEL")
-
-                    For Each p As Process In processes
-                        p.Kill()
-                    Next
                     Exit Sub
                 End If
                 If (IO.File.Exists(Application.StartupPath & "\ReviseAddedDeducteeTemplate.xlsm") = False) Then
@@ -231,7 +209,6 @@ Partial Public Class Frm_ExcelUtility
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 FinalReleaseComObject(wb)
-                FinalReleaseComObject(x)
                 Exit Sub
             ElseIf FormName = "27EQ" Then
                 If (IO.File.Exists(Application.StartupPath & "\ReviseAddedDeducteeTemplate.xlsm") = False) Then
@@ -248,15 +225,15 @@ Partial Public Class Frm_ExcelUtility
                 ws.Visible = Excel.XlSheetVisibility.xlSheetVisible
                 CType(wb.Sheets(1), Excel.Worksheet).Visible = Excel.XlSheetVisibility.xlSheetHidden
                 If Trim(f.FileName) <> "" Then
-                    ' SaveAs runs here without turning DisplayAlerts off, unlike the deductee
-                    ' paths.
+                    ' As on the deductee paths, alerts are off so SaveAs replaces an existing file.
+                    wb.Application.DisplayAlerts = False
                     wb.SaveAs(f.FileName)
+                    wb.Application.DisplayAlerts = True
                     MsgBox("Exported Successfully")
                 End If
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
                 FinalReleaseComObject(wb)
-                FinalReleaseComObject(x)
                 Exit Sub
             End If
         Else
@@ -300,7 +277,9 @@ Partial Public Class Frm_ExcelUtility
                 ws.Visible = Excel.XlSheetVisibility.xlSheetVisible
             End If
             If Trim(f.FileName) <> "" Then
+                wb.Application.DisplayAlerts = False
                 wb.SaveAs(f.FileName)
+                wb.Application.DisplayAlerts = True
                 MsgBox("Exported Successfully")
             End If
             GC.Collect()
@@ -309,8 +288,14 @@ Partial Public Class Frm_ExcelUtility
             ' each year branch above, so it refers to the last sheet chosen.
             FinalReleaseComObject(ws)
             FinalReleaseComObject(wb)
-            FinalReleaseComObject(x)
         End If
+        Finally
+            ' Every path, a missing template and an error included, ends here: Excel quits
+            ' without alerts, so the template closes unsaved and the instance does not linger.
+            x.DisplayAlerts = False
+            x.Quit()
+            FinalReleaseComObject(x)
+        End Try
     End Sub
 
 #End Region

@@ -15,15 +15,25 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Sub New()
             Workbooks = New Workbooks(Me)
         End Sub
+        ''' <summary>Closes every workbook this instance opened, unsaved.</summary>
+        Public Sub Quit()
+            For Each wb As Workbook In Workbooks.Opened
+                wb.Book.Dispose()
+            Next
+            Workbooks.Opened.Clear()
+        End Sub
     End Class
 
     Public Class Workbooks
         Private ReadOnly App As Application
+        Friend ReadOnly Opened As New List(Of Workbook)
         Friend Sub New(app As Application)
             Me.App = app
         End Sub
         Public Function Open(ByVal Filename As String) As Workbook
-            Return New Workbook(App, Filename)
+            Dim wb As New Workbook(App, Filename)
+            Opened.Add(wb)
+            Return wb
         End Function
     End Class
 
