@@ -169,9 +169,9 @@ Partial Public Class Frm_ExcelUtility
                                     Call AddErrorInList("SalaryDetailsNew", i + 1, SheetSalary.Cells(i, flagFillRed).DisplayText.ToString, "Invalid Employee Category", SheetSalary.Cells(i, flagFillRed).GetReferenceA1.ToString, "0")
                                 End If
                                 ' The category must be exactly W, S, O or G: there is no trimming
-                                ' and no case folding. A blank cell fails both this test and the
-                                ' one above, so it logs the same message twice.
-                                If Not (DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) = "W" Or DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) = "S" Or DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) = "O" Or DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) = "G") Then
+                                ' and no case folding. A blank cell is reported once, by the test
+                                ' above.
+                                If DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) <> "" And Not (DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) = "W" Or DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) = "S" Or DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) = "O" Or DBNullToStr(SheetSalary.Cells(i, flagFillRed).DisplayText) = "G") Then
                                     SheetSalary.Cells(i, flagFillRed).FillColor = Color.Red
                                     Call AddErrorInList("SalaryDetailsNew", i + 1, SheetSalary.Cells(i, flagFillRed).DisplayText.ToString, "Invalid Employee Category", SheetSalary.Cells(i, flagFillRed).GetReferenceA1.ToString, "0")
                                 End If
