@@ -188,12 +188,12 @@ Partial Public Class Frm_ExcelUtility
                                         Dim sPanStatus As String = UCase(DBNullToStr(sheet.Cells(i, 2 + NewSectionColno).DisplayText))
                                         Dim sPanValue As String
                                         ' If the PAN column holds PANNOTAVBL, PANAPPLIED or
-                                        ' PANINVALID, column D gets "10", but only when column B
+                                        ' PANINVALID, column D gets "10", but only when column D
                                         ' is blank. Any other status takes CheckPartyStatus's
                                         ' answer, unless that answer is empty or "Invalid".
                                         If sPanStatus = "PANNOTAVBL" Or sPanStatus = "PANAPPLIED" Or sPanStatus = "PANINVALID" Then
                                             sPanValue = "10"
-                                            If DBNullToStr(sheet.Cells(i, j).DisplayText).Trim = "" Then
+                                            If DBNullToStr(sheet.Cells(i, j + NewSectionColno).DisplayText).Trim = "" Then
                                                 sheet.Cells(i, j + NewSectionColno).Value = sPanValue
                                             End If
 
@@ -321,7 +321,7 @@ Partial Public Class Frm_ExcelUtility
                                                     curvall = 5
 
                                                 End If
-                                                If CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/07/2021") And sTaxRate.ToUpper() = "I" And Val(sheet.Cells(i, j).DisplayText.Trim()) < curvall Then
+                                                If IsValidDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) AndAlso CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/07/2021") And sTaxRate.ToUpper() = "I" And Val(sheet.Cells(i, j).DisplayText.Trim()) < curvall Then
                                                     sheet.Cells(i, j).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i + 1, sheet.Cells(i, j).DisplayText.ToString, "Invalid Higher deduction rate", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
                                                 End If
@@ -334,8 +334,8 @@ Partial Public Class Frm_ExcelUtility
                                         ' condition, with reason "I", must carry at least that
                                         ' rate. A helper result of 1 raises the floor to 5, so
                                         ' rate 2 is flagged; a result of 10 flags anything below
-                                        ' 10. This runs whatever the PAN status.
-                                        If AccYear >= 2021 Then
+                                        ' 10. PAN-less statuses were checked above.
+                                        If AccYear >= 2021 And sPANType <> "PANNOTAVBL" And sPANType <> "PANINVALID" And sPANType <> "PANAPPLIED" Then
                                             Dim curvall = GetHigherTCSRate27EQ(sheet.Cells(i, 0).DisplayText.Trim())
 
                                             If (curvall < 5) Then
@@ -343,7 +343,7 @@ Partial Public Class Frm_ExcelUtility
                                                 curvall = 5
 
                                             End If
-                                            If CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/07/2021") And sTaxRate.ToUpper() = "I" And Val(sheet.Cells(i, j).DisplayText.Trim()) < curvall Then
+                                            If IsValidDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) AndAlso CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/07/2021") And sTaxRate.ToUpper() = "I" And Val(sheet.Cells(i, j).DisplayText.Trim()) < curvall Then
                                                 sheet.Cells(i, j).FillColor = Color.Red
                                                 AddErrorInList(strSheetname, i + 1, sheet.Cells(i, j).DisplayText.ToString, "Invalid Higher deduction rate", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
                                             End If
@@ -603,7 +603,7 @@ Partial Public Class Frm_ExcelUtility
                                                         AddErrorInList(strSheetname, i + 1, sheet.Cells(i, 9 + NewSectionColno).DisplayText.ToString, "Invalid Rate", sheet.Cells(i, 9 + NewSectionColno).GetReferenceA1.ToString, "0")
                                                     End If
                                                 End If
-                                                If sDeducteeStatus.Trim.ToUpper() = "R" AndAlso CDate(Trim(sheet.Cells(i, 7 + NewSectionColno).DisplayText.ToString)) < CDate("01/04/2021") AndAlso DBNullTodouble(sheet.Cells(i, 9 + NewSectionColno).DisplayText) > 1 Then
+                                                If sDeducteeStatus.Trim.ToUpper() = "R" AndAlso IsValidDate(sheet.Cells(i, 7 + NewSectionColno).DisplayText) AndAlso CDate(Trim(sheet.Cells(i, 7 + NewSectionColno).DisplayText.ToString)) < CDate("01/04/2021") AndAlso DBNullTodouble(sheet.Cells(i, 9 + NewSectionColno).DisplayText) > 1 Then
 
                                                     sheet.Cells(i, 9 + NewSectionColno).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i + 1, sheet.Cells(i, 9 + NewSectionColno).DisplayText.ToString, "Invalid Rate", sheet.Cells(i, 9 + NewSectionColno).GetReferenceA1.ToString, "0")
@@ -655,7 +655,7 @@ Partial Public Class Frm_ExcelUtility
                                                         sheet.Cells(i, j).FillColor = Color.Red
                                                         AddErrorInList(strSheetname, i + 1, sheet.Cells(i, j).DisplayText.ToString, "Invalid Reason for Lower / Higher Deduction", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
                                                     End If
-                                                ElseIf CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) < CDate("01/10/2024") And CurrentVal.ToUpper = "J" Then
+                                                ElseIf IsValidDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) AndAlso CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) < CDate("01/10/2024") And CurrentVal.ToUpper = "J" Then
                                                     sheet.Cells(i, j).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i + 1, sheet.Cells(i, j).DisplayText.ToString, "Invalid Reason for Lower / Higher Deduction", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
                                                 End If
@@ -716,7 +716,7 @@ Partial Public Class Frm_ExcelUtility
                                     22 + NewSectionColno,
                                     23 + NewSectionColno,
                                     24 + NewSectionColno, 25 + NewSectionColno,
-                                    26 + NewSectionColno, 27 + NewSectionColno, 29 + NewSectionColno, 31 + NewSectionColno, 32 + NewSectionColno, 33 + NewSectionColno, 34 + NewSectionColno, 38 + NewSectionColno, 40 + NewSectionColno, 41 + NewSectionColno, 42 + NewSectionColno, 43 + NewSectionColno, 44 + NewSectionColno, 45 + NewSectionColno, 46 + NewSectionColno
+                                    26 + NewSectionColno, 27 + NewSectionColno, 29 + NewSectionColno, 31 + NewSectionColno, 32 + NewSectionColno, 33 + NewSectionColno, 34 + NewSectionColno, 35 + NewSectionColno, 36 + NewSectionColno, 38 + NewSectionColno, 40 + NewSectionColno, 41 + NewSectionColno, 42 + NewSectionColno, 43 + NewSectionColno, 44 + NewSectionColno, 45 + NewSectionColno, 46 + NewSectionColno
                                     ' Column 21 + offset has nothing to check. Each other listed
                                     ' column is handled by its matching ElseIf below.
                                     If j <> 21 + NewSectionColno Then
@@ -781,7 +781,8 @@ Partial Public Class Frm_ExcelUtility
                                                     AddErrorInList(strSheetname, i + 1, sheet.Cells(i, j).DisplayText.ToString, "Invalid Whether deductee opting out of taxation regime u/s 115BAC (1A)", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
                                                 End If
                                             End If
-                                        ElseIf j = 33 + NewSectionColno Then
+                                        End If
+                                        If j = 33 + NewSectionColno Then
                                             sChallanNo = sheet.Cells(i, 28 + NewSectionColno).DisplayText.ToString
                                             Dim slbl As String = "A" & i + 1 & ":S" & i + 1
                                             Dim slbl2 As String = "AD" & i + 1 & ":AS" & i + 1
@@ -814,7 +815,7 @@ Partial Public Class Frm_ExcelUtility
                                             ' with reason F or G, this column must be YES or NO,
                                             ' ignoring case and surrounding spaces. Other reasons
                                             ' leave it unchecked.
-                                            If CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
+                                            If IsValidDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) AndAlso CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
 
 
                                                 Dim sTCS As String = UCase(DBNullToStr(sheet.Cells(i, 20 + NewSectionColno).DisplayText))
@@ -840,7 +841,7 @@ Partial Public Class Frm_ExcelUtility
 
                                             End If
 
-                                            If CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
+                                            If IsValidDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) AndAlso CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
                                                 If sheet.Cells(i, 34 + NewSectionColno).DisplayText.Trim().ToUpper() = "YES" And sheet.Cells(i, j).DisplayText = "" Then
                                                     sheet.Cells(i, j).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i + 1, sheet.Cells(i, j).DisplayText.ToString, "Invalid Challan Number", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
@@ -855,7 +856,7 @@ Partial Public Class Frm_ExcelUtility
                                                 End If
                                             End If
                                         ElseIf j = 36 + NewSectionColno Then
-                                            If CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
+                                            If IsValidDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) AndAlso CDate(DBNullToStr(sheet.Cells(i, 7 + NewSectionColno).DisplayText)) >= CDate("01/10/2020") Then
                                                 If sheet.Cells(i, 34 + NewSectionColno).DisplayText.Trim().ToUpper() = "YES" And sheet.Cells(i, j).DisplayText = "" Then
                                                     sheet.Cells(i, j).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i + 1, sheet.Cells(i, j).DisplayText.ToString, "Invalid Date of payment", sheet.Cells(i, j).GetReferenceA1.ToString, "0")
