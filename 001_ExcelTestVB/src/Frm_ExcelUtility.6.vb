@@ -394,10 +394,9 @@ Partial Public Class Frm_ExcelUtility
                                         ' turns red.
                                         If (UCase(UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 2 + NewSectionColno)).DisplayText)) = "PANNOTAVBL" Or UCase(UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 2 + NewSectionColno)).DisplayText)) = "PANINVALID" Or UCase(UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 2 + NewSectionColno)).DisplayText)) = "PANAPPLIED") Then
                                             If strSecCode.Trim().ToUpper() = "194O" Then
-                                                ' CDate throws on payment-date text that is not a
-                                                ' date, and the exception ends the whole run in the
-                                                ' Catch block.
-                                                If (CDate(Trim((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText().ToString())) < CDate("01/10/2020")) Then
+                                                ' A blank payment date skips this test; the date
+                                                ' column lists it.
+                                                If (Trim((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText().ToString()) <> "" AndAlso CDate(Trim((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText().ToString())) < CDate("01/10/2020")) Then
                                                     sheet.Cells(i_cnt, l_cnt).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i_cnt + 1, strManualField(l_cnt).ToString(), "Invalid Rate", sheet.Cells(i_cnt, l_cnt).GetReferenceA1().ToString, "0")
                                                 Else
@@ -450,10 +449,9 @@ Partial Public Class Frm_ExcelUtility
 
                                     ' 194N with a positive rate other than 2 and a payment dated
                                     ' on or after the cutoff is flagged. Example: rate 5 turns
-                                    ' red, rate 2 passes, and rate 0 is never tested. The inner
-                                    ' And does not short-circuit, so CDate runs on the payment
-                                    ' date whenever the first part holds.
-                                    If (UtilityFunction.DBNullTodouble(strCurrentVal) > 0 And strSecCode = "194N") AndAlso (Not Val(strCurrentVal) = 2 And CDate(UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText())) >= CDate("01/09/2019")) Then
+                                    ' red, rate 2 passes, and rate 0 is never tested. A blank
+                                    ' payment date skips the test.
+                                    If (UtilityFunction.DBNullTodouble(strCurrentVal) > 0 And strSecCode = "194N") AndAlso (Not Val(strCurrentVal) = 2 And UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText()) <> "" AndAlso CDate(UtilityFunction.DBNullToStr((sheet.Cells(i_cnt, 6 + NewSectionColno)).DisplayText())) >= CDate("01/09/2019")) Then
 
                                         sheet.Cells(i_cnt, l_cnt).FillColor = Color.Red
                                         AddErrorInList(strSheetname, i_cnt + 1, strManualField(l_cnt).ToString(), "Invalid Rate", sheet.Cells(i_cnt, l_cnt).GetReferenceA1().ToString, "0")
@@ -529,11 +527,10 @@ Partial Public Class Frm_ExcelUtility
                                     ' + cess from their display text. Example: 100 + 10 + 4.4
                                     ' writes 114.4.
                                     sheet.Cells(i_cnt, l_cnt).SetValue(UtilityFunction.DBNullTodecimal(sheet.Cells(i_cnt, 10 + NewSectionColno).DisplayText) + UtilityFunction.DBNullTodecimal(sheet.Cells(i_cnt, 11 + NewSectionColno).DisplayText) + UtilityFunction.DBNullTodecimal(sheet.Cells(i_cnt, 12 + NewSectionColno).DisplayText))
-                                    ' strManualField still holds this column's text as read before
-                                    ' the recalculation above, so the running total, the decimal
-                                    ' test and the summary row use the entered value, not the new
-                                    ' sum.
-                                    dlTotalAmountofPayment = dlTotalAmountofPayment + Val(strManualField(l_cnt).ToString())
+                                    ' The running total and the summary row take the sum just
+                                    ' written; the decimal test still reads the entered text in
+                                    ' strManualField.
+                                    dlTotalAmountofPayment = dlTotalAmountofPayment + Val(sheet.Cells(i_cnt, l_cnt).DisplayText.ToString())
                                     CheckAmount(i_cnt, l_cnt)
                                     ' checkDedAmtValidation runs after CheckAmount, both against
                                     ' the cell as rewritten above.
@@ -546,7 +543,7 @@ Partial Public Class Frm_ExcelUtility
                                         End If
                                     End If
 
-                                    drNew("TotalTaxDeducted") = UtilityFunction.DBNullTodecimal(strManualField(l_cnt))
+                                    drNew("TotalTaxDeducted") = UtilityFunction.DBNullTodecimal(sheet.Cells(i_cnt, l_cnt).DisplayText)
                                 Case 14 + NewSectionColno
                                     If sheet.Cells(i_cnt, l_cnt).FillColor.ToKnownColor().ToString().ToUpper() = "RED" Then
                                         sheet.Cells(i_cnt, l_cnt).FillColor = Color.White
@@ -594,9 +591,8 @@ Partial Public Class Frm_ExcelUtility
                                         End If
                                     End If
 
-                                    ' The summary row gets the deposited text as it was before the
-                                    ' overwrite above.
-                                    drNew("TotalTaxDeposited") = UtilityFunction.DBNullTodecimal(strManualField(l_cnt))
+                                    ' The summary row gets the deposited value as overwritten above.
+                                    drNew("TotalTaxDeposited") = UtilityFunction.DBNullTodecimal(sheet.Cells(i_cnt, l_cnt).DisplayText)
                                 Case 16 + NewSectionColno
                                     If sheet.Cells(i_cnt, l_cnt).FillColor.ToKnownColor().ToString().ToUpper() = "RED" Then
                                         sheet.Cells(i_cnt, l_cnt).FillColor = Color.White
@@ -787,10 +783,10 @@ Partial Public Class Frm_ExcelUtility
                                             ' 194N: "N" is rejected for payments dated before the
                                             ' cutoff, and a reason is required on or after it.
                                             If (UtilityFunction.DBNullTodouble(sheet.Cells(i_cnt, 8 + NewSectionColno).DisplayText) = 0 And Val(UtilityFunction.DBNullTodouble(sheet.Cells(i_cnt, 18 + NewSectionColno).DisplayText)) = 0 And Trim(sheet.Cells(i_cnt, 14 + NewSectionColno).DisplayText.ToString()) = "") And vcTDSSectionCode = "194N" Then
-                                                If CurrentVal = "N" And CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText)) < CDate("01/09/2019") Then
+                                                If CurrentVal = "N" And UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText)) < CDate("01/09/2019") Then
                                                     sheet.Cells(i_cnt, l_cnt).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i_cnt + 1, strManualField(l_cnt).ToString(), "Invalid Reason for Lower / Higher Deduction", sheet.Cells(i_cnt, l_cnt).GetReferenceA1().ToString, "0")
-                                                ElseIf CurrentVal = "" And CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText)) >= CDate("01/09/2019") Then
+                                                ElseIf CurrentVal = "" And UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText)) >= CDate("01/09/2019") Then
                                                     sheet.Cells(i_cnt, l_cnt).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i_cnt + 1, strManualField(l_cnt).ToString(), "Invalid Reason for Lower / Higher Deduction", sheet.Cells(i_cnt, l_cnt).GetReferenceA1().ToString, "0")
                                                 End If
@@ -799,10 +795,10 @@ Partial Public Class Frm_ExcelUtility
                                             ' 194NF: "M" is rejected before its cutoff, and on or
                                             ' after it only "M" passes.
                                             If (UtilityFunction.DBNullTodouble(sheet.Cells(i_cnt, 8 + NewSectionColno).DisplayText) = 0 And Val(UtilityFunction.DBNullTodouble(sheet.Cells(i_cnt, 18 + NewSectionColno).DisplayText)) = 0 And Trim(sheet.Cells(i_cnt, 14 + NewSectionColno).DisplayText.ToString()) = "") And vcTDSSectionCode = "194NF" Then
-                                                If CurrentVal = "M" And CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText)) < CDate("01/07/2020") Then
+                                                If CurrentVal = "M" And UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText)) < CDate("01/07/2020") Then
                                                     sheet.Cells(i_cnt, l_cnt).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i_cnt + 1, strManualField(l_cnt).ToString(), "Invalid Reason for Lower / Higher Deduction", sheet.Cells(i_cnt, l_cnt).GetReferenceA1().ToString, "0")
-                                                ElseIf (CurrentVal = "" Or CurrentVal <> "M") And CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText)) >= CDate("01/07/2020") Then
+                                                ElseIf (CurrentVal = "" Or CurrentVal <> "M") And UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(i_cnt, 6 + NewSectionColno).DisplayText)) >= CDate("01/07/2020") Then
                                                     sheet.Cells(i_cnt, l_cnt).FillColor = Color.Red
                                                     AddErrorInList(strSheetname, i_cnt + 1, strManualField(l_cnt).ToString(), "Invalid Reason for Lower / Higher Deduction", sheet.Cells(i_cnt, l_cnt).GetReferenceA1().ToString, "0")
                                                 End If
@@ -923,11 +919,10 @@ Partial Public Class Frm_ExcelUtility
                                             End If
 
 
-                                            ' VB's And binds tighter than Or, so bIsMintainCode
-                                            ' only limits the 194JB case; 194J and 194JA always
-                                            ' enter this block. PAN placeholders need a rate of at
-                                            ' least 20.
-                                            If Val(AccYear) >= 2017 AndAlso (vcTDSSectionCode = "194J" Or vcTDSSectionCode = "194JA" Or vcTDSSectionCode = "194JB" And bIsMintainCode = False) Then
+                                            ' Rows with bIsMintainCode skip this block for 194J,
+                                            ' 194JA and 194JB alike. PAN placeholders need a rate of
+                                            ' at least 20.
+                                            If Val(AccYear) >= 2017 AndAlso (vcTDSSectionCode = "194J" Or vcTDSSectionCode = "194JA" Or vcTDSSectionCode = "194JB") AndAlso bIsMintainCode = False Then
                                                 If vcTDSRefNo = "PANNOTAVBL" Or vcTDSRefNo = "PANINVALID" Or vcTDSRefNo = "PANAPPLIED" Then
                                                     If UtilityFunction.DBNullTodouble(sheet.Cells(i_cnt, 8 + NewSectionColno).DisplayText) < 20 Then
                                                         sheet.Cells(i_cnt, l_cnt).FillColor = Color.Red
