@@ -391,7 +391,7 @@ Partial Public Class Frm_ExcelUtility
                                     iDYear = Val(AccYear) + 1
                                     strDeductionDate = "31/03/" & iDYear
                                 End If
-                                If UtilityFunction.DBNullToStr(sheet.Cells(iRow, iColumn).DisplayText) = "" And strDeductionDate <> "" Then
+                                If UtilityFunction.DBNullToStr(sheet.Cells(iRow, iColumn).DisplayText) = "" And strDeductionDate <> "" And UtilityFunction.DBNullToStr(sheet.Cells(iRow, 14 + NewSectionColno).DisplayText) <> "" Then
                                     If CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 14 + NewSectionColno).DisplayText)) = CDate(strDeductionDate) Then
                                         If Val(AccYear) < 2010 Then
                                             sheet.Cells(iRow, iColumn).Value = "Y"
