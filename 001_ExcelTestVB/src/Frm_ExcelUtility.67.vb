@@ -13,7 +13,7 @@ Partial Public Class Frm_ExcelUtility
             ' For a placeholder status in column 2, an empty reference is flagged, and so is one
             ' of more than 10 characters.
             If NotadeducteeVal = "PANNOTAVBL" Or NotadeducteeVal = "PANINVALID" Or NotadeducteeVal = "PANAPPLIED" Then
-                If PanVal = "" Then
+                If Trim(PanVal) = "" Then
                     sheet.Cells(r, c).FillColor = Color.Red
 
                     ' Row indices start at 0, so r + 1 is the row number shown in the sheet.
@@ -41,7 +41,7 @@ Partial Public Class Frm_ExcelUtility
 
         Try
             If NotadeducteeVal = "PANNOTAVBL" Or NotadeducteeVal = "PANINVALID" Or NotadeducteeVal = "PANAPPLIED" Then
-                If PanVal = "" Then
+                If Trim(PanVal) = "" Then
                     sheet.Cells(r, c).FillColor = Color.Red
                     AddErrorInList("Deductee Details", r + 1, sheet.Cells(r, c).Value.ToString, "Invalid PAN Ref", sheet.Cells(r, c).GetReferenceA1.ToString, 0)
 
