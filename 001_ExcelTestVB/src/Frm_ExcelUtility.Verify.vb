@@ -103,6 +103,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Checks the 26Q section in (r, c) of the deductee sheet. From accounting year 2026 the section
     ''' must be one GetNewSection2025_Form26Q_Sheet maps; before that, a dated section must not be
     ''' used for a payment (column 6 + NewSectionColno) before it applies, and the rest must be known.
+    ''' A blank or unreadable payment date is left to the date column's own check.
     ''' </summary>
     Private Sub CheckSectionDeductee(ByVal r As Double, ByVal c As Double)
         Dim D As String = UCase(DBNullToStr(sheet.Cells(r, c).DisplayText)).Trim
@@ -131,7 +132,7 @@ Partial Public Class Frm_ExcelUtility
                 Case Else
                     isValid = {"194R", "194S", "193", "194", "194A", "194B", "194BB", "194C", "194D", "194EE", "194F", "194G", "194H", "194LA"}.Contains(D)
             End Select
-            If Applicable <> "" Then
+            If Applicable <> "" AndAlso IsDate(Trim(sheet.Cells(r, 6 + NewSectionColno).DisplayText)) Then
                 isValid = CDate(Trim(sheet.Cells(r, 6 + NewSectionColno).DisplayText)) >= CDate(Applicable)
             End If
         End If
