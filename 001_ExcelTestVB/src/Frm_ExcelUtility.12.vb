@@ -32,11 +32,10 @@ Partial Public Class Frm_ExcelUtility
             ' list check.
             tmpSection = UCase(DBNullToStr(Tmpsheet.Cells(r, c).DisplayText))
             If tmpSection = "194NF" Or tmpSection = "194N-F" Then
-                ' Date rules parse column 6 with CDate under the current culture, so text that
-                ' cannot be read as a date raises InvalidCastException here instead of failing the
-                ' row. A date earlier than the cutoff rejects the code, and the cutoff day itself
-                ' passes.
-                If CDate(Trim(Tmpsheet.Cells(r, 6).DisplayText.ToString)) < CDate("01/07/2020") Then
+                ' Date rules parse column 6 with CDate under the current culture. Text that cannot
+                ' be read as a date skips the rule; the date column's own check refuses it. A date
+                ' earlier than the cutoff rejects the code, and the cutoff day itself passes.
+                If IsDate(Trim(Tmpsheet.Cells(r, 6).DisplayText.ToString)) AndAlso CDate(Trim(Tmpsheet.Cells(r, 6).DisplayText.ToString)) < CDate("01/07/2020") Then
                     Tmpsheet.Cells(r, c).FillColor = Color.Red
                     VerifytmpSectionDeductee = False
                 End If
