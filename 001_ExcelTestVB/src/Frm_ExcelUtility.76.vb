@@ -155,7 +155,7 @@ Partial Public Class Frm_ExcelUtility
                     ' advances only on a match.
                     ReDim Preserve Challan(NumberOfChallan)
 
-                    If .Cells(i, 0).DisplayText = ChallanNo Then
+                    If Val(.Cells(i, 0).DisplayText) = ChallanNo Then
 
                         Challan(NumberOfChallan).SerialNo = Val(.Cells(i, 0).DisplayText)
                         Challan(NumberOfChallan).section = getSectionData
