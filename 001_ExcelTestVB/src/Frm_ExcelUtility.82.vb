@@ -65,6 +65,8 @@ Partial Public Class Frm_ExcelUtility
                     ChallanC9(j).EducationCessAsPerDeducteeDetails = Challan(i).EducationCessAsPerDeducteeDetails
                     ChallanC9(j).InterestAmount = Challan(i).InterestAmount
                     ChallanC9(j).OtherAmount = Challan(i).OtherAmount
+                    ChallanC9(j).InterestAmtThisQtr = Challan(i).InterestAmtThisQtr
+                    ChallanC9(j).OtherAmtThisQtr = Challan(i).OtherAmtThisQtr
                     ChallanC9(j).TotalTaxDeductedasPerDeductee = Challan(i).TotalTaxDeductedasPerDeductee
                     ChallanC9(j).TotalTaxDepositedAsPerDeductee = Challan(i).TotalTaxDepositedAsPerDeductee
                     ChallanC9(j).LasttotalTaxDeposited = Challan(i).LasttotalTaxDeposited
@@ -217,7 +219,7 @@ Partial Public Class Frm_ExcelUtility
 
     Private Function IsArrayEmpty() As Boolean
         On Error Resume Next
-        Dim Size As Long
+        Dim Size As Long = -1
         Size = UBound(ChallanC3)
         If Size >= 0 Then
             IsArrayEmpty = False
