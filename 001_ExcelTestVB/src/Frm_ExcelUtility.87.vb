@@ -107,11 +107,9 @@ Partial Public Class Frm_ExcelUtility
                         SD10 = "" & AddDelimiter()
                     End If
                     strDate = ""
-                    ' Precondition: EmpFrom and EmpTo must convert to Date for every row, deleted
-                    ' ones included, because these conversions run before the type check below.
-                    ' The String-to-Date conversion follows the current culture. A blank or
-                    ' unparseable value raises, the catch shows the message and the function
-                    ' returns Nothing, while iLineCount keeps the increments already made.
+                    ' EmpFrom and EmpTo are converted for added rows only; a deleted row may leave
+                    ' them blank. The String-to-Date conversion follows the current culture.
+                    If rsSalary("TypeofChange").ToString.ToUpper = "A" Then
                     dtDate = Trim("" & rsSalary("EmpFrom"))
                     ' ddMMyyyy gives eight digits with no separators, e.g. 1 April 2023 becomes
                     ' "01042023".
@@ -121,6 +119,7 @@ Partial Public Class Frm_ExcelUtility
                     dtDate = Trim("" & rsSalary("EmpTo"))
                     strDate = dtDate.ToString("ddMMyyyy")
                     SD12 = xplace(xplace(xplace(strDate, "/", ""), "\", ""), "-", "") & AddDelimiter()
+                    End If
 
                     If rsSalary("TypeofChange").ToString.ToUpper = "A" Then
                         dtDate = Trim("" & rsSalary("EmpFrom"))
