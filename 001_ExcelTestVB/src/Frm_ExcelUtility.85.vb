@@ -161,10 +161,9 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     If SalaryInf(iRowCount).TypeOfChange = "A" Then
-                        ' Unlike the other amounts, TotalSalary is not passed through Val. Text
-                        ' that is not numeric makes FormatNumber raise an error, which stops the
-                        ' run.
-                        SD13 = FormatNumber(CStr(SalaryInf(iRowCount).TotalSalary) & "", 2, TriState.True, TriState.False, TriState.False) & UtilityFunction.AddDelimiter
+                        ' TotalSalary goes through Val, so a blank or non-numeric value is written
+                        ' as 0.00.
+                        SD13 = FormatNumber(Val(SalaryInf(iRowCount).TotalSalary) & "", 2, TriState.True, TriState.False, TriState.False) & UtilityFunction.AddDelimiter
                     ElseIf SalaryInf(iRowCount).TypeOfChange = "D" Then
                         SD13 = "" & UtilityFunction.AddDelimiter
                     End If
