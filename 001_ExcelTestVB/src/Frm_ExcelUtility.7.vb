@@ -429,14 +429,14 @@ Partial Public Class Frm_ExcelUtility
                                 ' + offset is on or after the cutoff literal. Example: 194N at
                                 ' rate 5 on such a date is red, while 2 passes and 0 is left to
                                 ' other checks. The date is parsed only after the rate and section
-                                ' tests succeed, so other sections never reach that CDate.
+                                ' tests succeed and the date is not blank.
                                 Dim strSectionName As String = UtilityFunction.DBNullToStr(sheet.Cells(iRow, 0).DisplayText)
                                 Dim currentValue As String = UtilityFunction.DBNullToStr(sheet.Cells(iRow, iColumn).DisplayText)
 
                                 'Check Rate 194LBA-A
                                 dRate194LBA_A = UtilityFunction.DBNullTodouble(currentValue)
 
-                                If ((UtilityFunction.DBNullTodouble(currentValue) > 0) And (strSectionName = "194N")) AndAlso (Not (Val(currentValue) = 2) And CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/09/2019")) Then
+                                If ((UtilityFunction.DBNullTodouble(currentValue) > 0) And (strSectionName = "194N")) AndAlso (Not (Val(currentValue) = 2) And UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/09/2019")) Then
                                     sheet.Cells(iRow, iColumn).FillColor = Color.Red
                                     'errStrInvalidRate
                                     AddErrorInList(strSheetname, iRow + 1, sheet.Cells(iRow, iColumn).DisplayText.ToString, "Invalid Rate", sheet.Cells(iRow, iColumn).GetReferenceA1().ToString, "0")
@@ -711,11 +711,11 @@ Partial Public Class Frm_ExcelUtility
                                     ' after the cutoff, is red.
                                     If (UtilityFunction.DBNullTodouble(sheet.Cells(iRow, 8 + NewSectionColno).DisplayText) = 0) And Val(UtilityFunction.DBNullTodouble(sheet.Cells(iRow, 18 + NewSectionColno).DisplayText)) = 0 Then
                                         If UtilityFunction.DBNullToStr(sheet.Cells(iRow, 0).DisplayText).ToString = "194N" Then
-                                            If UtilityFunction.DBNullToStr(sheet.Cells(iRow, iColumn).DisplayText) = "N" And CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) < CDate("01/09/2019") Then
+                                            If UtilityFunction.DBNullToStr(sheet.Cells(iRow, iColumn).DisplayText) = "N" And UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) < CDate("01/09/2019") Then
                                                 sheet.Cells(iRow, iColumn).FillColor = Color.Red
                                                 AddErrorInList(strSheetname, iRow + 1, sheet.Cells(iRow, iColumn).DisplayText.ToString, "Invalid Reason for Lower / Higher Deduction", sheet.Cells(iRow, iColumn).GetReferenceA1().ToString, "0")
                                                 'errStrInvalidReasonForLessHigherDeduction
-                                            ElseIf UtilityFunction.DBNullToStr(sheet.Cells(iRow, iColumn).DisplayText) = "" And CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/09/2019") Then
+                                            ElseIf UtilityFunction.DBNullToStr(sheet.Cells(iRow, iColumn).DisplayText) = "" And UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/09/2019") Then
                                                 sheet.Cells(iRow, iColumn).FillColor = Color.Red
                                                 AddErrorInList(strSheetname, iRow + 1, sheet.Cells(iRow, iColumn).DisplayText.ToString, "Invalid Reason for Lower / Higher Deduction", sheet.Cells(iRow, iColumn).GetReferenceA1().ToString, "0")
                                                 'errStrInvalidReasonForLessHigherDeduction
@@ -772,10 +772,10 @@ Partial Public Class Frm_ExcelUtility
                                         Dim lstDRate384B As Double = Val(sheet.Cells(iRow, 8 + NewSectionColno).DisplayText.Trim)
                                         Dim lstrRemittance As String = sheet.Cells(iRow, 42 + NewSectionColno).DisplayText.Trim
                                         If sectionCode = "196D" Then
-                                            If CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/04/2021") And CurrentVal.ToUpper <> "B" And CurrentVal.ToUpper <> "I" And lstDRate384B = 0 Then
+                                            If UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/04/2021") And CurrentVal.ToUpper <> "B" And CurrentVal.ToUpper <> "I" And lstDRate384B = 0 Then
                                                 sheet.Cells(iRow, iColumn).FillColor = Color.Red
                                                 AddErrorInList(strSheetname, iRow + 1, sheet.Cells(iRow, iColumn).DisplayText.ToString, "Invalid Reason for Lower / Higher Deduction", sheet.Cells(iRow, iColumn).GetReferenceA1().ToString, "0")
-                                            ElseIf CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/04/2021") And CurrentVal.ToUpper <> "A" And lstDRate384B > 0 And lstDRate384B < 20 And lstrRemittance <> "B" Then
+                                            ElseIf UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/04/2021") And CurrentVal.ToUpper <> "A" And lstDRate384B > 0 And lstDRate384B < 20 And lstrRemittance <> "B" Then
                                                 sheet.Cells(iRow, iColumn).FillColor = Color.Red
                                                 'errStrInvalidReasonForLessHigherDeduction
                                                 AddErrorInList(strSheetname, iRow + 1, sheet.Cells(iRow, iColumn).DisplayText.ToString, "Invalid Reason for Lower / Higher Deduction", sheet.Cells(iRow, iColumn).GetReferenceA1().ToString, "0")
@@ -789,11 +789,11 @@ Partial Public Class Frm_ExcelUtility
                                     ' other value, blank included, is red.
                                     If UtilityFunction.DBNullTodouble(sheet.Cells(iRow, 8 + NewSectionColno).DisplayText) = 0 And Val(UtilityFunction.DBNullTodouble(sheet.Cells(iRow, 18 + NewSectionColno).DisplayText)) = 0 And Trim(sheet.Cells(iRow, 14 + NewSectionColno).DisplayText.ToString) = "" Then
                                         If sectionCode = "194NF" Then
-                                            If CurrentVal = "M" And CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) < CDate("01/07/2020") Then
+                                            If CurrentVal = "M" And UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) < CDate("01/07/2020") Then
                                                 sheet.Cells(iRow, iColumn).FillColor = Color.Red
                                                 'errStrInvalidReasonForLessHigherDeduction
                                                 AddErrorInList(strSheetname, iRow + 1, sheet.Cells(iRow, iColumn).DisplayText.ToString, "Invalid Reason for Lower / Higher Deduction", sheet.Cells(iRow, iColumn).GetReferenceA1().ToString, "0")
-                                            ElseIf (CurrentVal = "" Or CurrentVal <> "M") And CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/07/2020") Then
+                                            ElseIf (CurrentVal = "" Or CurrentVal <> "M") And UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText) <> "" AndAlso CDate(UtilityFunction.DBNullToStr(sheet.Cells(iRow, 6 + NewSectionColno).DisplayText)) >= CDate("01/07/2020") Then
                                                 sheet.Cells(iRow, iColumn).FillColor = Color.Red
                                                 'errStrInvalidReasonForLessHigherDeduction
                                                 AddErrorInList(strSheetname, iRow + 1, sheet.Cells(iRow, iColumn).DisplayText.ToString, "Invalid Reason for Lower / Higher Deduction", sheet.Cells(iRow, iColumn).GetReferenceA1().ToString, "0")
