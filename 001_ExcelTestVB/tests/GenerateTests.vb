@@ -228,6 +228,21 @@ Public Class GenerateTests
         End Using
     End Sub
 
+    ''' <summary>A 24Q Q4 salary row marked Delete whose employment dates were cleared: its SD line is written, blank dates and all, and the C4 batch is kept.</summary>
+    <Fact>
+    Public Sub Deleted_Salary_Row_Without_Dates_Keeps_The_Salary_Batch()
+        Using h As New FormHarness("Sample24Q_Q4_2024-25.xlsm", "24Q")
+            Dim s = h.Sheet("SalaryDetailsNew")
+            s.Cells(2, 94).SetValue("Delete") : s.Cells(2, 5).SetValue("") : s.Cells(2, 6).SetValue("")
+
+            Dim r = Generate(h, "FillDeducteeDetails24Q_DT", "FillChallanDetails24Q_DT", "FillSalaryNewfromfy2018_DT", "FillSalarySection194P_DT")
+
+            Assert.Empty(h.Messages)
+            Assert.Equal("FH BH:C4 SD", Kinds(r))
+            Assert.Equal({"D", "", ""}, {r(2)(4), r(2)(10), r(2)(11)})
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Generate_Text_File_Menu_Starts_Verify_Which_Stops_At_The_Licence()
         Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")

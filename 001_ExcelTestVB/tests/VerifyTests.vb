@@ -189,4 +189,68 @@ Public Class VerifyTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A row whose payment date is blank (27Q: under section 194N, whose rules read that date) is
+    ''' listed for its date, and the verify goes on to the next rows: row 5's bad PAN is listed too,
+    ''' and no error box ends the run.
+    ''' </summary>
+    <Theory>
+    <InlineData("26Q", "Sample26Q_Q2_2024-25.xlsm", "Deductee Details", 27, "G4", "")>
+    <InlineData("27Q", "Sample27Q_Q2_2024-25.xlsm", "Deductee Details", 27, "G4", "194N")>
+    <InlineData("27EQ", "Sample27EQ_Q2_2024-25.xlsm", "Collectee Details", 28, "H4", "")>
+    Public Sub Blank_Payment_Date_Is_Listed_And_The_Run_Goes_On(form As String, file As String, deducteeSheet As String, marker As Integer, dateCell As String, section As String)
+        Using h As New FormHarness(file, form)
+            Mark(h, form, deducteeSheet, marker, "Modify")
+            Dim ws = h.Sheet(deducteeSheet)
+            ws.Range(dateCell).SetValue("")
+            If section <> "" Then ws.Range("A4").SetValue(section)
+            ws.Range("C5").SetValue("ABCDE1234")
+            h.Invoke("VerifyData_Brasatia_ETDS")
+            Assert.Empty(h.Messages)
+            Dim listed = Errors(h)
+            Assert.Contains(deducteeSheet & "!" & dateCell & "=Invalid Date on which amount paid / credited", listed)
+            Assert.Contains(deducteeSheet & "!C5=Invalid PAN", listed)
+            Assert.DoesNotContain(deducteeSheet & "!A4=Invalid Section.", listed)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' 26Q: a row's tax deducted (N) is recomputed as TDS + surcharge + cess; the deductor's total
+    ''' tax deducted (B34) adds the recomputed amounts, 14000 for row 6 instead of the 15000 typed.
+    ''' </summary>
+    <Fact>
+    Public Sub Deductor_Total_Adds_The_Recomputed_Tax()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
+            Mark(h, "26Q", "Deductee Details", 27, "Modify")
+            Dim total = Enumerable.Range(2, 4).Sum(Function(r) Val(h.Sheet("Deductee Details").Cells(r, 13).DisplayText))
+            h.Sheet("Deductee Details").Range("K6").SetValue(14000)
+            h.Invoke("VerifyData_Brasatia_ETDS")
+            Assert.Equal(14000, Val(h.Sheet("Deductee Details").Range("N6").DisplayText))
+            Assert.Equal(total - 1000, Val(MdlMain.sheetDeductor.Range("B34").DisplayText))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' 24Q Q4 salary rows: a PAN of the wrong length is listed and marks the row's "tax deducted at
+    ''' higher rate" column (BK) Y, and a landlord PAN past the two landlords declared is listed.
+    ''' </summary>
+    <Fact>
+    Public Sub Salary_Bad_PAN_Marks_Higher_Rate_And_PAN_Past_The_Landlord_Count_Is_Listed()
+        Using h As New FormHarness("Sample24Q_Q4_2024-25.xlsm", "24Q")
+            Mark(h, "24Q", "Deductee Details", 21, "Modify")
+            Dim s = h.Sheet("SalaryDetailsNew")
+            Dim shortfall = s.Range("BJ3").DisplayText
+            s.Range("B3").SetValue("ABCDE123")
+            s.Range("BL3").SetValue("Y") : s.Range("BM3").SetValue(2)
+            s.Range("BN3").SetValue("AAAPL1234C") : s.Range("BO3").SetValue("A")
+            s.Range("BP3").SetValue("AAAPL5678D") : s.Range("BQ3").SetValue("B")
+            s.Range("BR3").SetValue("AAAPL9012E")
+            h.Invoke("VerifyData_Brasatia_ETDS")
+            Dim listed = Errors(h)
+            Assert.Contains("SalaryDetailsNew!B3=Invalid PAN", listed)
+            Assert.Equal({"Y", shortfall}, {s.Range("BK3").DisplayText, s.Range("BJ3").DisplayText})
+            Assert.Contains("SalaryDetailsNew!BR3=Invalid  PAN of Landlord 3", listed)
+        End Using
+    End Sub
+
 End Class

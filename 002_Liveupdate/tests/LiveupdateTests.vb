@@ -31,6 +31,22 @@ Public Class LiveupdateTests
         End Using
     End Sub
 
+    ''' <summary>A component missing from the installed version file (here Reports) counts as version 0, not as the component read before it, so it is installed.</summary>
+    <Fact>
+    Public Sub CheckForUpdate_AComponentMissingFromTheInstalledVersions_IsInstalled()
+        Using site As New Site(), inst As New Install("SINGLEUSER")
+            inst.Config("UpdateServer", site.Url)
+            inst.Versions("2.0", "1.0")
+            inst.Write("Config/Web-e-TDS45.xml", inst.Read("Config/Web-e-TDS45.xml").Replace("<Reports>2.0</Reports>", ""))
+            inst.Write("Direct.txt", "")
+
+            Assert.Equal("", inst.Run())
+
+            Assert.Equal({"Reports_45.zip"}, Zips(site))
+            Assert.StartsWith("Reports/Reports.txt 2.0", inst.Read("Reports/Reports.txt"))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CheckForUpdate_NothingNewer_RelaunchesTheSoftwareWithoutDownloading()
         Using site As New Site(), inst As New Install("SINGLEUSER")
