@@ -36,7 +36,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub getC9data()
         Dim i As Double, j As Double
         DeductorForC3 = Deductor
-        ' The Challan array counts as empty unless its upper bound exceeds 0.
+        ' The Challan array counts as empty when it holds no elements.
         If IsArrayChallanEmpty() = False Then
 
             For i = 0 To UBound(Challan)
@@ -65,6 +65,8 @@ Partial Public Class Frm_ExcelUtility
                     ChallanC9(j).EducationCessAsPerDeducteeDetails = Challan(i).EducationCessAsPerDeducteeDetails
                     ChallanC9(j).InterestAmount = Challan(i).InterestAmount
                     ChallanC9(j).OtherAmount = Challan(i).OtherAmount
+                    ChallanC9(j).InterestAmtThisQtr = Challan(i).InterestAmtThisQtr
+                    ChallanC9(j).OtherAmtThisQtr = Challan(i).OtherAmtThisQtr
                     ChallanC9(j).TotalTaxDeductedasPerDeductee = Challan(i).TotalTaxDeductedasPerDeductee
                     ChallanC9(j).TotalTaxDepositedAsPerDeductee = Challan(i).TotalTaxDepositedAsPerDeductee
                     ChallanC9(j).LasttotalTaxDeposited = Challan(i).LasttotalTaxDeposited
@@ -206,7 +208,7 @@ Partial Public Class Frm_ExcelUtility
     Private Function IsArrayDedEmpty() As Boolean
 
         On Error Resume Next
-        Dim Size As Long
+        Dim Size As Long = -1
         Size = UBound(Deductee)
         If Size >= 0 Then
             IsArrayDedEmpty = False
@@ -217,7 +219,7 @@ Partial Public Class Frm_ExcelUtility
 
     Private Function IsArrayEmpty() As Boolean
         On Error Resume Next
-        Dim Size As Long
+        Dim Size As Long = -1
         Size = UBound(ChallanC3)
         If Size >= 0 Then
             IsArrayEmpty = False
@@ -244,9 +246,9 @@ Partial Public Class Frm_ExcelUtility
     End Function
     Private Function IsArrayChallanEmpty() As Boolean
         On Error Resume Next
-        Dim Size As Long
+        Dim Size As Long = -1
         Size = UBound(Challan)
-        If Size > 0 Then
+        If Size >= 0 Then
             IsArrayChallanEmpty = False
         Else
             IsArrayChallanEmpty = True
