@@ -121,21 +121,6 @@ Partial Public Class Frm_ExcelUtility
                     End If
 
                     'SD11	Start Date of Employee Career
-
-                    If dtrow("TypeofChange").ToString.ToUpper = "A" Then
-                    Dim EmpDtFromobj As DateTime = Trim("" & dtrow("EmpFrom"))
-                    lvar_frmDate = EmpDtFromobj.ToString("ddMMyyyy")
-
-                    SD11 = xplace(xplace(xplace(lvar_frmDate, "/", ""), "\", ""), "-", "") & AddDelimiter()
-
-                    'SD12	End Date of Employee Career
-                    Dim EmpDtToobj As DateTime = Trim("" & dtrow("EmpTo"))
-                    lvar_frmDate = EmpDtToobj.ToString("ddMMyyyy")
-
-                    SD12 = xplace(xplace(xplace(lvar_frmDate, "/", ""), "\", ""), "-", "") & AddDelimiter()
-                    End If
-
-                    'SD11	Start Date of Employee Career
                     If dtrow("TypeofChange").ToString.ToUpper = "A" Then
                         Dim EmpFromDtobj As DateTime = Trim("" & dtrow("EmpFrom"))
                         lvar_frmDate = EmpFromDtobj.ToString("ddMMyyyy")

@@ -133,21 +133,6 @@ Partial Public Class Frm_ExcelUtility
                         SD10 = "" & UtilityFunction.AddDelimiter
                     End If
 
-                    ' This parse is skipped for "D" rows, whose dates are blanked further
-                    ' down. An empty or unparseable EmpFrom or EmpTo on an added row raises an
-                    ' error and ends the whole run. CDate follows the current culture's date
-                    ' order.
-                    If SalaryInf(iRowCount).TypeOfChange <> "D" Then
-                        STRR = CDate(Trim(SalaryInf(iRowCount).EmpFrom))
-                        ' "ddMMyyyy" has no separators, so 1 April 2015 becomes "01042015".
-                        ssdate = STRR.ToString("ddMMyyyy")
-                        SD11 = xplace(xplace(xplace(ssdate, "/", ""), "\", ""), "-", "") & UtilityFunction.AddDelimiter
-
-                        STRR = CDate(Trim(SalaryInf(iRowCount).EmpTo))
-                        ssdate = STRR.ToString("ddMMyyyy")
-                        SD12 = xplace(xplace(xplace(ssdate, "/", ""), "\", ""), "-", "") & UtilityFunction.AddDelimiter
-                    End If
-
                     If SalaryInf(iRowCount).TypeOfChange = "A" Then
                         STRR = CDate(Trim(SalaryInf(iRowCount).EmpFrom))
                         ssdate = STRR.ToString("ddMMyyyy")

@@ -106,20 +106,6 @@ Partial Public Class Frm_ExcelUtility
                     ElseIf rsSalary("TypeofChange").ToString.ToUpper = "D" Then
                         SD10 = "" & AddDelimiter()
                     End If
-                    strDate = ""
-                    ' EmpFrom and EmpTo are converted for added rows only; a deleted row may leave
-                    ' them blank. The String-to-Date conversion follows the current culture.
-                    If rsSalary("TypeofChange").ToString.ToUpper = "A" Then
-                    dtDate = Trim("" & rsSalary("EmpFrom"))
-                    ' ddMMyyyy gives eight digits with no separators, e.g. 1 April 2023 becomes
-                    ' "01042023".
-                    strDate = dtDate.ToString("ddMMyyyy").ToString()
-                    SD11 = xplace(xplace(xplace(strDate, "/", ""), "\", ""), "-", "") & AddDelimiter()
-                    strDate = ""
-                    dtDate = Trim("" & rsSalary("EmpTo"))
-                    strDate = dtDate.ToString("ddMMyyyy")
-                    SD12 = xplace(xplace(xplace(strDate, "/", ""), "\", ""), "-", "") & AddDelimiter()
-                    End If
 
                     If rsSalary("TypeofChange").ToString.ToUpper = "A" Then
                         dtDate = Trim("" & rsSalary("EmpFrom"))

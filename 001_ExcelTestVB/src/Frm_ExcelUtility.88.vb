@@ -102,20 +102,6 @@ Partial Public Class Frm_ExcelUtility
                         SD10 = "" & AddDelimiter()
                     End If
 
-                    DOJ = ""
-                    ' Both dates are parsed with CDate for added rows only, before the
-                    ' A/D split, so a blank or unparseable EmpFrom or EmpTo raises an exception
-                    ' on an added row. The outer Catch then aborts the whole return.
-                    ' Parsing follows the current culture; a 5 March 2021 date becomes "05032021".
-                    If SalaryInf(i).TypeOfChange = "A" Then
-                    DOJ = CDate(Trim(SalaryInf(i).EmpFrom)).ToString("ddMMyyyy").ToString
-                    SD11 = xplace(xplace(xplace(DOJ, "/", ""), "\", ""), "-", "") & AddDelimiter()
-
-                    DOJ = ""
-                    DOJ = CDate(Trim(SalaryInf(i).EmpTo)).ToString("ddMMyyyy")
-                    SD12 = xplace(xplace(xplace(DOJ, "/", ""), "\", ""), "-", "") & AddDelimiter()
-                    End If
-
                     '-----------------------------
 
                     If SalaryInf(i).TypeOfChange = "A" Then
