@@ -14,7 +14,7 @@ Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
     Dim iDeducteeInfo As Double
-    ' Duplicate declaration, left out of the build: the built copy is CoWaitForMultipleHandles in Frm_ExcelUtility.112.vb.
+    ' Duplicate declaration, left out of the build: the built copy is CoWaitForMultipleHandles in Frm_ExcelUtility.FieldsAndNativeMethods.vb.
 #If False Then
     Public Declare Function CoWaitForMultipleHandles Lib "ole32.dll" (ByVal dwFlags As Integer, ByVal dwTimeout As Integer, ByVal cHandles As Integer, ByVal pHandles() As IntPtr, ByRef lpdwindex As Integer) As Integer
 #End If

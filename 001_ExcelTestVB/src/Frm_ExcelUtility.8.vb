@@ -16,7 +16,7 @@ Imports ExcelVBFormat
 Partial Public Class Frm_ExcelUtility
     Inherits System.Windows.Forms.Form
 
-    ' Duplicate field, left out of the build: the built declaration is NewSectionColno in Frm_ExcelUtility.2.2.vb.
+    ' Duplicate field, left out of the build: the built declaration is NewSectionColno in Frm_ExcelUtility.NewAndVariables.vb.
 #If False Then
     ''' <summary>
     ''' Rewrites one row of a non-resident payment return sheet so that an old tax section becomes

@@ -59,7 +59,7 @@ Partial Public Class Frm_ExcelUtility
     Friend WithEvents Timer2 As System.Windows.Forms.Timer
     Friend WithEvents txtPAN As System.Windows.Forms.TextBox
 
-    ' Duplicate field, left out of the build: the built declaration is ExcelVersion in Frm_ExcelUtility.2.2.vb.
+    ' Duplicate field, left out of the build: the built declaration is ExcelVersion in Frm_ExcelUtility.NewAndVariables.vb.
 #If False Then
     ''' <summary>
     ''' Set from GetExcelVersion each time Timer1 loads the workbook.
@@ -68,7 +68,7 @@ Partial Public Class Frm_ExcelUtility
 #End If
     Dim ImportSuccess As Boolean
 
-    ' Duplicate field, left out of the build: the built declaration is blExcel_Load in Frm_ExcelUtility.2.2.vb.
+    ' Duplicate field, left out of the build: the built declaration is blExcel_Load in Frm_ExcelUtility.NewAndVariables.vb.
 #If False Then
     ''' <summary>
     ''' Timer1_Tick runs Excel_Load only while this is still False after the optional text import.

@@ -422,7 +422,7 @@ Partial Public Class Frm_ExcelUtility
         CreateLog("Step -1 -End", "DownloadUpdatedXML", "Revise26QNew")
     End Sub
 
-#If False Then ' The Excel stand-in has no DataTable type (see Frm_ExcelUtility.112.vb).
+#If False Then ' The Excel stand-in has no DataTable type (see Frm_ExcelUtility.FieldsAndNativeMethods.vb).
     Private Sub FillReoDeductor(DT As Microsoft.Office.Interop.Excel.DataTable)
 
     End Sub
