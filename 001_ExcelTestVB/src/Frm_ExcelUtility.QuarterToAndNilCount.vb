@@ -21,7 +21,7 @@ Partial Public Class Frm_ExcelUtility
     Dim DD1, DD2, DD3, DD4, DD5, DD6, DD7, DD8, DD9, DD10, DD11, DD12, DD13, DD14, DD15, DD16, DD17, DD18, DD19, DD20, DD21, DD22, DD23, DD24, DD25, DD26, DD27, DD28, DD29, DD30, DD31, DD32, DD33, DD34, DD35, DD36, DD37, DD38, DD39, DD40, DD41, DD42 As String
     Dim DD44 As String
 
-    ' Duplicate method, left out of the build: the built copy is setTotalChallan in Frm_ExcelUtility.83.vb.
+    ' Duplicate method, left out of the build: the built copy is setTotalChallan in Frm_ExcelUtility.TotalChallan.vb.
 #If False Then
     ''' <summary>
     ''' Writes one CD line per challan, each followed by its nil-challan lines. strSection must have
