@@ -32,8 +32,9 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Reads the consolidated statement SaveConsilidat into the records the Fill pieces write:
     ''' FHH, Deductordetails, challandetails, partyArray and salaryarray (1-based). Field n of a
-    ''' record is f(n), numbered as the text-file writers number them (FH, BH 95.vb, CD 117.vb,
-    ''' DD 101/103/105/107.vb, SD 87.vb, S16 92.vb, C6A 90.vb). False, after the message, when the
+    ''' record is f(n), numbered as the text-file writers number them (FH, BH BatchHeader, CD
+    ''' ChallanDetailC2, DD DeducteeDetail24Q/26Q/27Q/27EQ, SD SalaryDetailForC4NewDT, S16
+    ''' Form16Details, C6A DeductionDetailsNewDT). False, after the message, when the
     ''' file is not a consolidated statement of FormName.
     ''' </summary>
     Private Function ReadConsolidatedFile() As Boolean
@@ -319,7 +320,7 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' The section the 26Q/27Q sheets hold for a section code of the statement, the reverse of
-    ''' getSection and getSectionCode27 (114.vb). Other forms keep the code.
+    ''' getSection and getSectionCode27 (SectionCodes.vb). Other forms keep the code.
     ''' </summary>
     Private Function SectionOfCode(ByVal code As String) As String
         If FormName <> "26Q" And FormName <> "27Q" Then Return code
@@ -342,7 +343,7 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Deductor for the 24Q layout: the cells getDeductorData27Q reads, except the year (B31), the
-    ''' quarter end (B30) and the file-header values under their labels in column E (14.2.vb).
+    ''' quarter end (B30) and the file-header values under their labels in column E (FillDeductorDetailSheet.vb).
     ''' </summary>
     Private Sub getDeductorData24Q()
         getDeductorData27Q()
@@ -361,7 +362,7 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Deductor for 26Q, 27Q and 27EQ: the layout getDeductorData27Q reads, with the expected
-    ''' challan number in F9 (14.2.vb).
+    ''' challan number in F9 (FillDeductorDetailSheet.vb).
     ''' </summary>
     Private Sub getDeductorData2627Q()
         getDeductorData27Q()

@@ -47,7 +47,7 @@ Public Class ImportTests
             Assert.Equal(900000.0, Val(T(s, 3, 7)))
             Assert.Equal(75000.0, Val(T(s, 3, 20)))
             Assert.Equal(30000.0, Val(T(s, 3, 35)))
-            ' Record number where 49.vb reads it, the type-of-change column left free.
+            ' Record number where FillSalaryNewfromfy2018_DT reads it, the type-of-change column left free.
             Assert.Equal("2", T(s, 3, 96))
             Assert.Equal("", T(s, 3, 94))
             Assert.Equal(2, h.Form.cboChallanNo.Items.Count)
