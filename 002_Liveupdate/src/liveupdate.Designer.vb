@@ -193,7 +193,7 @@ Public Class utilcls
         End If
 
         Try
-            Return Not New Web.Ziper.Zip.WebZipFile(PhysicalPath).TestArchive(True)
+            Return Not New ICSharpCode.SharpZipLib.Zip.ZipFile(PhysicalPath).TestArchive(True)
         Catch ex As Exception
             ' Any failure to open or test the archive, a missing file included, counts as damaged,
             ' so callers get True instead of an exception.

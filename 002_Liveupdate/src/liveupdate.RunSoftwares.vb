@@ -1,6 +1,6 @@
 Imports System.IO
 Imports ionic.zip
-Imports Web.Ziper
+Imports ICSharpCode.SharpZipLib
 Imports System.Net
 Imports System.ServiceProcess
 Partial Public Class liveupdate

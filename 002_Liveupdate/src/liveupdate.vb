@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Environment
 Imports Ionic.Zip
-Imports Web.Ziper
+Imports ICSharpCode.SharpZipLib
 Imports System.Net
 Imports System.ServiceProcess
 Imports WebtelDownload
