@@ -228,7 +228,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' The state value goes through GetState and then AddZero with width 2. This field is
             ' written for every type, including those that leave the address empty.
-            sb.Append(ReplaceSplChr(AddZero(GetState(Trim(Trim(sheetDeductor.Cells(9, 1).Value.ToString()))), 2)) & UtilityFunction.AddDelimiter())
+            sb.Append(ReplaceSplChr(AddZero(GetState(Trim(sheetDeductor.Cells(9, 1).Value.ToString())), 2)) & UtilityFunction.AddDelimiter())
 
             If strType = "C5" Or strType = "C9" Or strType = "C4" Or strType = "C6" Then
                 sb.Append(UtilityFunction.AddDelimiter() & "")
@@ -452,7 +452,7 @@ Partial Public Class Frm_ExcelUtility
             ElseIf Deductor.Modify = "Modify without TAN" Then
                 ' The state code is repeated here only for deductor types S, E, H and N.
                 If Deductor.DeductorType = "S" Or Deductor.DeductorType = "E" Or Deductor.DeductorType = "H" Or Deductor.DeductorType = "N" Then
-                    sb.Append(AddZero(GetState(Trim(Trim(sheetDeductor.Cells(9, 1).Value.ToString()))), 2) & UtilityFunction.AddDelimiter())
+                    sb.Append(AddZero(GetState(Trim(sheetDeductor.Cells(9, 1).Value.ToString())), 2) & UtilityFunction.AddDelimiter())
                 Else
                     sb.Append(UtilityFunction.AddDelimiter() & "")
                 End If

@@ -186,7 +186,7 @@ Partial Public Class Frm_ExcelUtility
             builder.Append(AddDelimiter() & "")
         End If
 
-        builder.Append(AddZero(GetState(Trim(Trim(sheetDeductor.Cells(9, 1).Value.ToString))), 2) & AddDelimiter)
+        builder.Append(AddZero(GetState(Trim(sheetDeductor.Cells(9, 1).Value.ToString)), 2) & AddDelimiter)
 
         If strType = "C5" Or strType = "C9" Or strType = "C4" Then
             builder.Append(AddDelimiter() & "")
@@ -371,7 +371,7 @@ Partial Public Class Frm_ExcelUtility
             builder.Append(AddDelimiter() & "")
         ElseIf Deductor.Modify = "Modify without TAN" Then
             If Deductor.DeductorType = "S" Or Deductor.DeductorType = "E" Or Deductor.DeductorType = "H" Or Deductor.DeductorType = "N" Then
-                builder.Append((AddZero(GetState(Trim(Trim(sheetDeductor.Cells(9, 1).Value.ToString))), 2)) & AddDelimiter)
+                builder.Append((AddZero(GetState(Trim(sheetDeductor.Cells(9, 1).Value.ToString)), 2)) & AddDelimiter)
             Else
                 builder.Append(AddDelimiter() & "")
             End If

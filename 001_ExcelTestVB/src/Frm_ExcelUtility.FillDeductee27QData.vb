@@ -170,16 +170,16 @@ Partial Public Class Frm_ExcelUtility
                     DD_row("paidByCashCheque") = sheet.Cells(i, 7 + NewSectionColno).DisplayText.Trim()
                     DD_row("RateAtWhichTaxDeducted") = Val(sheet.Cells(i, 8 + NewSectionColno).DisplayText)
                     DD_row("GrossingUpIndicator") = sheet.Cells(i, 9 + NewSectionColno).DisplayText.ToString()
-                    DD_row("TDS") = CDbl(Val(sheet.Cells(i, 10 + NewSectionColno).DisplayText))
-                    DD_row("Surcharge") = CDbl(Val(sheet.Cells(i, 11 + NewSectionColno).DisplayText))
-                    DD_row("EducationCess") = CDbl(Val(sheet.Cells(i, 12 + NewSectionColno).DisplayText))
+                    DD_row("TDS") = Val(sheet.Cells(i, 10 + NewSectionColno).DisplayText)
+                    DD_row("Surcharge") = Val(sheet.Cells(i, 11 + NewSectionColno).DisplayText)
+                    DD_row("EducationCess") = Val(sheet.Cells(i, 12 + NewSectionColno).DisplayText)
                     DD_row("TotalAmountOfTaxDeducted") = Val(sheet.Cells(i, 13 + NewSectionColno).DisplayText)
                     DD_row("DateOnWhicheTaxDeducted") = sheet.Cells(i, 14 + NewSectionColno).DisplayText
                     DD_row("TotalTaxDeposited") = Val(sheet.Cells(i, 15 + NewSectionColno).DisplayText)
 
                     DD_row("BankBranchCode") = sheet.Cells(i, 16 + NewSectionColno).DisplayText
                     DD_row("ChallanNoGivenByBank") = sheet.Cells(i, 17 + NewSectionColno).DisplayText
-                    DD_row("ChallanSerialNo") = CDbl(Val(sheet.Cells(i, 18 + NewSectionColno).DisplayText))
+                    DD_row("ChallanSerialNo") = Val(sheet.Cells(i, 18 + NewSectionColno).DisplayText)
 
                     ' The challan serial is looked up from the bank challan number only when the
                     ' amount and the serial are both 0 and the challan cell is not blank.

@@ -105,7 +105,7 @@ Partial Public Class Frm_ExcelUtility
                             ' section 10 exemption + standard deduction + 16ii + 16iii). For
                             ' example, 500000 + 100000 - (20000 + 50000 + 0 + 2500) = 527500. The
                             ' result is not clamped, so it can go negative.
-                            .Cells.Item(iserialnumber, 23).SetValue(Val(Val(salaryarray(ipointer).TaxableAmtonwhichtaxdeduct) + Val(salaryarray(ipointer).ReportedTaxableAmtonwhichtaxdeduct) - (Val(salaryarray(ipointer).TotalExemption_us_10) + Val(salaryarray(ipointer).Deduction16ia_stddeduction) + Val(salaryarray(ipointer).Deduction16ii) + Val(salaryarray(ipointer).Deduction16iii))))
+                            .Cells.Item(iserialnumber, 23).SetValue(Val(salaryarray(ipointer).TaxableAmtonwhichtaxdeduct) + Val(salaryarray(ipointer).ReportedTaxableAmtonwhichtaxdeduct) - (Val(salaryarray(ipointer).TotalExemption_us_10) + Val(salaryarray(ipointer).Deduction16ia_stddeduction) + Val(salaryarray(ipointer).Deduction16ii) + Val(salaryarray(ipointer).Deduction16iii)))
 
                             .Cells.Item(iserialnumber, 24).SetValue(Val(salaryarray(ipointer).OtherIncome))
                             .Cells.Item(iserialnumber, 25).SetValue(Val(salaryarray(ipointer).Income_from_othersources))
@@ -287,7 +287,7 @@ Partial Public Class Frm_ExcelUtility
                             .Cells.Item(iserialnumber, 14).SetValue(Val(salaryarray(ipointer).GrossTotalIncome))
 
                             Dim dTempValine As Double
-                            dTempValine = Val(Val(.Cells(iserialnumber, 11).DisplayText & "")) + Val(salaryarray(ipointer).OtherIncome)
+                            dTempValine = Val(.Cells(iserialnumber, 11).DisplayText & "") + Val(salaryarray(ipointer).OtherIncome)
                             .Cells.Item(iserialnumber, 15).SetValue(dTempValine)
 
                             .Cells.Item(iserialnumber, 15).SetValue(Val(salaryarray(ipointer).Ded80CCE))

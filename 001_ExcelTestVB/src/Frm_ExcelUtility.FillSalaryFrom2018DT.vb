@@ -53,7 +53,7 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 ' A blank column 94 marks an unchanged employee, and no table row is made for it.
-                If SheetSalary.Cells(i, 94).DisplayText.ToString.ToUpper().Trim().Trim() = "" Then
+                If SheetSalary.Cells(i, 94).DisplayText.ToString.ToUpper().Trim() = "" Then
 
                 Else
 

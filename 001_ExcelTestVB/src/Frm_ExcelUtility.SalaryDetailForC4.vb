@@ -259,7 +259,7 @@ Partial Public Class Frm_ExcelUtility
                         If SalaryInf(iRowCount).TypeOfChange = "A" Then
                             ' Three amounts are summed before formatting. 500000 + 20000 + 0
                             ' becomes "520000.00".
-                            SD34 = FormatNumber(CStr(Val(Val(SalaryInf(iRowCount).TaxableAmtonwhichtaxdeduct) + Val(SalaryInf(iRowCount).Valueofperquisites_Us_172) + Val(SalaryInf(iRowCount).Profitsinlieuofsalary_US_173_asForm12BA))) & "", 2, TriState.True, TriState.False, TriState.False) & UtilityFunction.AddDelimiter
+                            SD34 = FormatNumber(CStr(Val(SalaryInf(iRowCount).TaxableAmtonwhichtaxdeduct) + Val(SalaryInf(iRowCount).Valueofperquisites_Us_172) + Val(SalaryInf(iRowCount).Profitsinlieuofsalary_US_173_asForm12BA)) & "", 2, TriState.True, TriState.False, TriState.False) & UtilityFunction.AddDelimiter
                             SD35 = FormatNumber(CStr(Val(SalaryInf(iRowCount).ReportedTaxableAmtonwhichtaxdeduct)) & "", 2, TriState.True, TriState.False, TriState.False) & UtilityFunction.AddDelimiter
                             SD36 = FormatNumber(CStr(Val(SalaryInf(iRowCount).TotalTaxDeducted)) & "", 2, TriState.True, TriState.False, TriState.False) & UtilityFunction.AddDelimiter
                             SD37 = FormatNumber(CStr(Val(SalaryInf(iRowCount).ReportedAmtofTDSbyPreviousEmployer)) & "", 2, TriState.True, TriState.False, TriState.False) & UtilityFunction.AddDelimiter

@@ -299,7 +299,7 @@ Partial Public Class Frm_ExcelUtility
                             ' SD34 adds three amounts before formatting, each read through Val, so
                             ' a blank part counts as 0. For example, 500000 + 20000 + blank gives
                             ' 520000.00.
-                            SD34 = FormatNumber(Val(Val("" & dtrow("TaxableAmtonwhichtaxdeduct")) + Val("" & dtrow("Valueofperquisites_Us_172")) + Val("" & dtrow("Profitsinlieuofsalary_US_173_asForm12BA"))), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+                            SD34 = FormatNumber(Val("" & dtrow("TaxableAmtonwhichtaxdeduct")) + Val("" & dtrow("Valueofperquisites_Us_172")) + Val("" & dtrow("Profitsinlieuofsalary_US_173_asForm12BA")), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                             'SD35	Reported tax
                             SD35 = FormatNumber(Val("" & dtrow("ReportedTaxableAmtonwhichtaxdeduct")), 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                             'SD36	Tax deducted

@@ -209,7 +209,7 @@ Partial Public Class Frm_ExcelUtility
                         SD30 = FormatNumber(Val(SalaryInf(i).Shortfall) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
                         ' The three deductions are summed without any cap here; 100000, 20000 and
                         ' 30000 give "150000.00".
-                        SD31 = FormatNumber(Val(Val(SalaryInf(i).Deductible80C) + Val(SalaryInf(i).Deductible80CCC) + Val(SalaryInf(i).Deductible80CCD_1)) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
+                        SD31 = FormatNumber(Val(SalaryInf(i).Deductible80C) + Val(SalaryInf(i).Deductible80CCC) + Val(SalaryInf(i).Deductible80CCD_1) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
 
                     ElseIf SalaryInf(i).TypeOfChange = "D" Then
                         SD22 = "" & AddDelimiter()
@@ -236,7 +236,7 @@ Partial Public Class Frm_ExcelUtility
                             ' This field is the sum of the three salary components; 500000 + 40000
                             ' + 10000 gives "550000.00". The same three values are written
                             ' separately further on.
-                            SD34 = FormatNumber(Val(Val(SalaryInf(i).GrossSalary_undersection_171) + Val(SalaryInf(i).Valueofperquisites_Us_172) + Val(SalaryInf(i).Profitsinlieuofsalary_US_173_asForm12BA)) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
+                            SD34 = FormatNumber(Val(SalaryInf(i).GrossSalary_undersection_171) + Val(SalaryInf(i).Valueofperquisites_Us_172) + Val(SalaryInf(i).Profitsinlieuofsalary_US_173_asForm12BA) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
                             SD35 = FormatNumber(Val(SalaryInf(i).ReportedTaxableAmount) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
                             SD36 = FormatNumber(Val(SalaryInf(i).TotalTaxDeducted) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()
                             SD37 = FormatNumber(Val(SalaryInf(i).ReportedAmountofTDS) & "", 2, TriState.True, TriState.False, TriState.False) + AddDelimiter()

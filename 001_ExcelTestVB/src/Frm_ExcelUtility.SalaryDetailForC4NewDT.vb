@@ -211,7 +211,7 @@ Partial Public Class Frm_ExcelUtility
                         SD30 = FormatNumber("" & Val(rsSalary("Shortfall")) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                         ' Sum of the three deductible amounts, e.g. 100000 + 20000 + 30000 gives
                         ' "150000.00".
-                        SD31 = FormatNumber("" & Val(Val(rsSalary("Deductible80C")) + Val(rsSalary("Deductible80CCC")) + Val(rsSalary("Deductible80CCD_1"))) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+                        SD31 = FormatNumber("" & Val(rsSalary("Deductible80C")) + Val(rsSalary("Deductible80CCC")) + Val(rsSalary("Deductible80CCD_1")) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                     ElseIf rsSalary("TypeofChange").ToString.ToUpper = "D" Then
                         SD22 = "" & AddDelimiter()
                         SD23 = "" & AddDelimiter()
@@ -230,7 +230,7 @@ Partial Public Class Frm_ExcelUtility
                         If rsSalary("TypeofChange").ToString.ToUpper = "A" Then
                             ' Sum of the three salary components, e.g. 600000 + 40000 + 0 gives
                             ' "640000.00".
-                            SD34 = FormatNumber("" & Val(Val(rsSalary("GrossSalary_undersection_171")) + Val(rsSalary("Valueofperquisites_Us_172")) + Val(rsSalary("Profitsinlieuofsalary_US_173_asForm12BA"))) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+                            SD34 = FormatNumber("" & Val(rsSalary("GrossSalary_undersection_171")) + Val(rsSalary("Valueofperquisites_Us_172")) + Val(rsSalary("Profitsinlieuofsalary_US_173_asForm12BA")) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                             SD35 = FormatNumber("" & Val(rsSalary("ReportedTaxableAmount")) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                             SD36 = FormatNumber("" & Val(rsSalary("TotalTaxDeducted")) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                             SD37 = FormatNumber("" & Val(rsSalary("ReportedAmountofTDS")) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()

@@ -105,11 +105,11 @@ Partial Public Class Frm_ExcelUtility
         If AccYear > 2012 Then
             ' Sum of the three deductible amounts; 100000 + 20000 + 10000 is written as
             ' "130000.00".
-            SD31 = FormatNumber(Val(Val(SalaryInf(iCount).Deductible80C) + Val(SalaryInf(iCount).Deductible80CCC) + Val(SalaryInf(iCount).Deductible80CCD_1)) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+            SD31 = FormatNumber(Val(SalaryInf(iCount).Deductible80C) + Val(SalaryInf(iCount).Deductible80CCC) + Val(SalaryInf(iCount).Deductible80CCD_1) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
             SD32 = AddDelimiter() & ""
             SD33 = AddDelimiter() & ""
             ' Sum of the three gross salary parts, each run through Val so blanks count as 0.
-            SD34 = FormatNumber(Val(Val(SalaryInf(iCount).GrossSalary_undersection_171) + Val(SalaryInf(iCount).Valueofperquisites_Us_172) + Val(SalaryInf(iCount).Profitsinlieuofsalary_US_173_asForm12BA)) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
+            SD34 = FormatNumber(Val(SalaryInf(iCount).GrossSalary_undersection_171) + Val(SalaryInf(iCount).Valueofperquisites_Us_172) + Val(SalaryInf(iCount).Profitsinlieuofsalary_US_173_asForm12BA) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
             SD35 = FormatNumber(Val(SalaryInf(iCount).ReportedTaxableAmount) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
             SD36 = FormatNumber(Val(SalaryInf(iCount).TotalTaxDeducted) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
             SD37 = FormatNumber(Val(SalaryInf(iCount).ReportedAmountofTDS) & "", 2, TriState.True, TriState.False, TriState.False) & AddDelimiter()
