@@ -14,7 +14,7 @@ Partial Public Class Frm_ExcelUtility
     ''' </summary>
     Private Function CreateChallanDetail_C2(AccYear As String) As String
 
-        Dim sbbbb As New StringBuilder
+        Dim sbChallan As New StringBuilder
         Dim fso As New Scripting.FileSystemObject
         Dim startLineCount = mdlData.iLineCount
 
@@ -169,7 +169,7 @@ Partial Public Class Frm_ExcelUtility
                             ' ends with a trailing delimiter.
                             m = xplaceHidetxt(m & CD.C24 & CD.C25 & CD.C26 & CD.C27 & CD.C28 & CD.C29 & UtilityFunction.AddDelimiter()) & Environment.NewLine
 
-                            sbbbb.Append(m)
+                            sbChallan.Append(m)
                         End If
                     End If
                 Next
@@ -445,7 +445,7 @@ Partial Public Class Frm_ExcelUtility
                             ' before the newline.
                             m = xplaceHidetxt(m & CD.C40) & Environment.NewLine
 
-                            sbbbb.Append(m)
+                            sbChallan.Append(m)
                         End If
                     End If
                 Next
@@ -454,9 +454,9 @@ Partial Public Class Frm_ExcelUtility
             ' Nothing from this call reaches the file until every row has been built. If an
             ' exception is thrown partway, no records from this call are written, and iLineCount
             ' is set back to its value from before this call.
-            sw_txt.Write(sbbbb)
-            sbbbb.Clear()
-            Return sbbbb.ToString
+            sw_txt.Write(sbChallan)
+            sbChallan.Clear()
+            Return sbChallan.ToString
         Catch ex As Exception
             ' The message box shows the error and the line counter reached when it occurred.
             MsgBox(ex.Message & " (" & iLineCount & ")")

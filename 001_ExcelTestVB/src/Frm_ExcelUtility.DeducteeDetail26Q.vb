@@ -7,7 +7,7 @@ Partial Public Class Frm_ExcelUtility
     ''' 2026 layout and the older one. Nil lines are appended after the last challan.
     ''' </summary>
     Private Function CreateDeducteeDetail26Q(ChallanNo As Double, RecordNumber As Double, AccYear As String, TotalNoChallan As Double) As String
-        Dim Strstr As New StringBuilder, str As String = Nothing
+        Dim sbDeductee As New StringBuilder, str As String = Nothing
         Dim fso As New Scripting.FileSystemObject
         sheet = workbook.Worksheets("Deductee Details") : sheet.GetDataRange()
         isChallanWithNil = False
@@ -455,7 +455,7 @@ Partial Public Class Frm_ExcelUtility
                         str = str & DD.D50 & AddDelimiter() : str = str & DD.D51 & AddDelimiter() : str = str & DD.D52 & AddDelimiter()
                         str = xplaceHidetxt(str & DD.D53 & AddDelimiter()) & Environment.NewLine
                     End If
-                    Strstr.Append(str)
+                    sbDeductee.Append(str)
 
 
 
@@ -465,8 +465,8 @@ Partial Public Class Frm_ExcelUtility
                     ' each row cnt is between 1 and 50000.
                     If cnt = 50000 Then
                         cnt = 0
-                        sw_txt.Write(Strstr)
-                        Strstr.Clear()
+                        sw_txt.Write(sbDeductee)
+                        sbDeductee.Clear()
                     End If
                     cnt = cnt + 1
 
@@ -481,23 +481,23 @@ Partial Public Class Frm_ExcelUtility
                 End If
                 If cnt <= 50000 Then
                     cnt = 0
-                    sw_txt.Write(Strstr)
-                    Strstr.Clear()
+                    sw_txt.Write(sbDeductee)
+                    sbDeductee.Clear()
                 End If
-                Strstr.Append(CreateNilDeducteeDetail26Q(ChallanNo, RecordNumber, AccYear, DeducteeCounter))
+                sbDeductee.Append(CreateNilDeducteeDetail26Q(ChallanNo, RecordNumber, AccYear, DeducteeCounter))
             End If
 
             If cnt <= 50000 Then
                 cnt = 0
-                If Strstr.Length > 0 Then
-                    sw_txt.Write(Strstr)
-                    Strstr.Clear()
+                If sbDeductee.Length > 0 Then
+                    sw_txt.Write(sbDeductee)
+                    sbDeductee.Clear()
                 End If
             End If
 
 
             ' By this point the buffer has gone to sw_txt, so the result is empty.
-            CreateDeducteeDetail26Q = Strstr.ToString
+            CreateDeducteeDetail26Q = sbDeductee.ToString
         Catch ex As Exception
             FinishWaiting()
             ' After an error the function returns Nothing. The message gives the running line

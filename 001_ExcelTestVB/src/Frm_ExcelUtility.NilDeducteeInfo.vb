@@ -121,16 +121,16 @@ Partial Public Class Frm_ExcelUtility
 
                         ' The date is rewritten as eight digits. For example, 5 March 2013 becomes
                         ' "05032013".
-                        Dim Str888 As String = CDate(MdlMain.sheet.Cells.Item(r, 6).DisplayText).ToString("ddMMyyyy")
-                        aNilChallan(iNilChallan).DD23 = xplace(xplace(xplace(Str888, "/", ""), "\", ""), "-", "") & AddDelimiter()
+                        Dim DD23Date As String = CDate(MdlMain.sheet.Cells.Item(r, 6).DisplayText).ToString("ddMMyyyy")
+                        aNilChallan(iNilChallan).DD23 = xplace(xplace(xplace(DD23Date, "/", ""), "\", ""), "-", "") & AddDelimiter()
 
 
                         ' A blank column 14 gives an empty field here instead of a date.
                         If MdlMain.sheet.Cells.Item(r, 14).DisplayText.ToString = "" Then
                             aNilChallan(iNilChallan).DD24 = "" & AddDelimiter()
                         Else
-                            Dim Str999 As String = CDate(MdlMain.sheet.Cells.Item(r, 14).DisplayText).ToString("ddMMyyyy")
-                            aNilChallan(iNilChallan).DD24 = xplace(xplace(xplace(Str999, "/", ""), "\", ""), "-", "") & AddDelimiter()
+                            Dim DD24Date As String = CDate(MdlMain.sheet.Cells.Item(r, 14).DisplayText).ToString("ddMMyyyy")
+                            aNilChallan(iNilChallan).DD24 = xplace(xplace(xplace(DD24Date, "/", ""), "\", ""), "-", "") & AddDelimiter()
                         End If
 
 
@@ -257,13 +257,13 @@ Partial Public Class Frm_ExcelUtility
                         DD21 = "" & AddDelimiter()
                         DD22 = FormatNumber(Trim(MdlMain.sheet.Cells.Item(r, 5).DisplayText), 2, True, False, False) & AddDelimiter()
 
-                        Dim str888 = CDate(MdlMain.sheet.Cells.Item(r, 6).DisplayText).ToString("ddMMyyyy")
-                        DD23 = xplace(xplace(xplace(str888, "/", ""), "\", ""), "-", "") & AddDelimiter()
+                        Dim DD23Date = CDate(MdlMain.sheet.Cells.Item(r, 6).DisplayText).ToString("ddMMyyyy")
+                        DD23 = xplace(xplace(xplace(DD23Date, "/", ""), "\", ""), "-", "") & AddDelimiter()
                         ' Column 14 must hold a date in this branch. Unlike the nil branch, a
                         ' blank cell is not checked, so CDate raises and the Catch ends the whole
                         ' call.
-                        Dim str999 As String = CDate(MdlMain.sheet.Cells.Item(r, 14).DisplayText).ToString("ddMMyyyy")
-                        DD24 = xplace(xplace(xplace(str999, "/", ""), "\", ""), "-", "") & AddDelimiter()
+                        Dim DD24Date As String = CDate(MdlMain.sheet.Cells.Item(r, 14).DisplayText).ToString("ddMMyyyy")
+                        DD24 = xplace(xplace(xplace(DD24Date, "/", ""), "\", ""), "-", "") & AddDelimiter()
 
                         DD25 = "" & AddDelimiter()
                         DD26 = FormatNumber(Trim(MdlMain.sheet.Cells.Item(r, 8).DisplayText), 4, True, False, False) & AddDelimiter()

@@ -23,13 +23,11 @@ Partial Public Class Frm_ExcelUtility
             Dim arr
             Dim SplitAddress As String
             Dim sb As New System.Text.StringBuilder
-            Dim fs094 As Scripting.FileSystemObject
             i = 1
             ' iLineCount is shared outside this function; record numbers carry on from LineCount +
             ' 1 and only advance when a challan line is written.
             iLineCount = LineCount + 1
 
-            fs094 = New Scripting.FileSystemObject
             ' Rows 0 and 1 are headings; data starts at row 2.
             For r = 2 To sheet.GetDataRange().BottomRowIndex
                 ' isNilChallan persists across calls, so nil rows are collected only by the first
