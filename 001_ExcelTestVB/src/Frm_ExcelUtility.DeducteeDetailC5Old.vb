@@ -15,7 +15,7 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Builds one deductee line for each DeducteeC5 entry whose challan serial equals ChallanNo. No
-    ''' match gives an empty string, and any exception gives Nothing, dropping lines already built.
+    ''' match gives an empty string, and any exception is passed on to the caller.
     ''' </summary>
     Private Function CreateDeducteeDetailC5_Old(ByVal ChallanNo As Double, ByVal RecordNumber As Double) As String
         Dim result As String = Nothing
@@ -126,6 +126,7 @@ Partial Public Class Frm_ExcelUtility
             Next
             result = builder.ToString()
         Catch ex As Exception
+            Throw
         End Try
         Return result
     End Function

@@ -12,11 +12,12 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Builds the DD lines for one challan from rows whose column 18 equals iChallanSeqNo and whose
-    ''' amount in column 8 is above zero. BH3, CD4, bAbondon and isNilChallan are parameters that
-    ''' hide the form fields of the same names, so changes to them stay inside this call. On an
+    ''' amount in column 8 is above zero. BH3, CD4 and isNilChallan are parameters that hide the
+    ''' form fields of the same names, so changes to them stay inside this call; bAbondon is handed
+    ''' back to the caller. On an
     ''' exception the messages are shown and the function returns Nothing.
     ''' </summary>
-    Private Function setDeducteeInfo(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional ByVal CD4 As String = "", Optional ByVal bAbondon As Boolean = False, Optional ByVal isNilChallan As Boolean = False) As String
+    Private Function setDeducteeInfo(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional ByVal CD4 As String = "", Optional ByRef bAbondon As Boolean = False, Optional ByVal isNilChallan As Boolean = False) As String
         Dim i As Integer
         Dim bNilChallanFound As Boolean = False
         Try

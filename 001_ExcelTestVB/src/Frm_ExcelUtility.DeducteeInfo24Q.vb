@@ -15,7 +15,7 @@ Partial Public Class Frm_ExcelUtility
     ''' changes iLineCount, iNilChallan, isChallanWithNil, the DD fields, dlDeducteeNo,
     ''' dlDeducteeCount and boolCreated.
     ''' </summary>
-    Private Function setDeducteeInfo24Q(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional ByVal CD4 As String = "", Optional ByVal bAbondon As Boolean = False, Optional ByVal isNilChallan As Boolean = False, Optional ByVal DateofDeposit As String = "") As String
+    Private Function setDeducteeInfo24Q(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional ByVal CD4 As String = "", Optional ByRef bAbondon As Boolean = False, Optional ByVal isNilChallan As Boolean = False, Optional ByVal DateofDeposit As String = "") As String
         Try
 
             Dim ch As Integer

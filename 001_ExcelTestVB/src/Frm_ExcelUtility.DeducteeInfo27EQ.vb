@@ -10,7 +10,7 @@ Partial Public Class Frm_ExcelUtility
     ''' tax in column 9 is zero or below go into aNilChallan instead, whatever their voucher number.
     ''' Any error ends the call with a message, and the function then returns Nothing.
     ''' </summary>
-    Private Function setDeducteeInfo27EQ(iChallanSeqNo As Integer, BH3 As String, LineCount As Integer, Optional CD4 As String = "", Optional bAbondon As Boolean = False, Optional isNilChallan As Boolean = False) As String
+    Private Function setDeducteeInfo27EQ(iChallanSeqNo As Integer, BH3 As String, LineCount As Integer, Optional CD4 As String = "", Optional ByRef bAbondon As Boolean = False, Optional isNilChallan As Boolean = False) As String
         Dim f1 As Boolean
         Try
             Dim fs As Scripting.FileSystemObject
@@ -147,8 +147,8 @@ Partial Public Class Frm_ExcelUtility
                     End If
                 End If
 
-                ' bAbondon is passed by value, so the flag only affects this call and the nil call
-                ' below. Once set, it stays set for the rest of the loop.
+                ' bAbondon is handed back to the caller and to the nil call below. Once set, it
+                ' stays set for the rest of the loop.
                 If Val(sheet.Cells.Item(xrow, 18).DisplayText) = 0 And Val(sheet.Cells.Item(xrow, 8).DisplayText) > 0 Then
                     bAbondon = 1
                 End If

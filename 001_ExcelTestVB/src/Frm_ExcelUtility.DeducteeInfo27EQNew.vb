@@ -71,13 +71,13 @@ Partial Public Class Frm_ExcelUtility
                     strOutput = DBNullToStr(sheet.Cells(r, 2).DisplayText)
 
                     aNilChallan(iNilChallan).DD13 = Replace(Replace(Replace(Trim(sheet.Cells(r, 4).DisplayText), vbTab, ""), vbLf, ""), vbCr, "") & AddDelimiter()
-                    aNilChallan(iNilChallan).DD14 = String.Format("{0:00#}", sheet.Cells(r, 11).DisplayText) & AddDelimiter()
-                    aNilChallan(iNilChallan).DD15 = String.Format("{0:00#}", sheet.Cells(r, 12).DisplayText) & AddDelimiter()
-                    aNilChallan(iNilChallan).DD16 = String.Format("{0:00#}", sheet.Cells(r, 13).DisplayText) & AddDelimiter()
-                    aNilChallan(iNilChallan).DD17 = String.Format("{0:00#}", sheet.Cells(r, 14).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD14 = FormatNilAmount(sheet.Cells(r, 11).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD15 = FormatNilAmount(sheet.Cells(r, 12).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD16 = FormatNilAmount(sheet.Cells(r, 13).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD17 = FormatNilAmount(sheet.Cells(r, 14).DisplayText) & AddDelimiter()
 
                     aNilChallan(iNilChallan).DD18 = AddDelimiter() & ""
-                    aNilChallan(iNilChallan).DD19 = String.Format("{0:00#}", sheet.Cells(r, 16).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD19 = FormatNilAmount(sheet.Cells(r, 16).DisplayText) & AddDelimiter()
 
                     aNilChallan(iNilChallan).DD20 = AddDelimiter() & ""
 
@@ -85,8 +85,8 @@ Partial Public Class Frm_ExcelUtility
                     ' the date is column 7 here and column 6 below, and the amount is column 9
                     ' here and column 8 below. Keep both branches in step when the sheet layout
                     ' changes.
-                    aNilChallan(iNilChallan).DD21 = String.Format("{0:00#}", sheet.Cells(r, 5).DisplayText) & AddDelimiter()
-                    aNilChallan(iNilChallan).DD22 = String.Format("{0:00#}", sheet.Cells(r, 6).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD21 = FormatNilAmount(sheet.Cells(r, 5).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD22 = FormatNilAmount(sheet.Cells(r, 6).DisplayText) & AddDelimiter()
 
                     Dim dt As Date
                     ' CType parses the display text with the current culture and throws on blank
@@ -109,7 +109,7 @@ Partial Public Class Frm_ExcelUtility
 
                     aNilChallan(iNilChallan).DD25 = AddDelimiter() & ""
 
-                    aNilChallan(iNilChallan).DD26 = String.Format("{0:0000#}", sheet.Cells(r, 9).DisplayText) & AddDelimiter()
+                    aNilChallan(iNilChallan).DD26 = FormatNumber(Val(sheet.Cells(r, 9).DisplayText), 4, TriState.True, TriState.False, TriState.False) & AddDelimiter()
                     aNilChallan(iNilChallan).DD27 = AddDelimiter() & ""
 
                     ' The layout switches on AccYear in the same way as in the regular branch

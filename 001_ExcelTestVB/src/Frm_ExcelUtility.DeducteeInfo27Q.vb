@@ -17,7 +17,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Rows are read from index 2 onward and stop at the first row whose columns 0 and 4 are both
     ''' blank. On an exception the message is shown and the return value is not set.
     ''' </summary>
-    Private Function setDeducteeInfo27Q(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional CD4 As String = "", Optional ByVal bAbondon As Boolean = False, Optional ByVal isNilChallan As Boolean = False) As String
+    Private Function setDeducteeInfo27Q(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional CD4 As String = "", Optional ByRef bAbondon As Boolean = False, Optional ByVal isNilChallan As Boolean = False) As String
         Try
             ' DocNo is used only in the progress text. Carets are stripped before Val, so "^12^"
             ' gives 12.

@@ -70,19 +70,17 @@ Partial Public Class Frm_ExcelUtility
 
                     ''added on 16/09/2015
                     aNilChallan(iNilChallan).DD13 = Replace(Replace(Replace(Trim(sheet.Cells(r, 4).DisplayText), Chr(9), "", ), Chr(10), "", ), Chr(13), "", ) & UtilityFunction.AddDelimiter()
-                    ' The argument is a String, so the 00# pattern is not applied and the cell
-                    ' text is written unchanged. Matching rows use FormatNumber with two decimals
-                    ' instead.
-                    aNilChallan(iNilChallan).DD14 = String.Format("{0:00#}", sheet.Cells(r, 10).DisplayText) & UtilityFunction.AddDelimiter()
-                    aNilChallan(iNilChallan).DD15 = String.Format("{0:00#}", sheet.Cells(r, 11).DisplayText) & UtilityFunction.AddDelimiter()
-                    aNilChallan(iNilChallan).DD16 = String.Format("{0:00#}", sheet.Cells(r, 12).DisplayText) & UtilityFunction.AddDelimiter()
-                    aNilChallan(iNilChallan).DD17 = String.Format("{0:00#}", sheet.Cells(r, 13).DisplayText) & UtilityFunction.AddDelimiter()
+                    ' Amounts get two decimals, as on matching rows; a blank cell gives "0.00".
+                    aNilChallan(iNilChallan).DD14 = FormatNilAmount(sheet.Cells(r, 10).DisplayText) & UtilityFunction.AddDelimiter()
+                    aNilChallan(iNilChallan).DD15 = FormatNilAmount(sheet.Cells(r, 11).DisplayText) & UtilityFunction.AddDelimiter()
+                    aNilChallan(iNilChallan).DD16 = FormatNilAmount(sheet.Cells(r, 12).DisplayText) & UtilityFunction.AddDelimiter()
+                    aNilChallan(iNilChallan).DD17 = FormatNilAmount(sheet.Cells(r, 13).DisplayText) & UtilityFunction.AddDelimiter()
                     aNilChallan(iNilChallan).DD18 = UtilityFunction.AddDelimiter & ""
-                    aNilChallan(iNilChallan).DD19 = String.Format("{0:00#}", sheet.Cells(r, 15).DisplayText) & UtilityFunction.AddDelimiter()
+                    aNilChallan(iNilChallan).DD19 = FormatNilAmount(sheet.Cells(r, 15).DisplayText) & UtilityFunction.AddDelimiter()
                     ''added on 16/09/2015
                     aNilChallan(iNilChallan).DD20 = UtilityFunction.AddDelimiter & ""
                     aNilChallan(iNilChallan).DD21 = UtilityFunction.AddDelimiter & ""
-                    aNilChallan(iNilChallan).DD22 = String.Format("{0:00#}", sheet.Cells(r, 5).DisplayText) & UtilityFunction.AddDelimiter()
+                    aNilChallan(iNilChallan).DD22 = FormatNilAmount(sheet.Cells(r, 5).DisplayText) & UtilityFunction.AddDelimiter()
 
                     ' The implicit String to Date conversion follows the current culture. An empty
                     ' or unreadable cell throws into the Catch.
@@ -102,7 +100,7 @@ Partial Public Class Frm_ExcelUtility
 
                     aNilChallan(iNilChallan).DD25 = UtilityFunction.AddDelimiter & ""
 
-                    aNilChallan(iNilChallan).DD26 = String.Format("{0:0000#}", sheet.Cells(r, 8).DisplayText) & UtilityFunction.AddDelimiter()
+                    aNilChallan(iNilChallan).DD26 = FormatNumber(Val(sheet.Cells(r, 8).DisplayText), 4, TriState.True, TriState.False, TriState.False) & UtilityFunction.AddDelimiter()
                     aNilChallan(iNilChallan).DD27 = UtilityFunction.AddDelimiter & ""
                     ' Column 7 is written only for AccYear 2012 and earlier.
                     If AccYear > 2012 Then

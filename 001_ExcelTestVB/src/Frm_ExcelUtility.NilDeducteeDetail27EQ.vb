@@ -81,8 +81,8 @@ Partial Public Class Frm_ExcelUtility
                 Exit For
             End If
         Next
-        ' Any exception, such as an empty required date, ends the loop and is swallowed; the
-        ' function then returns Nothing, and batches already passed to sw_txt stay written.
+        ' Any exception, such as an empty required date, ends the loop and is shown to the user;
+        ' the function then returns Nothing, and batches already passed to sw_txt stay written.
         Try
             'Skip the record which have more than 0 TDS Value
             For Each Part1Row In NilChallanRows
@@ -723,7 +723,8 @@ Partial Public Class Frm_ExcelUtility
             ' empty and the lines reach the caller only through sw_txt.
             Return buildstring.ToString()
         Catch ex As Exception
-
+            FinishWaiting()
+            MsgBox("Error in Collectee Details - Line No:" & iLineCount & "  , Error Type : " & ex.Message, MsgBoxStyle.OkOnly)
         End Try
     End Function
 #End Region

@@ -788,11 +788,6 @@ Partial Public Class Frm_ExcelUtility
                         DD.D53 = ("")
                     End If
 
-                    DD.D39 = ("")
-                    DD.D40 = ("")
-                    DD.D41 = ("")
-                    DD.D42 = ("")
-
                     ' The cash-withdrawal amount goes in field 43 only for section "194N". A zero
                     ' or blank amount is written as "0.00".
                     If row("section") = "194N" Then

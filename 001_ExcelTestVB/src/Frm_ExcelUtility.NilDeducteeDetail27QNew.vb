@@ -824,10 +824,6 @@ Partial Public Class Frm_ExcelUtility
                     End If        'FOR F/Y 2015-16 
 
 
-                    DD.D39 = ""
-                    DD.D40 = ""
-                    DD.D41 = ""
-                    DD.D42 = ""
                     If row.Item("section") = "194N" Then
                         If Val("" & row.Item("AmountCash_Withdrawal")) > 0 Then
                             DD.D43 = FormatNumber(Val("" & row.Item("AmountCash_Withdrawal")), _

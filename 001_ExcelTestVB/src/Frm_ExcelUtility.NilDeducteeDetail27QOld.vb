@@ -411,12 +411,8 @@ Partial Public Class Frm_ExcelUtility
                     DD.D46 = ""
                     DD.D47 = ""
                 End If
-                ' These assignments run on every path, so they decide what D39 to D47 hold when
+                ' These assignments run on every path, so they decide what D43 to D47 hold when
                 ' written below. D43 ends up as the 194N cash amount, or else blank.
-                DD.D39 = ""
-                DD.D40 = ""
-                DD.D41 = ""
-                DD.D42 = ""
                 If DeducteeC3(IntC1).section = "194N" Then
                     If DeducteeC3(IntC1).AmountCash_Withdrawal <> "" Then
                         DD.D43 = FormatNumber(DeducteeC3(IntC1).AmountCash_Withdrawal, 2, TriState.True, TriState.False, TriState.False)

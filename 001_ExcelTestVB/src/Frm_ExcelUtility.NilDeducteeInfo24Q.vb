@@ -10,7 +10,7 @@ Partial Public Class Frm_ExcelUtility
     ''' returns.
     ''' </summary>
     Private Function setNILDeducteeInfo24Q(iChallanSeqNo As Integer, BH3 As String, LineCount As Integer, _
-                                   Optional CD4 As String = "", Optional bAbondon As Boolean = False, _
+                                   Optional CD4 As String = "", Optional ByRef bAbondon As Boolean = False, _
                                    Optional isNilChallan As Boolean = False) As String
         'IT JUST PRINT DETAIL OF EACH DEDUCTEE IN 24Q
         Try

@@ -15,7 +15,7 @@ Partial Public Class Frm_ExcelUtility
     ''' into the returned text, and rows with a nil amount in column 8 are stored in aNilChallan
     ''' rather than returned.
     ''' </summary>
-    Private Function setNILDeducteeInfo27EQ(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional ByVal CD4 As String = "", Optional bAbondon As Boolean = False, Optional NilChallan As Boolean = False) As String
+    Private Function setNILDeducteeInfo27EQ(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional ByVal CD4 As String = "", Optional ByRef bAbondon As Boolean = False, Optional NilChallan As Boolean = False) As String
         Dim bNilChallanExecuting As Boolean
         Try
             Dim i As Double

@@ -8,7 +8,7 @@ Partial Public Class Frm_ExcelUtility
     ''' returned string. Any exception shows a message box, and the function then returns Nothing.
     ''' </summary>
     Private Function setNILDeducteeInfo27Q(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional ByVal CD4 As String = "",
-                                           Optional ByVal bAbondon As Boolean = False, Optional ByVal NilChallan As Boolean = False) As String
+                                           Optional ByRef bAbondon As Boolean = False, Optional ByVal NilChallan As Boolean = False) As String
         Try
             Dim IsNil As Boolean
             Dim dNilDeducteecount As Double
@@ -177,7 +177,7 @@ Partial Public Class Frm_ExcelUtility
                     iNilChallan += 1
                 End If
 
-                ' bAbondon is passed ByVal, so this setting is lost when the call returns.
+                ' bAbondon is handed back to the caller.
                 If Val(sheet.Cells(r, 18).DisplayText & "") = 0 And Val(sheet.Cells(r, 8).DisplayText & "") > 0 Then
                     bAbondon = True
                 End If

@@ -213,6 +213,40 @@ Public Class GenerateTests
     End Sub
 
     <Fact>
+    Public Sub Added_27Q_Nil_Deduction_Row_Without_PAN_Keeps_Its_Email_Contact_Address_And_TIN()
+        Using h As New FormHarness("Sample27Q_Q2_2024-25.xlsm", "27Q")
+            Dim d = h.Sheet("Deductee Details")
+            SetRow(d, 6, Enumerable.Range(0, 56).Select(Function(c) d.Cells(5, c).Value).ToArray())
+            d.Cells(6, 2).SetValue("PANNOTAVBL") : d.Cells(6, 4).SetValue("WEST CORP") : d.Cells(6, 27).SetValue("Add")
+            For Each c In {10, 11, 12, 13, 15, 21, 24, 25} : d.Cells(6, c).SetValue(0) : Next
+            For Each c In {16, 17, 18, 23} : d.Cells(6, c).SetValue("") : Next
+            d.Cells(6, 28).SetValue("12 HIGH ST") : d.Cells(6, 34).SetValue("west@corp.com") : d.Cells(6, 35).SetValue("4420123456") : d.Cells(6, 36).SetValue("TIN778899")
+
+            Dim r = Generate(h, "FillDeductee27Q_Data", "CreateChallan26Q_Data")
+
+            Assert.Equal("FH BH:C3 CD DD", Kinds(r))
+            Assert.Equal({"PANNOTAVBL", "west@corp.com", "4420123456", "TIN778899"}, {r(3)(9), r(3)(38), r(3)(39), r(3)(41)})
+            Assert.StartsWith("12 HIGH ST", r(3)(40))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Added_27EQ_Nil_Collection_Row_Without_Payment_Date_Is_Reported()
+        Using h As New FormHarness("Sample27EQ_Q2_2024-25.xlsm", "27EQ")
+            Dim d = h.Sheet("Collectee Details")
+            SetRow(d, 6, Enumerable.Range(0, 56).Select(Function(c) d.Cells(5, c).Value).ToArray())
+            d.Cells(6, 2).SetValue("AAFCK3333P") : d.Cells(6, 4).SetValue("KAPOOR SCRAP") : d.Cells(6, 28).SetValue("Add")
+            For Each c In {11, 12, 13, 14, 16, 22, 25, 26} : d.Cells(6, c).SetValue(0) : Next
+            For Each c In {7, 17, 18, 19, 24} : d.Cells(6, c).SetValue("") : Next
+
+            Dim r = Generate(h, "FillDeductee27EQ_Data", "CreateChallan26Q_Data")
+
+            Assert.Equal("FH BH:C3 CD", Kinds(r))
+            Assert.Contains(h.Messages, Function(m) m.StartsWith("Error in Collectee Details"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Added_24Q_Nil_Deduction_Row_Without_Challan_Keeps_Its_Line_And_Certificate()
         Using h As New FormHarness("Sample24Q_Q4_2024-25.xlsm", "24Q")
             Dim d = h.Sheet("Deductee Details")
