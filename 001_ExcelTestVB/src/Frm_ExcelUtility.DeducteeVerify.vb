@@ -1633,10 +1633,6 @@ Partial Public Class Frm_ExcelUtility
             If CheckStatus = False Then
                 Try
                     tmpworkbook.EndUpdate()
-                    Dim excelProcesses() As Process = Process.GetProcessesByName("EXCEL")
-                    For Each p As Process In excelProcesses
-                        p.Kill()
-                    Next
                 Catch ex As Exception
 
                 End Try

@@ -85,7 +85,7 @@ Partial Public Class Frm_ExcelUtility
                     SalaryInf(SalaryRows).TotalAmtofTDSbyCurrentEmployer = SheetSalary.Cells(i, 27).DisplayText.ToString()
                     SalaryInf(SalaryRows).Shortfall = SheetSalary.Cells(i, 28).DisplayText.ToString()
                     SalaryInf(SalaryRows).Whethertaxdeducted_at_higher_rate = SheetSalary.Cells(i, 29).DisplayText.ToString()
-                    SalaryInf(SalaryRows).PreviousGrossTotal = SheetSalary.Cells(i, 28).DisplayText.ToString()
+                    SalaryInf(SalaryRows).PreviousGrossTotal = SheetSalary.Cells(i, 30).DisplayText.ToString()
                     SalaryInf(SalaryRows).Whether_RentPayment_Exceeds_1Lakh = SheetSalary.Cells(i, 31).DisplayText.ToString()
                     ' Val turns blank or non-numeric text into 0, which takes the Else branch and
                     ' blanks all landlord fields.

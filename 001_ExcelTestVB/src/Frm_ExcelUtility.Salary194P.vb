@@ -105,9 +105,10 @@ Partial Public Class Frm_ExcelUtility
                 dRow("Deduction80CCD_IB") = Val(SheetSalary194P.Cells.Item(currRow, 23).DisplayText.ToString)
                 dRow("Qual80CCD_IB") = Val(SheetSalary194P.Cells.Item(currRow, 24).DisplayText.ToString)
                 dRow("Deductible80CCD_IB") = Val(SheetSalary194P.Cells.Item(currRow, 25).DisplayText.ToString)
-                dRow("Deduction80CCD_2") = Val(SheetSalary194P.Cells.Item(currRow, 23).DisplayText.ToString)
-                dRow("Qual80CCD_2") = Val(SheetSalary194P.Cells.Item(currRow, 24).DisplayText.ToString)
-                dRow("Deductible80CCD_2") = Val(SheetSalary194P.Cells.Item(currRow, 25).DisplayText.ToString)
+                ' The sheet has no 80CCD(2) columns (80D follows 80CCD(1B)), so these stay 0.
+                dRow("Deduction80CCD_2") = 0
+                dRow("Qual80CCD_2") = 0
+                dRow("Deductible80CCD_2") = 0
                 dRow("Deduction80D") = Val(SheetSalary194P.Cells.Item(currRow, 26).DisplayText.ToString)
                 dRow("Qual80D") = Val(SheetSalary194P.Cells.Item(currRow, 27).DisplayText.ToString)
                 dRow("Deductible80D") = Val(SheetSalary194P.Cells.Item(currRow, 28).DisplayText.ToString)

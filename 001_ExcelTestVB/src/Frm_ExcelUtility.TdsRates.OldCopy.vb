@@ -179,9 +179,8 @@ Partial Public Class Frm_ExcelUtility
                 Pr = False
             End If
         ElseIf section = "194H" Then
-            ' When Val(AccYear) is exactly 2024 neither branch applies, so any 194H rate passes;
-            ' an empty or non-numeric AccYear reads as 0 and gets the 5 minimum.
-            If Val(AccYear) > 2024 And Val(rate) < 2 Then    ' w.e.f 29.06.2024
+            ' An empty or non-numeric AccYear reads as 0 and gets the 5 minimum.
+            If Val(AccYear) >= 2024 And Val(rate) < 2 Then    ' w.e.f 29.06.2024
                 Pr = False
             ElseIf Val(AccYear) < 2024 And Val(rate) < 5 Then   '  w.e.f 14.05.2020
                 Pr = False

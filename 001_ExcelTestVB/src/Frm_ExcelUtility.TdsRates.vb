@@ -224,9 +224,8 @@ Partial Public Class Frm_ExcelUtility
             If Val(rate) < 5.0 Then res = False
 
         ElseIf section = "194H" Then
-            ' An AccYear after 2024 needs at least 2 and one before 2024 at least 5; a year of
-            ' exactly 2024 meets neither test, so any rate is accepted.
-            If Val(AccYear) > 2024 And Val(rate) < 2.0 Then
+            ' An AccYear from 2024 on needs at least 2 and one before 2024 at least 5.
+            If Val(AccYear) >= 2024 And Val(rate) < 2.0 Then
                 res = False
             ElseIf Val(AccYear) < 2024 And Val(rate) < 5.0 Then
                 res = False

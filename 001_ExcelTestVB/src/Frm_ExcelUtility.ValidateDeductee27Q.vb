@@ -519,8 +519,6 @@ Partial Public Class Frm_ExcelUtility
 
                                 If Val(AccYear) < 2026 Then
                                     sheet.Cells(iRow, iColumn).SetValue(UtilityFunction.DBNullTodecimal(sheet.Cells(iRow, 10 + NewSectionColno).DisplayText) + UtilityFunction.DBNullTodecimal(sheet.Cells(iRow, 11 + NewSectionColno).DisplayText) + UtilityFunction.DBNullTodecimal(sheet.Cells(iRow, 12 + NewSectionColno).DisplayText))
-
-                                    dlTotalAmountofPayment = dlTotalAmountofPayment + Val(sheet.Cells(iRow, iColumn).DisplayText.ToString)
                                 End If
                                 dlTotalAmountofPayment = dlTotalAmountofPayment + Val(sheet.Cells(iRow, iColumn).DisplayText.ToString)
 

@@ -23,7 +23,7 @@ Partial Public Class Frm_ExcelUtility
 
             ' Each row is reset to white before its check, so a cell corrected since the last run
             ' loses its red mark. Rows with no Case only get this reset.
-            For _i = 0 To 50
+            For _i = 0 To 52
                 sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.White
                 Select Case _i
                     Case 0
@@ -325,11 +325,11 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Cells.Item(_i, _j).Value = Val(dlTotalNoDeductee) + 1
 
                     Case 52 'AIN
-                        If GetCompTypeCode(Trim(sheetDeductor.Cells.Item(16, _j).DisplayText.ToString)) = "A" Or GetCompTypeCode(Trim(sheetDeductor.Cells.Item(16, _j).DisplayText.ToString)) = "S" Then
+                        If GetCompTypeCode(Trim(sheetDeductor.Cells.Item(15, _j).DisplayText.ToString)) = "A" Or GetCompTypeCode(Trim(sheetDeductor.Cells.Item(15, _j).DisplayText.ToString)) = "S" Then
                             If CheckBookEntryForAIN(13) Then
                                 If Trim(sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString) = "" Then
                                     sheetDeductor.Cells.Item(_i, _j).FillColor = System.Drawing.Color.Red
-                                    AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid AIN Number.", sheetDeductor.Cells.Item(12, _j).GetReferenceA1.ToString, "0")
+                                    AddErrorInList("Collector Details", _i + 1, sheetDeductor.Cells.Item(_i, _j).DisplayText.ToString, "Invalid AIN Number.", sheetDeductor.Cells.Item(_i, _j).GetReferenceA1.ToString, "0")
                                 End If
                             End If
                         End If

@@ -50,10 +50,10 @@ Partial Public Class Frm_ExcelUtility
 
             ' The first four characters of the deductor sheet cell at row 30, column 1 serve
             ' as the accounting year for the 2020 comparisons. Text shorter than four
-            ' characters makes Substring throw, which ends the check in the Catch block before
-            ' any row is read.
-            AccYear = sheetDeductor.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
+            ' characters makes Substring throw, which ends the check in the Catch block, listed
+            ' as an error, before any row is read.
             SheetSalary194P = workbook.Worksheets("Section 194P Details")
+            AccYear = sheetDeductor.Cells(30, 1).DisplayText.ToString.Substring(0, 4)
             Dim Rows = SheetSalary194P.GetDataRange().BottomRowIndex
             dlTotalNoSalary = 0
             strSec11 = ""
@@ -461,16 +461,13 @@ Partial Public Class Frm_ExcelUtility
 
                         Case 67
                             TotalBB = 0
-                            ' A blank cell is set to 0.00 and is not recomputed on this pass.
-                            ' The value computed from columns 65 and 66 only replaces a cell
-                            ' that already held something, so a blank cell gets its computed
-                            ' value on the next run.
+                            ' A blank cell is set to 0.00 first; every cell then gets column 65
+                            ' less column 66.
                             If SheetSalary194P.Cells(i, k).DisplayText.Trim = "" Then
                                 SheetSalary194P.Cells(i, k).SetValue("0.00")
-                            Else
-                                TotalBB = CalculateSubstract_194P(i, k, "65,66")
-                                SheetSalary194P.Cells(i, k).SetValue(TotalBB)
                             End If
+                            TotalBB = CalculateSubstract_194P(i, k, "65,66")
+                            SheetSalary194P.Cells(i, k).SetValue(TotalBB)
 
                     End Select
                 Next
@@ -482,11 +479,12 @@ Partial Public Class Frm_ExcelUtility
             Next
             CreateLog("verifySection194P_Details Checking.. End", "Excel 24Q", "verifySection194P_Details")
         Catch ex As Exception
-            ' Any exception ends the whole pass. Rows after the failing one are left
-            ' unchecked, fills and values already written stay, and the end-of-check log entry
-            ' is not written.
+            ' Any exception ends the whole pass and is listed as an error. Rows after the
+            ' failing one are left unchecked, fills and values already written stay, and the
+            ' end-of-check log entry is not written.
             FinishWaiting()
             CreateLog(ex, Me.Name, "verifySection194P_Details")
+            AddErrorInList("Section 194P Details", i + 1, "", ex.Message, SheetSalary194P.Cells(i, k).GetReferenceA1.ToString, "0")
         End Try
 
     End Sub

@@ -120,6 +120,31 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
+    Public Sub Import_Of_Template_With_A_Bad_PAN_Is_Refused_And_Leaves_Other_Programs_Running()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q"), b As New BesideProgram("ReviseAddedDeducteeTemplate.xlsm")
+            Dim template = Path.Combine(h.Folder, "Added 26Q.xlsm")
+            h.ActivateSheet("Deductee Details")
+            Using New FileDialogs(template)
+                h.Form.btnExportTemplate.PerformClick()
+            End Using
+            Fill(template, "Deductee Details",
+                 New Object() {"194C", 2, "ABCPK1234", "", "RAVI KUMAR", 50000, "20/07/2024", "N", 1, "N", 500, 0, 0, 500, "20/07/2024", 500, "0510308", "00142", 1})
+            ' A spreadsheet program the user has open, which the import did not start.
+            Dim excel = Path.Combine(h.Folder, "EXCEL")
+            File.Copy("/bin/sleep", excel)
+            Process.Start("chmod", "+x " & excel).WaitForExit()
+            Using other = Process.Start(excel, "60")
+                Using New FileDialogs(template)
+                    h.Form.btnImportTemplate.PerformClick()
+                End Using
+                Assert.Equal("Error in template " & template & ". Please correct it and import again.", h.Messages.Last())
+                Assert.False(other.HasExited)
+                other.Kill()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Export_Template_Cancelled_In_The_Save_Dialog_Saves_Nothing()
         Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q"), b As New BesideProgram("ReviseAddedDeducteeTemplate.xlsm")
             h.ActivateSheet("Deductee Details")

@@ -87,6 +87,11 @@ Public Class VerifyTests
             Assert.Empty(RedCells(h.Sheet(deducteeSheet), 2, 5, 60))
             Assert.Empty(RedCells(h.Sheet("Challan Details"), 3, 4, 50))
             Assert.Empty(RedCells(MdlMain.sheetDeductor, 0, 39, 3))
+            ' The deductor's total amount (B34) is the sum of the checked rows' total tax deducted.
+            If form = "26Q" OrElse form = "27Q" Then
+                Dim totalCol = If(deducteeSheet = "New Deductee Details", 15, 13)
+                Assert.Equal(Enumerable.Range(2, 4).Sum(Function(r) Val(h.Sheet(deducteeSheet).Cells(r, totalCol).DisplayText)), Val(MdlMain.sheetDeductor.Cells(33, 1).DisplayText))
+            End If
             Assert.True(MdlMain.isModify AndAlso MdlMain.isChallanModify AndAlso (form <> "24Q" OrElse MdlMain.isSalaryC4))
             ' Unmarked again: the next verify finds no change (BtnVerify_Click then asks for one).
             Mark(h, form, deducteeSheet, marker, "")
@@ -98,7 +103,8 @@ Public Class VerifyTests
 
     ''' <summary>
     ''' Row 3 gets a bad PAN, row 4 a bad date, row 5 a rate below its section's minimum (26Q: a
-    ''' deductee without PAN, below the 20 % such rows need, and row 6 a section not yet in force;
+    ''' deductee without PAN, below the 20 % such rows need, row 4 also 194H at 1 %, below its 2 %, and
+    ''' row 6 a section not yet in force; 27EQ: also a government collector without AIN;
     ''' 24Q rows have no section or rate: its salary row gets a standard deduction above the 16(ia)
     ''' limit),
     ''' row 6 a new tax amount, so challan 2 no longer matches its deductees. Each error is listed
@@ -109,12 +115,12 @@ Public Class VerifyTests
     <Theory>
     <InlineData("24Q", "Sample24Q_Q4_2024-25.xlsm", "Deductee Details", 21, "D3=ABCDE1234;N4=30/02/2025;SalaryDetailsNew!U3=100000;H6=3000",
         "Deductee Details!D3=Invalid PAN;Deductee Details!N4=Invalid Date of Deduction;SalaryDetailsNew!U3=Invalid Standard deduction;Challan Details!W5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!X5=Invalid Total Tax Deposited as per Deductee Details")>
-    <InlineData("26Q", "Sample26Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;C5=PANNOTAVBL;D5=SEEMA01;I5=10;A6=194T;K6=14000",
-        "Deductee Details!A6=Invalid Section. Applicable w.e.f - 01/04/2025 Onward;Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!I5=Invalid Rate;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
+    <InlineData("26Q", "Sample26Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;A4=194H;C5=PANNOTAVBL;D5=SEEMA01;I5=10;A6=194T;K6=14000",
+        "Deductee Details!A6=Invalid Section. Applicable w.e.f - 01/04/2025 Onward;Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!T4=Invalid Reason for Lower / Higher Deduction;Deductee Details!I5=Invalid Rate;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
     <InlineData("27Q", "Sample27Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;A5=194E;I5=10;K6=29000",
         "Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!T5=Invalid Reason for Lower / Higher Deduction;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
-    <InlineData("27EQ", "Sample27EQ_Q2_2024-25.xlsm", "Collectee Details", 28, "C3=ABCDE1234;P4=15/06/2024;J5=0.5;L6=11000",
-        "Collectee Details!C3=Invalid PAN;Collectee Details!P4=Invalid Date on which tax deducted;Collectee Details!U5=Invalid Reason for Lower / Higher Deduction;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details")>
+    <InlineData("27EQ", "Sample27EQ_Q2_2024-25.xlsm", "Collectee Details", 28, "C3=ABCDE1234;P4=15/06/2024;J5=0.5;L6=11000;Collector Details!B16=A",
+        "Collectee Details!C3=Invalid PAN;Collectee Details!P4=Invalid Date on which tax deducted;Collectee Details!U5=Invalid Reason for Lower / Higher Deduction;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Collector Details!B53=Invalid AIN Number.")>
     Public Sub Bad_Values_Are_Listed_Coloured_And_Reached_By_Double_Click(form As String, file As String, deducteeSheet As String, marker As Integer, edits As String, expected As String)
         Using h As New FormHarness(file, form)
             Mark(h, form, deducteeSheet, marker, "Modify")
@@ -251,6 +257,38 @@ Public Class VerifyTests
             Assert.Equal({"Y", shortfall}, {s.Range("BK3").DisplayText, s.Range("BJ3").DisplayText})
             Assert.Contains("SalaryDetailsNew!BR3=Invalid  PAN of Landlord 3", listed)
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' 24Q Q4 194P row, on a workbook of nine sheets (fewer skip the 194P check): a blank net tax
+    ''' payable (BP) gets tax payable less relief (BN - BO), the 80CCD(2) amounts of the 194P table
+    ''' stay 0 (the sheet has no such columns), and a financial year too short to read is listed
+    ''' rather than ending the check silently.
+    ''' </summary>
+    <Fact>
+    Public Sub Section194P_Blank_Net_Tax_Is_Computed_And_A_Short_Year_Is_Listed()
+        Dim book = Path.Combine(Path.GetTempPath(), "Return24Q_194P-" & Guid.NewGuid().ToString("N") & ".xlsm")
+        ' The sample has seven sheets; two empty ones are added through ClosedXML (the stub's store).
+        Dim x = Activator.CreateInstance(Type.GetType("ClosedXML.Excel.XLWorkbook, ClosedXML"), Path.Combine(FormHarness.DataDir, "Sample24Q_Q4_2024-25.xlsm"))
+        x.AddWorksheet("Sheet8") : x.AddWorksheet("Sheet9") : x.SaveAs(book) : x.Dispose()
+        Try
+            Using h As New FormHarness(book, "24Q")
+                Dim p = h.Sheet("Section 194P Details")
+                p.Range("A3").SetValue(1) : p.Range("B3").SetValue("ABCPS1234K") : p.Range("C3").SetValue("RAM LAL") : p.Range("D3").SetValue("S") : p.Range("E3").SetValue("NO")
+                p.Range("F3").SetValue(600000) : p.Range("X3").SetValue(50000) : p.Range("BJ3").SetValue(20000) : p.Range("BO3").SetValue(5000)
+                h.Invoke("VerifyData_Brasatia_ETDS")
+                Assert.Equal(15000.0, Val(p.Range("BP3").DisplayText))
+                h.Invoke("FillSalarySection194P_DT")
+                Dim row = CType(h.GetField("DT_SalarySection194P"), System.Data.DataTable).Rows(0)
+                Assert.Equal({50000D, 0D}, {CDec(row("Deduction80CCD_IB")), CDec(row("Deduction80CCD_2"))})
+                h.Sheet("Deductor Details").Range("B31").SetValue("24")
+                h.Form.LVErrorList.Items.Clear()
+                h.Invoke("verifySection194P_Details")
+                Assert.Contains(Errors(h), Function(e) e.StartsWith("Section 194P Details!"))
+            End Using
+        Finally
+            File.Delete(book)
+        End Try
     End Sub
 
 End Class
