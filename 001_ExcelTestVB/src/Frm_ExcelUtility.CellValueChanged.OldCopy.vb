@@ -64,6 +64,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Range("B29:B32").FillColor = Color.Gray
                         sheetDeductor.Range("B45:B45").Protection.Locked = True
                         sheetDeductor.Range("B45:B45").FillColor = Color.Gray
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default - WorksheetProtectionPermissions.FormatCells)
                         workbook.EndUpdate()
                     Else
                         workbook.BeginUpdate()
@@ -494,6 +495,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Range("B29:B32").FillColor = Color.Gray
                         sheetDeductor.Range("B45:B45").Protection.Locked = True
                         sheetDeductor.Range("B45:B45").FillColor = Color.Gray
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default - WorksheetProtectionPermissions.FormatCells)
                         workbook.EndUpdate()
                     Else
                         workbook.BeginUpdate()
@@ -855,6 +857,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Range("B29:B32").FillColor = Color.Gray
                         sheetDeductor.Range("B45:B45").Protection.Locked = True
                         sheetDeductor.Range("B45:B45").FillColor = Color.Gray
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default - WorksheetProtectionPermissions.FormatCells)
                         workbook.EndUpdate()
                     Else
                         workbook.BeginUpdate()
@@ -1215,6 +1218,7 @@ Partial Public Class Frm_ExcelUtility
                         sheetDeductor.Range("B29:B32").FillColor = Color.Gray
                         sheetDeductor.Range("B45:B45").Protection.Locked = True
                         sheetDeductor.Range("B45:B45").FillColor = Color.Gray
+                        sheetDeductor.Protect("456webtel123", WorksheetProtectionPermissions.Default - WorksheetProtectionPermissions.FormatCells)
                         workbook.EndUpdate()
                     Else
                         workbook.BeginUpdate()

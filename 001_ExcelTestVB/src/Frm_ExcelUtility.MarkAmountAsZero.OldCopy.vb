@@ -172,7 +172,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Amtasperitrule).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                         sheet.Range(TDSCredited).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
 
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
                         Amtasperitrule = "G" + z.ToString + ":K" + z.ToString
                         TDSCredited = "M" + z.ToString + ":M" + z.ToString
                         cellreadonly = "A" + z.ToString + ":K" + z.ToString
@@ -259,7 +259,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Amtasperitrule).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                         sheet.Range(TDSCredited).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
 
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
                         CType(sheet.Cells.Item(z - 1, 21), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
                         sheet.Range(cellreadonly).FillColor = Color.Yellow
@@ -359,7 +359,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Partysur).SetValue("0.00")
                         sheet.Range(Partycess).SetValue("0.00")
                         sheet.Range(PartyAcctypeandname).SetValue("0.00")
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
 
                         CType(sheet.Cells.Item(z - 1, 27 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
@@ -462,7 +462,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Amtasperitrule).Protection.Locked = False
                         sheet.Range(Amtasperitrule).FillColor = Color.Yellow
 
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
                         CType(sheet.Cells.Item(z - 1, 27 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(Partytds).SetValue("0.00")
                         sheet.Range(TDSCredited).SetValue("0.00")
@@ -586,7 +586,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(TDSD_Credited).Protection.Locked = False
                             sheet.Range(TDSD_Credited).FillColor = Color.Yellow
                         End If
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
 
                         CType(sheet.Cells.Item(z - 1, 28 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
@@ -694,7 +694,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(TDSD_Credited).FillColor = Color.Yellow
                         End If
 
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
                         CType(sheet.Cells.Item(z - 1, 28 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
                         sheet.Range(cellreadonly).FillColor = Color.Yellow

@@ -169,7 +169,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(tdsrange).SetValue("0.00")
                         sheet.Range(othrange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                         sheet.Range(tdsrange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
                         othrange = "G" & i & ":" & "K" & i
                         tdsrange = "M" & i & ":" & "M" & i
                         range1 = "A" & i & ":" & "K" & i
@@ -231,7 +231,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(tdsrange).SetValue("0.00")
                         sheet.Range(othrange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                         sheet.Range(tdsrange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
                         sheet.Cells(i - 1, 21).SetValue("Modify")
                         sheet.Range(range1).Protection.Locked = False
                         sheet.Range(range1).FillColor = System.Drawing.Color.Yellow
@@ -309,7 +309,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(tdsrange).SetValue("0.00")
                         sheet.Range(AmtPaidCredRange).SetValue("0.00")
                         sheet.Range(IT_Depositedis).SetValue("0.00")
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
                         sheet.Cells(i - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(range1).Protection.Locked = False
                         sheet.Range(range1).FillColor = System.Drawing.Color.Yellow
@@ -383,9 +383,9 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(range2).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(DateRange).Protection.Locked = False
                         sheet.Range(DateRange).FillColor = System.Drawing.Color.Yellow
-                    Else
-                        ' The fall-through branch makes the same edits as the matching ones, so
-                        ' every selected row is marked, cleared and unlocked.
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
+                        ' With no PAN, challan or deductee name to match, the fall-through branch
+                        ' makes the same edits, so every selected row is marked, cleared and unlocked.
                         sheet.Cells(i - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(IT_Deducatbleis).SetValue("0.00")
                         sheet.Range(othrange).SetValue("0.00")
@@ -496,9 +496,9 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(range4).Protection.Locked = False
                             sheet.Range(range4).FillColor = System.Drawing.Color.Yellow
                         End If
-                    Else
-                        ' Non-matching rows get the same edits here, so every row from ch to ck is
-                        ' processed.
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
+                        ' With no PAN, challan or deductee name to match, every row from ch to ck
+                        ' gets the same edits here.
                         sheet.Cells(i - 1, 28 + NewSectionColno).SetValue("Modify")
                         sheet.Range(range1).Protection.Locked = False
                         sheet.Range(range1).FillColor = System.Drawing.Color.Yellow
@@ -598,7 +598,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(range4).Protection.Locked = False
                             sheet.Range(range4).FillColor = System.Drawing.Color.Yellow
                         End If
-                    Else
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
                         sheet.Cells(i - 1, 28 + NewSectionColno).SetValue("Modify")
                         sheet.Range(range1).Protection.Locked = False
                         sheet.Range(range1).FillColor = System.Drawing.Color.Yellow

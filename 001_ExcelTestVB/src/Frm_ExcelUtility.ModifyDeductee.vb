@@ -90,7 +90,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(MdfyUnLoockRange).Protection.Locked = False
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
                         sheet.Cells(Srno - 1, 21).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -124,7 +124,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(MdfyUnLoockRange).Protection.Locked = False
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
                         sheet.Cells(Srno - 1, 21).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -188,7 +188,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(AlldedRange).Protection.Locked = False
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -238,7 +238,7 @@ Partial Public Class Frm_ExcelUtility
                         ' protected branch above.
                         sheet.Range(AlldedRange).Protection.Locked = False
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -314,7 +314,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(othdedrange).Protection.Locked = False
                             sheet.Range(othdedrange).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -383,7 +383,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(othdedrange).Protection.Locked = False
                             sheet.Range(othdedrange).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -429,8 +429,8 @@ Partial Public Class Frm_ExcelUtility
                         ddifferencerange = "U" & Srno & ":U" & Srno
                     End If
                     ' As in the other forms, the first matching condition wins. The fallback
-                    ' branch further down marks every row whenever neither the PAN option nor the
-                    ' challan option is checked.
+                    ' branch further down marks every row only when neither the PAN nor the
+                    ' challan option is checked and no deductee name is chosen.
                     If DeducteePAN.Trim <> "" And sheet.Cells(Srno - 1, 2 + NewSectionColno).DisplayText.Trim = DeducteePAN And rdoPAN.Checked = True Then
                         sheet.Cells(Srno - 1, 28 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
@@ -467,7 +467,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(surprange).Protection.Locked = False
                             sheet.Range(surprange).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
                         sheet.Cells(Srno - 1, 28 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -532,7 +532,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(surprange).Protection.Locked = False
                             sheet.Range(surprange).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False Then
+                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
                         sheet.Cells(Srno - 1, 28 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow

@@ -163,6 +163,13 @@ Public Class EditTests
             Assert.True(ws.Cells(3, 19).Protection.Locked)
             Assert.True(ws.IsProtected)
             Assert.True(ws.Unprotect(Pwd))
+            ' With the name option, only the rows of that collectee are marked.
+            h.Form.rdoNameofParty.Checked = True
+            h.Form.cboDeductee.Text = ws.Cells(4, 4).DisplayText
+            SelectCell(h, "E5:E6")
+            PressKey(h, h.Form.ModifyEditMenuItem, Keys.F3)
+            Assert.Equal("Modify", ws.Cells(4, 28).DisplayText)
+            Assert.Equal("", ws.Cells(5, 28).DisplayText)
         End Using
     End Sub
 
@@ -198,6 +205,13 @@ Public Class EditTests
             Assert.False(ws.Cells(3, 6).Protection.Locked)
             Assert.True(IsYellow(ws.Cells(3, 6)))
             Assert.Equal("", ws.Cells(5, 21).DisplayText)
+            ' With the name option, only the rows of that deductee are zeroed.
+            h.Form.rdoNameofParty.Checked = True
+            h.Form.cboDeductee.Text = ws.Cells(4, 4).DisplayText
+            SelectCell(h, "B5:B6")
+            PressKey(h, h.Form.MarkDeducteeAndDeleteaddSalaryMenuItem, Keys.F5)
+            Assert.Equal("Modify", ws.Cells(4, 21).DisplayText)
+            Assert.Equal({"", "75000.00"}, {ws.Cells(5, 21).DisplayText, ws.Cells(5, 6).DisplayText})
         End Using
     End Sub
 
