@@ -461,11 +461,7 @@ Partial Public Class Frm_ExcelUtility
 
                         Case 67
                             TotalBB = 0
-                            ' A blank cell is set to 0.00 first; every cell then gets column 65
-                            ' less column 66.
-                            If SheetSalary194P.Cells(i, k).DisplayText.Trim = "" Then
-                                SheetSalary194P.Cells(i, k).SetValue("0.00")
-                            End If
+                            ' Every cell gets column 65 less column 66, as column 60 does.
                             TotalBB = CalculateSubstract_194P(i, k, "65,66")
                             SheetSalary194P.Cells(i, k).SetValue(TotalBB)
 
