@@ -80,6 +80,8 @@ Partial Public Class Frm_ExcelUtility
         ' emptiness test trims them.
         Dim partyname As String = cboDeductee.Text
         Dim PNC As String = txtPAN.Text
+        ' With no PAN, challan or deductee name to match, every selected row is edited.
+        Dim MarkAllSelected As Boolean = rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee")
         Dim z As Integer
 
         If FormName = "24Q" Then
@@ -172,7 +174,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Amtasperitrule).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                         sheet.Range(TDSCredited).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
 
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         Amtasperitrule = "G" + z.ToString + ":K" + z.ToString
                         TDSCredited = "M" + z.ToString + ":M" + z.ToString
                         cellreadonly = "A" + z.ToString + ":K" + z.ToString
@@ -259,7 +261,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Amtasperitrule).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                         sheet.Range(TDSCredited).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
 
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         CType(sheet.Cells.Item(z - 1, 21), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
                         sheet.Range(cellreadonly).FillColor = Color.Yellow
@@ -359,7 +361,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Partysur).SetValue("0.00")
                         sheet.Range(Partycess).SetValue("0.00")
                         sheet.Range(PartyAcctypeandname).SetValue("0.00")
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
 
                         CType(sheet.Cells.Item(z - 1, 27 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
@@ -462,7 +464,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(Amtasperitrule).Protection.Locked = False
                         sheet.Range(Amtasperitrule).FillColor = Color.Yellow
 
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         CType(sheet.Cells.Item(z - 1, 27 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(Partytds).SetValue("0.00")
                         sheet.Range(TDSCredited).SetValue("0.00")
@@ -586,7 +588,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(TDSD_Credited).Protection.Locked = False
                             sheet.Range(TDSD_Credited).FillColor = Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
 
                         CType(sheet.Cells.Item(z - 1, 28 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
@@ -694,7 +696,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(TDSD_Credited).FillColor = Color.Yellow
                         End If
 
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or partyname.Trim = "" Or partyname = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         CType(sheet.Cells.Item(z - 1, 28 + NewSectionColno), Cell).SetValue("Modify")
                         sheet.Range(cellreadonly).Protection.Locked = False
                         sheet.Range(cellreadonly).FillColor = Color.Yellow

@@ -103,6 +103,8 @@ Partial Public Class Frm_ExcelUtility
         ' typed against the trimmed cell text.
         Dim DeducteeName As String = cboDeductee.Text
         Dim DeducteePan As String = txtPAN.Text
+        ' With no PAN, challan or deductee name to match, every selected row is edited.
+        Dim MarkAllSelected As Boolean = rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee")
         ' 24Q rows use a fixed column layout that depends neither on the year nor on
         ' NewSectionColno.
         If FormName = "24Q" Then
@@ -169,7 +171,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(tdsrange).SetValue("0.00")
                         sheet.Range(othrange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                         sheet.Range(tdsrange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         othrange = "G" & i & ":" & "K" & i
                         tdsrange = "M" & i & ":" & "M" & i
                         range1 = "A" & i & ":" & "K" & i
@@ -231,7 +233,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(tdsrange).SetValue("0.00")
                         sheet.Range(othrange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
                         sheet.Range(tdsrange).Alignment.Horizontal = SpreadsheetHorizontalAlignment.Right
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(i - 1, 21).SetValue("Modify")
                         sheet.Range(range1).Protection.Locked = False
                         sheet.Range(range1).FillColor = System.Drawing.Color.Yellow
@@ -309,7 +311,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(tdsrange).SetValue("0.00")
                         sheet.Range(AmtPaidCredRange).SetValue("0.00")
                         sheet.Range(IT_Depositedis).SetValue("0.00")
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(i - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(range1).Protection.Locked = False
                         sheet.Range(range1).FillColor = System.Drawing.Color.Yellow
@@ -383,7 +385,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(range2).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(DateRange).Protection.Locked = False
                         sheet.Range(DateRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         ' With no PAN, challan or deductee name to match, the fall-through branch
                         ' makes the same edits, so every selected row is marked, cleared and unlocked.
                         sheet.Cells(i - 1, 27 + NewSectionColno).SetValue("Modify")
@@ -496,7 +498,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(range4).Protection.Locked = False
                             sheet.Range(range4).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         ' With no PAN, challan or deductee name to match, every row from ch to ck
                         ' gets the same edits here.
                         sheet.Cells(i - 1, 28 + NewSectionColno).SetValue("Modify")
@@ -598,7 +600,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(range4).Protection.Locked = False
                             sheet.Range(range4).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or DeducteeName.Trim = "" Or DeducteeName = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(i - 1, 28 + NewSectionColno).SetValue("Modify")
                         sheet.Range(range1).Protection.Locked = False
                         sheet.Range(range1).FillColor = System.Drawing.Color.Yellow

@@ -33,6 +33,8 @@ Partial Public Class Frm_ExcelUtility
 
         Deducteename = cboDeductee.Text
         DeducteePAN = txtPAN.Text
+        ' With no PAN, challan or deductee name to match, every selected row is marked.
+        Dim MarkAllSelected As Boolean = rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee")
 
         SelectedRanges = SpreadsheetControl1.GetSelectedRanges()
 
@@ -90,7 +92,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(MdfyUnLoockRange).Protection.Locked = False
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(Srno - 1, 21).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -124,7 +126,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(MdfyUnLoockRange).Protection.Locked = False
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(Srno - 1, 21).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -188,7 +190,7 @@ Partial Public Class Frm_ExcelUtility
                         sheet.Range(MdfyUnLoockRange).FillColor = System.Drawing.Color.Yellow
                         sheet.Range(AlldedRange).Protection.Locked = False
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -238,7 +240,7 @@ Partial Public Class Frm_ExcelUtility
                         ' protected branch above.
                         sheet.Range(AlldedRange).Protection.Locked = False
                         sheet.Range(AlldedRange).FillColor = System.Drawing.Color.Yellow
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -314,7 +316,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(othdedrange).Protection.Locked = False
                             sheet.Range(othdedrange).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -383,7 +385,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(othdedrange).Protection.Locked = False
                             sheet.Range(othdedrange).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(Srno - 1, 27 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -467,7 +469,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(surprange).Protection.Locked = False
                             sheet.Range(surprange).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(Srno - 1, 28 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
@@ -532,7 +534,7 @@ Partial Public Class Frm_ExcelUtility
                             sheet.Range(surprange).Protection.Locked = False
                             sheet.Range(surprange).FillColor = System.Drawing.Color.Yellow
                         End If
-                    ElseIf rdoPAN.Checked = False And rbochallanno.Checked = False And (rdoNameofParty.Checked = False Or Deducteename.Trim = "" Or Deducteename = "Select Deductee") Then
+                    ElseIf MarkAllSelected Then
                         sheet.Cells(Srno - 1, 28 + NewSectionColno).SetValue("Modify")
                         sheet.Range(MdfyLoockRange).Protection.Locked = False
                         sheet.Range(MdfyLoockRange).FillColor = System.Drawing.Color.Yellow
