@@ -24,10 +24,6 @@ Partial Public Class Frm_ExcelUtility
     Private Function setDeductionDetailsNew(ByVal iLineno As Double, ByVal BH3 As String, ByVal SD4 As String,
                                           ByVal savewhere As String, Optional ByVal Currentindex As Double = 0) As String
 
-        ' A failing statement is skipped instead of raising an error, so the method still returns
-        ' whatever lines were built before and after the failure.
-        On Error Resume Next
-
         'Declare objects
         Dim TDSfilewriter As New Scripting.FileSystemObject
         Dim sin_dedu As String

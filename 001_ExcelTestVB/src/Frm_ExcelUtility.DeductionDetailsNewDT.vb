@@ -8,10 +8,6 @@ Partial Public Class Frm_ExcelUtility
     ''' supplies BH3 and SD4 for each line.
     ''' </summary>
     Private Function setDeductionDetailsNew_DT(iLineno As Double, BH3 As String, SD4 As String, savewhere As String, ByRef DR As System.Data.DataRow) As String
-        ' Any runtime error, such as a missing column or a value that cannot be converted, skips
-        ' the failing statement and carries on. Errors therefore never reach the caller, and a
-        ' partly built line can still be appended.
-        On Error Resume Next
         Dim fso As Scripting.FileSystemObject
         fso = New Scripting.FileSystemObject
         Dim i As Double

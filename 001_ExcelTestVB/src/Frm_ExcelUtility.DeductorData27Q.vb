@@ -82,7 +82,7 @@ Partial Public Class Frm_ExcelUtility
                 Deductor.OtherMinistry = .Cells(50, 2).DisplayText
                 Deductor.PAORegNo = .Cells(51, 2).DisplayText
                 Deductor.DDORegNo = .Cells(52, 2).DisplayText
-                Deductor.AIN_number = .Cells(58, 2).DisplayText
+                Deductor.AIN_number = .Cells(53, 2).DisplayText
                 Deductor.ExptChallanNo = Val(.Cells(10, 5).DisplayText)
                 Deductor.ChngAddResp = .Cells(15, 3).DisplayText
                 Deductor.PANNo_RespPerson = .Cells(18, 3).DisplayText
@@ -95,14 +95,14 @@ Partial Public Class Frm_ExcelUtility
                     NewEmpSalaryRecordNo = 1
                 End If
                 ' The stored hash must be 20 characters. Exactly 20 is taken as is. Shorter values
-                ' get one zero per missing character, prepended to the field's current value,
-                ' followed by the trimmed text. A 17-character value gets 3 zeros. Longer than 20
-                ' leaves the field unchanged.
+                ' get one zero per missing character, followed by the trimmed text. A 17-character
+                ' value gets 3 zeros. Longer than 20 leaves the field unchanged.
                 If Trim(.Cells(22, 5).DisplayText) <> "" Then
                     If Len(Trim(.Cells(22, 5).DisplayText)) = 20 Then
                         Me.GetHashValueConsolidated = .Cells(22, 5).DisplayText
 
                     ElseIf Len(Trim(.Cells(22, 5).DisplayText)) < 20 Then
+                        Me.GetHashValueConsolidated = ""
                         For m = 1 To 20 - Len(Trim(.Cells(22, 5).DisplayText))
                             Me.GetHashValueConsolidated = "0" & Me.GetHashValueConsolidated
                         Next
@@ -193,6 +193,7 @@ Partial Public Class Frm_ExcelUtility
                         Me.GetHashValueConsolidated = .Cells(14, 5).DisplayText
 
                     ElseIf Len(Trim(.Cells(14, 5).DisplayText)) < 20 Then
+                        Me.GetHashValueConsolidated = ""
                         For m = 1 To 20 - Len(Trim(.Cells(14, 5).DisplayText))
                             Me.GetHashValueConsolidated = "0" & Me.GetHashValueConsolidated
                         Next

@@ -45,7 +45,7 @@ Partial Public Class Frm_ExcelUtility
         Next
 
         ' Each selected row produces exactly one line, except in the older layout, where a row
-        ' with neither PAN nor name stops the whole loop.
+        ' with neither PAN nor name is skipped.
         For Each DR As DataRow In DR1
 
             '------------------------
@@ -392,11 +392,13 @@ Partial Public Class Frm_ExcelUtility
                     lDeducteeSRNo = lDeducteeSRNo + 1
 
                     DD.D5 = lDeducteeSRNo
-                    ' A row with both PAN and name empty ends processing for this and every later
-                    ' row. Its partial text is dropped because s only ever receives finished
-                    ' lines.
+                    ' A row with both PAN and name empty is skipped, and the line and serial
+                    ' numbers it took are given back. Its partial text is dropped because s only
+                    ' ever receives finished lines.
                     If DR("PermanentAccountNumber") = "" And DR("NameOfDeductee") = "" Then
-                        GoTo EXIT_ND
+                        iLineCount = iLineCount - 1
+                        lDeducteeSRNo = lDeducteeSRNo - 1
+                        Continue For
                     End If
 
                     ' The serial is appended only after the blank check, so a row stopped by that
@@ -728,8 +730,6 @@ Partial Public Class Frm_ExcelUtility
 
             '--------------------------------------------------------------------------------------------------------------------------------------------------------------------
         Next DR
-' The blank-PAN-and-name exit lands here, skipping every remaining row and going straight to the
-' final write.
 EXIT_ND:
 
         If I <= 10000 Then

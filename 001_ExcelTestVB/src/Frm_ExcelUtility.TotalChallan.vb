@@ -20,7 +20,8 @@ Partial Public Class Frm_ExcelUtility
     ''' <summary>
     ''' Writes one challan-detail line per blank challan to sw_txt. strSection is read from index 0,
     ''' so it needs at least totalChallan entries. A totalChallan of 0 writes nothing. Any exception
-    ''' skips the remaining challans, and the function then returns Nothing.
+    ''' skips the remaining challans and is shown with its line number, and the function then
+    ''' returns Nothing.
     ''' </summary>
     Private Function setTotalChallan(totalChallan As Double, ByRef strSection() As String) As String
 
@@ -242,7 +243,8 @@ Partial Public Class Frm_ExcelUtility
             Next
             setTotalChallan = sb.ToString
         Catch ex As Exception
-
+            FinishWaiting()
+            MsgBox("Error in Challan Details - Line No:" & iLineCount & "  , Error Type : " & ex.Message, MsgBoxStyle.OkOnly)
         End Try
 
     End Function

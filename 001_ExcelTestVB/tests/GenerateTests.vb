@@ -212,6 +212,52 @@ Public Class GenerateTests
         End Using
     End Sub
 
+    ''' <summary>An added nil row left without PAN and name is skipped: the nil row after it keeps its line, numbered on.</summary>
+    <Fact>
+    Public Sub Nil_Row_Without_PAN_And_Name_Is_Skipped_And_The_Next_Is_Written()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
+            Dim d = h.Sheet("Deductee Details")
+            For Each row In {6, 7}
+                SetRow(d, row, {"194JB", "2", If(row = 6, "", "AHKPM1234Q"), "", If(row = 6, "", "MOHAN LAL"), 50000, "20/08/2024", "N", 0, "N", 0, 0, 0, 0, "20/08/2024", 0, "", "", "", "B", "CERT123456"})
+                d.Cells(row, 27).SetValue("Add")
+            Next
+
+            Dim r = Generate(h, "FillDeductee26Q_Data", "CreateChallan26Q_Data")
+
+            Assert.Equal("FH BH:C3 CD DD", Kinds(r))
+            Assert.Equal({"4", "AHKPM1234Q"}, {r(3)(0), r(3)(9)})
+        End Using
+    End Sub
+
+    ''' <summary>A nil challan takes its date from the return's period end (B31); one that is no date is reported with its line.</summary>
+    <Fact>
+    Public Sub Nil_Challan_With_An_Unreadable_Period_End_Is_Reported()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
+            Dim d = h.Sheet("Deductee Details")
+            SetRow(d, 6, {"194JB", "2", "AHKPM1234Q", "", "MOHAN LAL", 50000, "20/08/2024", "N", 0, "N", 0, 0, 0, 0, "20/08/2024", 0, "", "", "", "B", "CERT123456"})
+            d.Cells(6, 27).SetValue("Add")
+            h.Sheet("Deductor Details").Cells(30, 1).SetValue("Q2 END")
+
+            Generate(h, "FillDeductee26Q_Data", "CreateChallan26Q_Data")
+
+            Assert.Contains(h.Messages, Function(m) m.StartsWith("Error in Challan Details"))
+        End Using
+    End Sub
+
+    ''' <summary>The deductor record the writers read: a short consolidated hash is padded to 20 on every load, and the "Modify Only TAN" layout, one row lower in column C, gives its AIN.</summary>
+    <Fact>
+    Public Sub Deductor_Record_Pads_A_Short_Hash_On_Every_Load_And_Reads_The_AIN_Of_Either_Layout()
+        Using h As New FormHarness("Sample27Q_Q2_2024-25.xlsm", "27Q")
+            Dim ws = h.Sheet("Deductor Details")
+            ws.Cells(14, 5).SetValue("12345")
+            h.Invoke("getDeductorData27Q") : h.Invoke("getDeductorData27Q")
+            Assert.Equal(New String("0"c, 15) & "12345", h.Form.GetHashValueConsolidated)
+            ws.Cells(1, 2).SetValue("Modify Only TAN") : ws.Cells(22, 5).SetValue("678") : ws.Cells(53, 2).SetValue("1234567")
+            h.Invoke("getDeductorData27Q")
+            Assert.Equal({New String("0"c, 17) & "678", "1234567"}, {h.Form.GetHashValueConsolidated, MdlMain.Deductor.AIN_number})
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Added_27Q_Nil_Deduction_Row_Without_PAN_Keeps_Its_Email_Contact_Address_And_TIN()
         Using h As New FormHarness("Sample27Q_Q2_2024-25.xlsm", "27Q")
