@@ -44,7 +44,7 @@ Partial Public Class Frm_ExcelUtility
                     If e.KeyChar = Convert.ToChar(9) Then  'Checks whether entered key is TAB.
                         SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Range.Item("AD" & ord)
                         SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
-                    ElseIf sheetChallan.Cells(ord, 29).DisplayText = "" Then
+                    ElseIf sheetChallan.Cells(ord - 1, 29).DisplayText = "" Then
                         e.KeyChar = Convert.ToChar(0)
                     Else
                         ' The key passes through. Y:AB is re-locked from row 2 to row lastrow1,
@@ -152,7 +152,7 @@ Partial Public Class Frm_ExcelUtility
                 If e.KeyChar = Convert.ToChar(9) Then  'Checks whether entered key is TAB.
                     SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Range.Item("AD" & ord)
                     SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
-                ElseIf sheetChallan.Cells(ord, 29).DisplayText = "" Then
+                ElseIf sheetChallan.Cells(ord - 1, 29).DisplayText = "" Then
                     e.KeyChar = Convert.ToChar(0)
                 Else
                     workbook.BeginUpdate()
@@ -219,7 +219,7 @@ Partial Public Class Frm_ExcelUtility
                 If e.KeyChar = Convert.ToChar(9) Then  'Checks whether entered key is TAB.
                     SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Range.Item("AD" & ord)
                     SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
-                ElseIf sheetChallan.Cells(ord, 29).DisplayText = "" Then
+                ElseIf sheetChallan.Cells(ord - 1, 29).DisplayText = "" Then
                     e.KeyChar = Convert.ToChar(0)
                 Else
                     workbook.BeginUpdate()
@@ -280,11 +280,11 @@ Partial Public Class Frm_ExcelUtility
                 End If
 
                 ' 27EQ keeps the challan status one column further right, in AE, and checks AE of
-                ' the row below.
+                ' the active row.
                 If e.KeyChar = Convert.ToChar(9) Then  'Checks whether entered key is TAB.
                     SpreadsheetControl1.ActiveWorksheet.SelectedCell = SpreadsheetControl1.ActiveWorksheet.Range.Item("AE" & ord)
                     SpreadsheetControl1.ActiveWorksheet.ScrollTo(SpreadsheetControl1.ActiveWorksheet.SelectedCell)
-                ElseIf sheetChallan.Cells(ord, 30).DisplayText = "" Then
+                ElseIf sheetChallan.Cells(ord - 1, 30).DisplayText = "" Then
                     e.KeyChar = Convert.ToChar(0)
                 Else
                     workbook.BeginUpdate()

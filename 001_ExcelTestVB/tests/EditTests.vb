@@ -130,6 +130,21 @@ Public Class EditTests
         End Using
     End Sub
 
+    ''' <summary>A key typed on a challan row passes when that row's type of change (AD) is set, on the last row too, and is swallowed on an unmarked row.</summary>
+    <Fact>
+    Public Sub Typing_On_A_Challan_Row_Follows_Its_Own_Type_Of_Change()
+        Using h As New FormHarness("Sample26Q_Q2_2024-25.xlsm", "26Q")
+            ShowSheet(h, "Challan Details")
+            h.Sheet("Challan Details").Cells(4, 29).SetValue("Modify")
+            For Each row In {4, 5}
+                SelectCell(h, "F" & row)
+                Dim e As New KeyPressEventArgs("7"c)
+                h.Invoke("SpreadsheetControl1_KeyPress", h.Form.SpreadsheetControl1, e)
+                Assert.Equal(If(row = 5, "7"c, ChrW(0)), e.KeyChar)
+            Next
+        End Using
+    End Sub
+
     ' ---- Deductee / collectee (J13-J19) ----
 
     <Fact>
