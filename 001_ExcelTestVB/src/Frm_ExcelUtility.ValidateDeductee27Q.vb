@@ -1019,7 +1019,7 @@ Partial Public Class Frm_ExcelUtility
                                                         If Trim(Answer) = UCase("FEES FOR TECHNICAL SERVICES/ FEES FOR INCLUDED SERVICES") Or Trim(Answer) = UCase("LONG TERM CAPITAL GAINS") _
                                                     Or Trim(Answer) = UCase("SHORT TERM CAPITAL GAINS") Or Trim(Answer) = UCase("INTEREST PAYMENT") Or Trim(Answer) = "ROYALTY" Or Trim(Answer) = UCase("LONG-TERM CAPITAL GAINS ARISING FROM TRANSFER OF UNITS REFERRED TO IN SECTION 115AB") _
                                                     Or Trim(Answer).ToUpper = "LONG-TERM CAPITAL GAINS ARISING FROM TRANSFER OF SUCH BOND OR GLOBAL DEPOSITORY RECEIPTS REFERRED TO IN SECTION 115AC" Then
-                                                            If (UCase(Trim(strPAN)) = "PANNOTAVBL" Or UCase(Trim(strPAN)) = "PANINVALID" Or UCase(Trim(strPAN)) = "PANAPPLIED") And strPanStatus = "" Then
+                                                            If (UCase(Trim(strPAN)) = "PANNOTAVBL" Or UCase(Trim(strPAN)) = "PANINVALID" Or UCase(Trim(strPAN)) = "PANAPPLIED") And Trim(strPanStatus) = "" Then
 
                                                                 AddErrorInList(strSheetname, iRow, sheet.Cells(iRow, 28 + NewSectionColno).DisplayText.ToString, "Invalid ReasonForNonDeduction", sheet.Cells(iRow, (28 + NewSectionColno)).GetReferenceA1().ToString, "0")
                                                                 AddErrorInList(strSheetname, iRow, sheet.Cells(iRow, 29 + NewSectionColno).DisplayText.ToString, "Invalid ReasonForNonDeduction", sheet.Cells(iRow, (29 + NewSectionColno)).GetReferenceA1().ToString, "0")
@@ -1051,7 +1051,7 @@ Partial Public Class Frm_ExcelUtility
                                                     If Trim(Answer) = UCase("FEES FOR TECHNICAL SERVICES/ FEES FOR INCLUDED SERVICES") Or Trim(Answer) = UCase("LONG TERM CAPITAL GAINS") _
                                                                                 Or Trim(Answer) = UCase("SHORT TERM CAPITAL GAINS") Or Trim(Answer) = UCase("INTEREST PAYMENT") Or Trim(Answer) = "ROYALTY" Or Trim(Answer) = UCase("LONG-TERM CAPITAL GAINS ARISING FROM TRANSFER OF UNITS REFERRED TO IN SECTION 115AB") _
                                                     Or Trim(Answer).ToUpper = "LONG-TERM CAPITAL GAINS ARISING FROM TRANSFER OF SUCH BOND OR GLOBAL DEPOSITORY RECEIPTS REFERRED TO IN SECTION 115AC" Then
-                                                        If (UCase(Trim(strPAN)) = "PANNOTAVBL" Or UCase(Trim(strPAN)) = "PANINVALID" Or UCase(Trim(strPAN)) = "PANAPPLIED") And (Trim(sheet.Cells(iRow, 0).DisplayText.ToString) = "" Or strPanStatus = "") Then
+                                                        If (UCase(Trim(strPAN)) = "PANNOTAVBL" Or UCase(Trim(strPAN)) = "PANINVALID" Or UCase(Trim(strPAN)) = "PANAPPLIED") And (Trim(sheet.Cells(iRow, 0).DisplayText.ToString) = "" Or Trim(strPanStatus) = "") Then
 
                                                             'errStrInvalidNatureofRemi
                                                             AddErrorInList(strSheetname, iRow, sheet.Cells(iRow, 34 + NewSectionColno).DisplayText.ToString, "Invalid Nature of remittance", sheet.Cells(iRow, (34 + NewSectionColno)).GetReferenceA1().ToString, "0")

@@ -106,7 +106,8 @@ Public Class VerifyTests
     ''' deductee without PAN, below the 20 % such rows need, row 4 also 194H at 1 %, below its 2 %, and
     ''' row 6 a section not yet in force; 27EQ: also a government collector without AIN;
     ''' 24Q rows have no section or rate: its salary row gets a standard deduction above the 16(ia)
-    ''' limit),
+    ''' limit; 27Q: row 5 also a deductee without PAN whose address and e-mail are blank
+    ''' though its interest payment needs them),
     ''' row 6 a new tax amount, so challan 2 no longer matches its deductees. Each error is listed
     ''' with its sheet and cell; double-clicking it activates that sheet and selects the cell, red.
     ''' (On 24Q and 27Q the checks paint a marked deductee row yellow after checking it, so its red
@@ -117,8 +118,8 @@ Public Class VerifyTests
         "Deductee Details!D3=Invalid PAN;Deductee Details!N4=Invalid Date of Deduction;SalaryDetailsNew!U3=Invalid Standard deduction;Challan Details!W5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!X5=Invalid Total Tax Deposited as per Deductee Details")>
     <InlineData("26Q", "Sample26Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;A4=194H;C5=PANNOTAVBL;D5=SEEMA01;I5=10;A6=194T;K6=14000",
         "Deductee Details!A6=Invalid Section. Applicable w.e.f - 01/04/2025 Onward;Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!T4=Invalid Reason for Lower / Higher Deduction;Deductee Details!I5=Invalid Rate;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
-    <InlineData("27Q", "Sample27Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;A5=194E;I5=10;K6=29000",
-        "Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!T5=Invalid Reason for Lower / Higher Deduction;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
+    <InlineData("27Q", "Sample27Q_Q2_2024-25.xlsm", "Deductee Details", 27, "C3=ABCDE1234;O4=15/06/2024;A5=194E;I5=10;C5=PANNOTAVBL;AD5=;AE5=;AF5=;AG5=;AH5=;AI5=;K6=29000",
+        "Deductee Details!C3=Invalid PAN;Deductee Details!O4=Invalid Date on which tax deducted;Deductee Details!T5=Invalid Reason for Lower / Higher Deduction;Deductee Details!AC5=Invalid ReasonForNonDeduction;Deductee Details!AD5=Invalid ReasonForNonDeduction;Deductee Details!AE5=Invalid ReasonForNonDeduction;Deductee Details!AF5=Invalid ReasonForNonDeduction;Deductee Details!AG5=Invalid ReasonForNonDeduction;Deductee Details!AH5=Invalid ReasonForNonDeduction;Deductee Details!AI5=Invalid Nature of remittance;Deductee Details!D5=Invalid PAN Ref;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Challan Details!Y5=Invalid Total Tax Deposited as per Deductee Details")>
     <InlineData("27EQ", "Sample27EQ_Q2_2024-25.xlsm", "Collectee Details", 28, "C3=ABCDE1234;P4=15/06/2024;J5=0.5;L6=11000;Collector Details!B16=A",
         "Collectee Details!C3=Invalid PAN;Collectee Details!P4=Invalid Date on which tax deducted;Collectee Details!U5=Invalid Reason for Lower / Higher Deduction;Challan Details!X5=Invalid Total Tax Deducted as per Deductee Details;Collector Details!B53=Invalid AIN Number.")>
     Public Sub Bad_Values_Are_Listed_Coloured_And_Reached_By_Double_Click(form As String, file As String, deducteeSheet As String, marker As Integer, edits As String, expected As String)
