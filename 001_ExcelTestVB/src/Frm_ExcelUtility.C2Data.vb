@@ -11,8 +11,7 @@ Partial Public Class Frm_ExcelUtility
     Private Sub getC2data()
         ' Builds ChallanC2 from the challans whose Identifier is Modify or Delete and for which
         ' NotExistinC3 returns True, adds their TotalTAxDepositedInChallan to TotalTaxDeposited,
-        ' then orders ChallanC2 by serial number. Any exception ends the method without a message,
-        ' so ChallanC2 and TotalTaxDeposited keep whatever changes were made before it.
+        ' then orders ChallanC2 by serial number. Any exception is passed on to the caller.
         Try
             ' DeductorForC2 is set before the empty check, so it is updated even when no challan
             ' is processed.
@@ -75,6 +74,8 @@ Partial Public Class Frm_ExcelUtility
                     k = k + 1
                 End If
             Next
+            ' With no match ChallanC2 is left empty, so the sort below has nothing to do.
+            ReDim Preserve ChallanC2(k - 1)
 
             Dim m As Integer = 0
             ' TmpChallan(0) is the scratch slot used to swap two entries.
@@ -319,6 +320,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
             Next
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

@@ -26,8 +26,7 @@ Partial Public Class Frm_ExcelUtility
         ' ncount receives the index output of each wait call and is not read afterwards.
         Dim ncount As Integer = 0
 
-        ' Any exception thrown below is caught and ignored. The method then returns with
-        ' DeducteeC3, ChallanC3 and the totals filled only as far as they got.
+        ' Any exception thrown below is passed on to the caller.
         Try
             ' ChallanC3 is cut to a single slot and keeps its first entry. This guarantees that
             ' UBound(ChallanC3) is valid in the sort passes at the end.
@@ -482,7 +481,7 @@ Partial Public Class Frm_ExcelUtility
                 Next
             Next
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub

@@ -158,7 +158,7 @@ Partial Public Class Frm_ExcelUtility
 
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 

@@ -57,8 +57,7 @@ Partial Public Class Frm_ExcelUtility
         ElseIf FormName = "26Q" Or FormName = "27Q" Then '26Q
             j = 27
         End If
-        ' Any exception in the code below ends in the empty Catch, so the caller gets no error and
-        ' only the entries filled up to that point.
+        ' Any exception in the code below is passed on to the caller.
         Try
             workbook.BeginUpdate()
             Dim r As Double
@@ -458,7 +457,7 @@ Partial Public Class Frm_ExcelUtility
                     End If
                 Next
             End If
-            ' Challan must be allocated here, or Length throws into the empty Catch. With at least
+            ' Challan must be allocated here, or Length throws. With at least
             ' one deductee, zero or one loaded challan leads to getNILChallanAgainstDeductee, and
             ' two or more skip it.
             If Challan.Length = 0 And NumberOfDeductee > 0 Then
@@ -467,7 +466,7 @@ Partial Public Class Frm_ExcelUtility
                 getNILChallanAgainstDeductee()
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 

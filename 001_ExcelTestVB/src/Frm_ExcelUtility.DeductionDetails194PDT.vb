@@ -9,8 +9,8 @@ Partial Public Class Frm_ExcelUtility
 
     ''' <summary>
     ''' Writes one employee's deduction lines and returns them as one string, each line ending in
-    ''' Environment.NewLine. If no amount is positive, the result is an empty string. If an
-    ''' exception occurs, the lines built so far are dropped and the result is Nothing. iLineno is
+    ''' Environment.NewLine. If no amount is positive, the result is an empty string. An exception
+    ''' is passed on to the caller. iLineno is
     ''' passed by value, so the caller gets the updated running number only through
     ''' salaryiLineCount.
     ''' </summary>
@@ -242,7 +242,7 @@ Partial Public Class Frm_ExcelUtility
             ' Reached only when no exception occurred.
             StrDeduction = sb.ToString
         Catch ex As Exception
-
+            Throw
         End Try
         Return StrDeduction
     End Function

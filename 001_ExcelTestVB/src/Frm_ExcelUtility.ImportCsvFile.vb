@@ -179,6 +179,7 @@ Partial Public Class Frm_ExcelUtility
             ObjworkBookCD.Unprotect("<SHEET-PASSWORD>")
             ObjworkSCD.Unprotect("<SHEET-PASSWORD>")
 
+            ObjCSVwkbook.Close()
             ObjCSVwkbook = GetObject(CSVfilepath)
 
             ObjworkSCD.Activate()

@@ -317,9 +317,10 @@ Partial Public Class Frm_ExcelUtility
             Next r
             setNILDeducteeInfo = sb.ToString()
         Catch ex As Exception
-            ' An error in any row ends up here. The message is shown and the function returns
-            ' Nothing, so the lines already built for earlier rows are not returned.
+            ' An error in any row ends up here. The message is shown and the error is passed on
+            ' to the caller.
             MsgBox(ex.Message.ToString())
+            Throw
         End Try
     End Function
 End Class

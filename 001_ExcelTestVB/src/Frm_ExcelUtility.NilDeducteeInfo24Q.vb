@@ -332,9 +332,9 @@ Partial Public Class Frm_ExcelUtility
             Next
             setNILDeducteeInfo24Q = strline.ToString
         Catch ex As Exception
-            ' On any error the message is shown and the lines built so far are discarded. The
-            ' function then returns Nothing, not an empty string.
+            ' On any error the message is shown and the error is passed on to the caller.
             MsgBox(ex.Message.ToString)
+            Throw
         End Try
     End Function
 

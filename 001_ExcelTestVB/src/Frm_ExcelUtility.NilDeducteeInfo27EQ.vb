@@ -290,9 +290,9 @@ Partial Public Class Frm_ExcelUtility
             Next
             setNILDeducteeInfo27EQ = sb.ToString
         Catch ex As Exception
-            ' On any error the message is shown and the function returns Nothing, so lines built
-            ' before the error are discarded.
+            ' On any error the message is shown and the error is passed on to the caller.
             MsgBox(ex.Message.ToString)
+            Throw
         End Try
     End Function
 

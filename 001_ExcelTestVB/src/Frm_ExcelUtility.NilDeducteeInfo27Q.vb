@@ -5,7 +5,7 @@ Partial Public Class Frm_ExcelUtility
     ''' Builds one delimited DD line for every row whose column 18 equals iChallanSeqNo and whose
     ''' column 8 is above zero, and returns them as one string with each line ending in
     ''' Environment.NewLine. Rows whose column 8 is zero or less go to aNilChallan instead of the
-    ''' returned string. Any exception shows a message box, and the function then returns Nothing.
+    ''' returned string. Any exception shows a message box and is passed on to the caller.
     ''' </summary>
     Private Function setNILDeducteeInfo27Q(ByVal iChallanSeqNo As Integer, ByVal BH3 As String, ByVal LineCount As Integer, Optional ByVal CD4 As String = "",
                                            Optional ByRef bAbondon As Boolean = False, Optional ByVal NilChallan As Boolean = False) As String
@@ -283,6 +283,7 @@ Partial Public Class Frm_ExcelUtility
             setNILDeducteeInfo27Q = sb.ToString
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
+            Throw
         End Try
 
     End Function
