@@ -141,6 +141,10 @@ FolderSelect:
             Me.Invoke(New BarInvoker(AddressOf DisplayBar), args)
             Me._oStream.BeginRead(Me._DataBuffer, 0, 8192, New AsyncCallback(AddressOf AsynDownload), Nothing)
         Catch ex As Exception
+            WriteLog(ex.Message.ToString + ":AsynDownload")
+            If _oStream IsNot Nothing Then _oStream.Close()
+            If _oFile IsNot Nothing Then _oFile.Close()
+            recived = True
         End Try
     End Sub
     ' Sub thats handle's the controls of progressbar
